@@ -1,0 +1,81 @@
+Partial Class MainForm
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents txtPdfPath As System.Windows.Forms.TextBox
+    Friend WithEvents btnAction As Button
+    Friend WithEvents bWorker As System.ComponentModel.BackgroundWorker
+    Friend WithEvents CmdUpload2 As Button
+    Friend WithEvents btnSettings As Button
+    Friend WithEvents ToolTip1 As ToolTip
+    Friend WithEvents TabFiles As TabControl
+    Friend WithEvents Firma As TabPage
+    Friend WithEvents Upload As TabPage
+    Friend WithEvents CmdSign As Button
+    Friend WithEvents Label2 As Label
+    Friend WithEvents txtFTPServer As TextBox
+    Friend WithEvents btnLoadPdf As Button
+    Friend WithEvents btnUnchkAll As Button
+    Friend WithEvents btnChkAll As Button
+    Friend WithEvents ChkView As CheckBox
+    Friend WithEvents btnAddReady As Button
+    Friend WithEvents btnAddFile As Button
+    Friend WithEvents btnUpload As Button
+    Friend WithEvents lblPercent As Label
+    Friend WithEvents pBar As ProgressBar
+    Friend WithEvents lstCollection As ListView
+    Friend WithEvents Cognome1 As ColumnHeader
+    Friend WithEvents Nome1 As ColumnHeader
+    Friend WithEvents CodiceFiscale1 As ColumnHeader
+    Friend WithEvents DataAcc1 As ColumnHeader
+    Friend WithEvents NumAcc1 As ColumnHeader
+    Friend WithEvents CodStru1 As ColumnHeader
+    Friend WithEvents Email1 As ColumnHeader
+    Friend WithEvents Telefono1 As ColumnHeader
+    Friend WithEvents Stato1 As ColumnHeader
+    Friend WithEvents FileName1 As ColumnHeader
+    Friend WithEvents LstPDF As ListView
+    Friend WithEvents Cognome As ColumnHeader
+    Friend WithEvents Nome As ColumnHeader
+    Friend WithEvents CodFisc As ColumnHeader
+    Friend WithEvents DataAcc As ColumnHeader
+    Friend WithEvents NumAcc As ColumnHeader
+    Friend WithEvents CodStrut As ColumnHeader
+    Friend WithEvents Email As ColumnHeader
+    Friend WithEvents Telefono As ColumnHeader
+    Friend WithEvents Stato As ColumnHeader
+    Friend WithEvents FileName As ColumnHeader
+    Friend WithEvents CmdEmail2 As Button
+    Friend WithEvents ContextMenuStrip1 As ContextMenuStrip
+    Friend WithEvents AggiungiAllegatoPDFToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents EliminaToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents ProteggiRefertoConPaswordToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem1 As ToolStripSeparator
+    Friend WithEvents ApriConPDFReaderToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents ChkEmail As CheckBox
+    Friend WithEvents lblCount As Label
+    Friend WithEvents btnHelp As Button
+    Friend WithEvents CmdPassword As Button
+    Friend WithEvents btnFolder As Button
+    Friend WithEvents dlgFolder As FolderBrowserDialog
+    Friend WithEvents chkSc As CheckBox
+    Friend WithEvents DuplicaMenuItem As ToolStripMenuItem
+    Friend WithEvents cmdSms As Button
+    Friend WithEvents TabPage1 As TabPage
+    Friend WithEvents lstSMS As ListView
+    Friend WithEvents DataOra As ColumnHeader
+    Friend WithEvents ColumnHeader2 As ColumnHeader
+    Friend WithEvents ColumnHeader3 As ColumnHeader
+    Friend WithEvents ColumnHeader4 As ColumnHeader
+    Friend WithEvents ColumnHeader5 As ColumnHeader
+    Friend WithEvents ColumnHeader6 As ColumnHeader
+    Friend WithEvents ColumnHeader7 As ColumnHeader
+    Friend WithEvents btnQuery As Button
+    Friend WithEvents Label1 As Label
+    Friend WithEvents cbxSelect As ComboBox
+    Friend WithEvents btnLog As Button
+    Friend WithEvents DataLog As DateTimePicker
+    Friend WithEvents ColumnHeader1 As ColumnHeader
+
+    Public Shared MESSAGE_HIGH_QUALITY As String = "N"
+    Public Shared MESSAGE_MEDIUM_QUALITY As String = "L"
+End Class
