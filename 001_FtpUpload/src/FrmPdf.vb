@@ -47,7 +47,7 @@ Public Class FrmPdf
         End If
 
 
-        If MainForm.SignPDFWithSC(strName, strPdw, MainForm.zalrazoCert, MainForm.CName) = True Then
+        If MainForm.SignPDFWithSC(strName, strPdw, MainForm.decCert, MainForm.CName) = True Then
             ' Keeps the suffix in the title so later Sign, Password and Attach clicks are refused.
             Me.Text = strName + MainForm.SignedString + ".pdf"
 
@@ -88,7 +88,7 @@ Public Class FrmPdf
             Exit Sub
         End If
 
-        If MainForm.fZalrazoPdf = False Then
+        If MainForm.fDecPdf = False Then
             MsgBox("Funzione non abilitata ... contattare ZALRAZO Sistemi!")
             Exit Sub
         End If

@@ -14,7 +14,7 @@ Partial Public Class MainForm
             ElseIf cmdArg.ToLower.Contains("/decmail") Then
                 fDecMail = True
             ElseIf cmdArg.ToLower.Contains("/gosanidec") Then
-                fGomelrilin = False
+                fGosanital = False
             ElseIf cmdArg.ToLower.Contains("/decpdf") Then
                 fDecPdf = True
             End If
@@ -23,7 +23,7 @@ Partial Public Class MainForm
         TabFiles.SelectedTab = Firma
         chkSc.Checked = flagSC
         LoadPDFFiles()
-        If goMelrilin Then
+        If goSanital Then
             ChkEmail.Checked = False
             ChkEmail.Enabled = False
         Else
@@ -279,7 +279,7 @@ Partial Public Class MainForm
                             Case "FlagArchPdf" : flagArchPdf = CBool(element.InnerText)
 
                             Case "DigitalSign" : DigitalSign = CBool(element.InnerText)
-                            Case "GoMelrilin" : goMelrilin = False
+                            Case "GoMelrilin" : goSanital = False
 
                             Case "PartIVA" : pIva = element.InnerText
 

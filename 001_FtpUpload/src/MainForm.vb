@@ -25,7 +25,6 @@ Partial Public Class MainForm
 #Region "Properties"
 
     'Field che rappresenta l'indice di ordinamento corrente
-    Private SortIndex As Integer = 0
 
     ' Base URL
     Public Shared BASEURL As String
