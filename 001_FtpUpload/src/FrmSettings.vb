@@ -462,7 +462,7 @@ Public Class FrmSettings
             Exit Sub
         End If
 
-        result = Await SendSms("3337654321", "Buongiorno, questo è un ", "AppNotifica")
+        result = Await Dillo.Sms.SendSms("3337654321", "Buongiorno, questo è un ", "AppNotifica")
         MsgBox(result.Content.ToString)
         ' Each test result is appended to dillo.txt beside the executable, so earlier results are
         ' kept.
@@ -475,7 +475,7 @@ Public Class FrmSettings
     Private Async Sub btnTest_Click(sender As Object, e As EventArgs) Handles btnTest.Click
         Dim writer As StreamWriter
         Dim result As SmsResult
-        result = Await SendSms("MITTENTE", "3331234567", "Messaggio di prova", txtSmsUser.Text, txtSmsPassword.Text)
+        result = Await Dillo.Sms.SendSms("MITTENTE", "3331234567", "Messaggio di prova", txtSmsUser.Text, txtSmsPassword.Text)
 
         writer = File.AppendText(Application.StartupPath + "\dillo.txt")
         writer.Write(result.Content.ToString)

@@ -409,7 +409,7 @@ SkipSMS:
             reader = New iTextSharp.text.pdf.PdfReader(path, encrPdfFilePassw)
 
             If reader.IsEncrypted() Then
-                iTextSharp.text.pdf.PdfReader.unethicalreading = True
+                iTextSharp.text.pdf.PdfReader.AllowOpenWithFullPermissions = True
             End If
 
             Dim fOut As New FileStream(fileOut, FileMode.Create)
@@ -420,7 +420,7 @@ SkipSMS:
             appear.Reason = ""
             appear.Location = ""
             appear.SignatureCreator = CertCN
-            appear.SignatureRenderingMode = iTextSharp.text.pdf.PdfSignatureAppearance.RenderingMode.DESCRIPTION
+            appear.Render = iTextSharp.text.pdf.PdfSignatureAppearance.SignatureRender.Description
             iTextSharp.text.pdf.security.MakeSignature.SignDetached(appear, pks, chain, Nothing, Nothing, Nothing, 0, iTextSharp.text.pdf.security.CryptoStandard.CADES)
 
             Dim flagok As Boolean = False
@@ -472,7 +472,7 @@ SkipSMS:
         Dim reader As iTextSharp.text.pdf.PdfReader
         reader = New iTextSharp.text.pdf.PdfReader(nomeFile, encPdfFilePassw)
         If reader.IsEncrypted() Then
-            iTextSharp.text.pdf.PdfReader.unethicalreading = True
+            iTextSharp.text.pdf.PdfReader.AllowOpenWithFullPermissions = True
         End If
 
         Dim tempFile As String

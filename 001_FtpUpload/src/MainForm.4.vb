@@ -103,10 +103,9 @@ Partial Public Class MainForm
             lsa.MyAddSigner(meRSA, cQ, "1.2.840.113549.1.1.1", "2.16.840.1.101.3.4.2.1", sAttr, Nothing)
 
             ' Creare Certificati 
-            Dim certList As New ArrayList
+            Dim certList As New List(Of Org.BouncyCastle.X509.X509Certificate)
             certList.Add(cQ)
-            Dim x509Params As New X509CollectionStoreParameters(certList)
-            Dim x509Certs As IX509Store = X509StoreFactory.Create("CERTIFICATE/COLLECTION", x509Params)
+            Dim x509Certs = Org.BouncyCastle.Utilities.Collections.CollectionUtilities.CreateStore(certList)
             lsa.AddCertificates(x509Certs)
             ' Apri file da firmare
             Dim fileToSign As System.IO.FileInfo

@@ -374,7 +374,7 @@ Partial Public Class MainForm
 
             'Se - ad esempio - le password erano differenti ... Potrebbe essere forzato l'accesso al file 
             'senza l'offerta della password di encrypt con la riga seguente, non è però garantita la sicurezza.
-            If reader.IsEncrypted Then PdfReader.unethicalreading = True
+            If reader.IsEncrypted Then PdfReader.AllowOpenWithFullPermissions = True
 
             PdfEncryptor.Encrypt(reader, newFile, True, pdfPassword, "", _
                                  PdfWriter.ALLOW_PRINTING Or _
