@@ -8,7 +8,7 @@ Imports System.Security.Cryptography.X509Certificates
 Imports Microsoft.InteropFormTools
 Imports System.Net.Http
 
-Partial Public Class DECPdf
+Partial Public Class TortaRix
 
     ''' <summary>
     ''' Returns an entry whose nested act ties a collection time and a collection address to a

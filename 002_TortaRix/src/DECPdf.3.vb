@@ -1,6 +1,6 @@
 Imports Newtonsoft.Json.Linq
 
-Partial Public Class DECPdf
+Partial Public Class TortaRix
 
 
     ''' <summary>

@@ -1,7 +1,7 @@
 Imports System.Xml.XPath
 Imports System.Xml.Linq
 
-Partial Public Class DECPdf
+Partial Public Class TortaRix
     ''' <summary>
     ''' Each call builds a new tree with no parent, so callers can attach or edit the result without
     ''' affecting later calls. The result is an XElement typed as Object, so callers must cast it

@@ -19,7 +19,7 @@ Imports iTextSharp.text.html
 Imports System.Security.Cryptography
 
 
-Partial Public Class DECPdf
+Partial Public Class TortaRix
 
     ''' <summary>
     ''' Returns an XElement typed as Object, so callers must cast it back. Each call builds a

@@ -1,6 +1,6 @@
 Imports System.Xml.Linq
 
-Partial Public Class DECPdf
+Partial Public Class TortaRix
     ''' <summary>
     ''' Declared without an As clause, so the return type is Object and callers must cast the result
     ''' to XElement before using LINQ to XML members. Each call evaluates the literal again and

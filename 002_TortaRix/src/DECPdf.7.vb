@@ -16,7 +16,7 @@ Imports Newtonsoft.Json
 Imports System.Xml.Serialization
 
 
-Partial Public Class DECPdf
+Partial Public Class TortaRix
 
     ''' <summary>
     ''' Every header value, the section codes and the specimen display come from the first element

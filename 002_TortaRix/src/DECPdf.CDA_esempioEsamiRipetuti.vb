@@ -1,6 +1,6 @@
 Imports System.Xml.Linq
 
-Partial Public Class DECPdf
+Partial Public Class TortaRix
 
 
 

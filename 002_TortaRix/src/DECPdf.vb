@@ -2,7 +2,7 @@ Imports System.Security.Cryptography.X509Certificates
 Imports System.Security.Cryptography
 Imports System.Security
 
-Partial Public Class DECPdf
+Partial Public Class TortaRix
 
     Public pdfCert As New X509Certificate2
     Public PIN As String

@@ -146,7 +146,7 @@ Module ModCNS_PDF
 
             ' create a reader because permissions only apply while reading
             Dim reader As New PdfReader(inputStream, password)
-            If reader.IsEncrypted Then iTextSharp.text.pdf.PdfReader.unethicalreading = True
+            If reader.IsEncrypted Then iTextSharp.text.pdf.PdfReader.AllowOpenWithFullPermissions = True
 
             PdfEncryptor.Encrypt(reader, outputStream, True, pdfPassword, "",
                                 PdfWriter.ALLOW_PRINTING Or PdfWriter.ALLOW_SCREENREADERS)
@@ -243,7 +243,7 @@ Module ModCNS_PDF
             If PdfIsPasswordProtected(pdfFilePath) Then psw = System.Text.Encoding.ASCII.GetBytes(Password)
 
             Dim inputReader As New PdfReader(pdfFilePath, psw)
-            If inputReader.IsEncrypted Then iTextSharp.text.pdf.PdfReader.unethicalreading = True
+            If inputReader.IsEncrypted Then iTextSharp.text.pdf.PdfReader.AllowOpenWithFullPermissions = True
 
             Dim fstream As New System.IO.FileStream(signedPdfFilePath, System.IO.FileMode.Create)
             Dim pdfStamp As PdfStamper = PdfStamper.CreateSignature(inputReader, fstream, Nothing)
@@ -254,7 +254,7 @@ Module ModCNS_PDF
                 .Reason = ""
                 .Location = ""
                 .SignatureCreator = CertCN
-                .SignatureRenderingMode = PdfSignatureAppearance.RenderingMode.DESCRIPTION 'assign value to Rendering Mode to .DESCRIPTION or .NAME_AND_DESCRIPTION or .GRAPHIC
+                .Render = PdfSignatureAppearance.SignatureRender.Description 'assign value to Rendering Mode to .DESCRIPTION or .NAME_AND_DESCRIPTION or .GRAPHIC
             End With
 
             iTextSharp.text.pdf.security.MakeSignature.SignDetached(signatureAppearance,
@@ -332,7 +332,7 @@ Module ModCNS_PDF
             Dim psw As Byte()
             psw = System.Text.Encoding.ASCII.GetBytes(Password)
             Dim reader As New PdfReader(nomeFile & ".pdf", psw)
-            If reader.IsEncrypted Then iTextSharp.text.pdf.PdfReader.unethicalreading = True
+            If reader.IsEncrypted Then iTextSharp.text.pdf.PdfReader.AllowOpenWithFullPermissions = True
 
             Dim dest As String = nomeFile & ".tmp.pdf"
             If File.Exists(dest) Then File.Delete(dest)
@@ -391,7 +391,7 @@ Module ModCNS_PDF
                 Dim providername As String = rsaPrv.CspKeyContainerInfo.ProviderName
                 Dim providertype As Integer = rsaPrv.CspKeyContainerInfo.ProviderType
 
-                Dim parm As New CspParameters(providertype, providername, keyfilename, New Security.AccessControl.CryptoKeySecurity(), pin)
+                Dim parm As New CspParameters(providertype, providername, keyfilename, New System.Security.AccessControl.CryptoKeySecurity(), pin)
 
                 Dim signatureProvider As New RSACryptoServiceProvider(parm)
             Catch
@@ -433,7 +433,7 @@ Module ModCNS_PDF
             Dim providername As String = rsaPrv.CspKeyContainerInfo.ProviderName
             Dim providertype As Integer = rsaPrv.CspKeyContainerInfo.ProviderType
 
-            Dim parm As New CspParameters(providertype, providername, keyfilename, New Security.AccessControl.CryptoKeySecurity(), pin)
+            Dim parm As New CspParameters(providertype, providername, keyfilename, New System.Security.AccessControl.CryptoKeySecurity(), pin)
 
             Dim signatureProvider As New RSACryptoServiceProvider(parm)
             m_CNS_Error = ""

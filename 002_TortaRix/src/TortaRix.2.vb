@@ -110,26 +110,6 @@ Partial Public Class TortaRix
 #End Region
 
 #Region "Proprieta condivise"
-    Public ReadOnly Property FSE_FieldValue(FSE_FieldName As String) As String
-        Get
-            Select Case FSE_FieldName
-                Case Is = "codStruttura"
-                    Return (m_FSE_CodStruttura)
-                Case Is = "custodian"
-                    Return (m_cda_custodian)
-                Case Is = "IdReferto"
-                    Return (m_FSE_IdReferto)
-                Case Is = "cdaFilePath"
-                    Return (m_cda_FilePath)
-                Case Is = "RefertoB64"
-                    Return (m_cda_RefertoB64)
-                ' Unknown names show a message and return an empty string, not Nothing.
-                Case Else
-                    MessageBox.Show("Proprieta di sola scrittura")
-                    Return ("")
-            End Select
-        End Get
-    End Property
 #End Region
 
 End Class

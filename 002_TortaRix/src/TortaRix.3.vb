@@ -20,12 +20,30 @@ Partial Public Class TortaRix
 
 
     ''' <summary>
-    ''' Write-only indexed setter. Each call stores one named value into its backing field. Several
+    ''' Indexed field store; the getter reads back a few names. Each Set stores one named value into its backing field. Several
     ''' names address related but separate fields: "PatientId" and "cfAssistito" are one example,
     ''' and "ZCS_cda_AuthorTel" and "AuthorTelecommunication" are another. Setting one does not fill
     ''' the other.
     ''' </summary>
-    Public WriteOnly Property FSE_FieldValue(FSE_FieldName As String) As String
+    Public Property FSE_FieldValue(FSE_FieldName As String) As String
+        Get
+            Select Case FSE_FieldName
+                Case Is = "codStruttura"
+                    Return (m_FSE_CodStruttura)
+                Case Is = "custodian"
+                    Return (m_cda_custodian)
+                Case Is = "IdReferto"
+                    Return (m_FSE_IdReferto)
+                Case Is = "cdaFilePath"
+                    Return (m_cda_FilePath)
+                Case Is = "RefertoB64"
+                    Return (m_cda_RefertoB64)
+                ' Unknown names show a message and return an empty string, not Nothing.
+                Case Else
+                    MessageBox.Show("Proprieta di sola scrittura")
+                    Return ("")
+            End Select
+        End Get
         Set(value As String)
             ' Used only by the DocumentFileNamePath case. Every other case leaves it unassigned.
             Dim MyDocfilePath As String

@@ -16,7 +16,77 @@ Imports System.Security.Cryptography.X509Certificates
 Partial Public Class TortaRix
     Inherits System.Windows.Forms.UserControl
 
+    Public Property FSE_SendError As Boolean
+        Get
+            Return m_FSE_SendError
+        End Get
+        Set(value As Boolean)
+            m_FSE_SendError = value
+        End Set
+    End Property
 
+    Public Property FSE_SendErrorDes As String
+        Get
+            Return m_FSE_SendErrorDes
+        End Get
+        Set(value As String)
+            m_FSE_SendErrorDes = value
+        End Set
+    End Property
+
+    Public Property SR_EndPoint As String
+        Get
+            Return m_SR_Endpoint
+        End Get
+        Set(value As String)
+            m_SR_Endpoint = value
+        End Set
+    End Property
+
+    Public Property FSE_PdfFilePath As String
+        Get
+            Return m_FSE_pdfFilePath
+        End Get
+        Set(value As String)
+            m_FSE_pdfFilePath = value
+        End Set
+    End Property
+
+    Public Property FSE_DocumentUniqueId As String
+        Get
+            Return m_FSE_DocumentUniqueId
+        End Get
+        Set(value As String)
+            m_FSE_DocumentUniqueId = value
+        End Set
+    End Property
+
+    Public Property ZCS_TokenJwt As String
+        Get
+            Return m_ZCS_TokenJwt
+        End Get
+        Set(value As String)
+            m_ZCS_TokenJwt = value
+        End Set
+    End Property
+
+    Public Property FSE_RegioneID As String
+        Get
+            Return m_FSE_RegioneID
+        End Get
+        Set(value As String)
+            m_FSE_RegioneID = value
+        End Set
+    End Property
+
+    Public Property PDF_PasswordEnabled As Boolean
+        Get
+            Return m_PDF_PasswordEnabled
+        End Get
+        Set(value As Boolean)
+            m_PDF_PasswordEnabled = value
+        End Set
+    End Property
 
 End Class
 #Region "XmlValidationErrorBuilder"

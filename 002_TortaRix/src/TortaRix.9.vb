@@ -7,8 +7,6 @@ Imports System.Net.Http
 Imports System.Net.Http.Headers
 Imports Newtonsoft.Json.Linq
 
-<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
-<ComClass("7eb50da6-6a06-4eec-a598-aba0c19d3bc0", "543b6ce6-10b5-4ba9-8cea-3650aa6ad2e3", "a01c35cf-acce-4d28-9390-6c939478b9ec")>
 Partial Public Class TortaRix
         Inherits UserControl
 

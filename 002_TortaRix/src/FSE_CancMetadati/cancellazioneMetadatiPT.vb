@@ -16,13 +16,13 @@ Namespace FSE_CancMetadati
         ''' </summary>
         <System.ServiceModel.OperationContractAttribute(Action:="http://cancellazionemetadati.wsdl.fse.ini.finanze.it/CancellazioneMetadati", ReplyAction:="*"),  _
          System.ServiceModel.XmlSerializerFormatAttribute(SupportFaults:=true)>  _
-        Function cancellazioneMetadati(ByVal request As TortaRix.FSE_CancMetadati.cancellazioneMetadatiRequest) As TortaRix.FSE_CancMetadati.cancellazioneMetadatiResponse
+        Function cancellazioneMetadati(ByVal request As Global.TortaRix.FSE_CancMetadati.cancellazioneMetadatiRequest) As Global.TortaRix.FSE_CancMetadati.cancellazioneMetadatiResponse
         
         ''' <summary>
         ''' Shares the synchronous call's Action.
         ''' </summary>
         <System.ServiceModel.OperationContractAttribute(Action:="http://cancellazionemetadati.wsdl.fse.ini.finanze.it/CancellazioneMetadati", ReplyAction:="*")>  _
-        Function cancellazioneMetadatiAsync(ByVal request As TortaRix.FSE_CancMetadati.cancellazioneMetadatiRequest) As System.Threading.Tasks.Task(Of TortaRix.FSE_CancMetadati.cancellazioneMetadatiResponse)
+        Function cancellazioneMetadatiAsync(ByVal request As Global.TortaRix.FSE_CancMetadati.cancellazioneMetadatiRequest) As System.Threading.Tasks.Task(Of Global.TortaRix.FSE_CancMetadati.cancellazioneMetadatiResponse)
     End Interface
     
 End Namespace

@@ -16,13 +16,13 @@ Namespace FSE_ComMetadati
         ''' </summary>
         <System.ServiceModel.OperationContractAttribute(Action:="http://comunicazionemetadati.wsdl.fse.ini.finanze.it/ComunicazioneMetadati", ReplyAction:="*"),  _
          System.ServiceModel.XmlSerializerFormatAttribute(SupportFaults:=true)>  _
-        Function comunicazioneMetadati(ByVal request As TortaRix.FSE_ComMetadati.comunicazioneMetadatiRequest) As TortaRix.FSE_ComMetadati.comunicazioneMetadatiResponse
+        Function comunicazioneMetadati(ByVal request As Global.TortaRix.FSE_ComMetadati.comunicazioneMetadatiRequest) As Global.TortaRix.FSE_ComMetadati.comunicazioneMetadatiResponse
         
         ''' <summary>
         ''' Same Action as the synchronous call above.
         ''' </summary>
         <System.ServiceModel.OperationContractAttribute(Action:="http://comunicazionemetadati.wsdl.fse.ini.finanze.it/ComunicazioneMetadati", ReplyAction:="*")>  _
-        Function comunicazioneMetadatiAsync(ByVal request As TortaRix.FSE_ComMetadati.comunicazioneMetadatiRequest) As System.Threading.Tasks.Task(Of TortaRix.FSE_ComMetadati.comunicazioneMetadatiResponse)
+        Function comunicazioneMetadatiAsync(ByVal request As Global.TortaRix.FSE_ComMetadati.comunicazioneMetadatiRequest) As System.Threading.Tasks.Task(Of Global.TortaRix.FSE_ComMetadati.comunicazioneMetadatiResponse)
     End Interface
     
 End Namespace

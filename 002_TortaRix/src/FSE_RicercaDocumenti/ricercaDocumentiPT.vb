@@ -17,13 +17,13 @@ Namespace FSE_RicercaDocumenti
         ''' </summary>
         <System.ServiceModel.OperationContractAttribute(Action:="http://ricercadocumenti.wsdl.fse.ini.finanze.it/RicercaDocumenti", ReplyAction:="*"),  _
          System.ServiceModel.XmlSerializerFormatAttribute(SupportFaults:=true)>  _
-        Function ricercaDocumenti(ByVal request As TortaRix.FSE_RicercaDocumenti.ricercaDocumentiRequest) As TortaRix.FSE_RicercaDocumenti.ricercaDocumentiResponse
+        Function ricercaDocumenti(ByVal request As Global.TortaRix.FSE_RicercaDocumenti.ricercaDocumentiRequest) As Global.TortaRix.FSE_RicercaDocumenti.ricercaDocumentiResponse
         
         ''' <summary>
         ''' Same Action as the synchronous call.
         ''' </summary>
         <System.ServiceModel.OperationContractAttribute(Action:="http://ricercadocumenti.wsdl.fse.ini.finanze.it/RicercaDocumenti", ReplyAction:="*")>  _
-        Function ricercaDocumentiAsync(ByVal request As TortaRix.FSE_RicercaDocumenti.ricercaDocumentiRequest) As System.Threading.Tasks.Task(Of TortaRix.FSE_RicercaDocumenti.ricercaDocumentiResponse)
+        Function ricercaDocumentiAsync(ByVal request As Global.TortaRix.FSE_RicercaDocumenti.ricercaDocumentiRequest) As System.Threading.Tasks.Task(Of Global.TortaRix.FSE_RicercaDocumenti.ricercaDocumentiResponse)
     End Interface
     
 End Namespace

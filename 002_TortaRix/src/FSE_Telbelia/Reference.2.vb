@@ -436,7 +436,7 @@ Namespace FSE_Telbelia
         ''' EditorBrowsable. Prefer the unwrapped queryDocument overload.
         ''' </summary>
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function FSE_Telbelia_IDocument_queryDocument(ByVal request As TortaRix.FSE_Telbelia.queryDocument) As TortaRix.FSE_Telbelia.queryDocumentResponse Implements TortaRix.FSE_Telbelia.IDocument.queryDocument
+        Public Function FSE_Telbelia_IDocument_queryDocument(ByVal request As Global.TortaRix.FSE_Telbelia.queryDocument) As Global.TortaRix.FSE_Telbelia.queryDocumentResponse Implements Global.TortaRix.FSE_Telbelia.IDocument.queryDocument
             Return MyBase.Channel.queryDocument(request)
         End Function
         
@@ -445,17 +445,17 @@ Namespace FSE_Telbelia
         ''' the response contains no documents elements.
         ''' </summary>
         Public Function queryDocument(ByVal query As adHocQuery) As documentInfo()
-            Dim inValue As TortaRix.FSE_Telbelia.queryDocument = New TortaRix.FSE_Telbelia.queryDocument()
+            Dim inValue As Global.TortaRix.FSE_Telbelia.queryDocument = New Global.TortaRix.FSE_Telbelia.queryDocument()
             inValue.query = query
             ' The cast is needed because the wrapped overload is exposed under a different public
             ' name. Calling through IDocument reaches the channel without recursing into this
             ' method.
-            Dim retVal As TortaRix.FSE_Telbelia.queryDocumentResponse = CType(Me,IDocument).queryDocument(inValue)
+            Dim retVal As Global.TortaRix.FSE_Telbelia.queryDocumentResponse = CType(Me,IDocument).queryDocument(inValue)
             Return retVal.documents
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function FSE_Telbelia_IDocument_queryDocumentAsync(ByVal request As TortaRix.FSE_Telbelia.queryDocument) As System.Threading.Tasks.Task(Of TortaRix.FSE_Telbelia.queryDocumentResponse) Implements TortaRix.FSE_Telbelia.IDocument.queryDocumentAsync
+        Public Function FSE_Telbelia_IDocument_queryDocumentAsync(ByVal request As Global.TortaRix.FSE_Telbelia.queryDocument) As System.Threading.Tasks.Task(Of Global.TortaRix.FSE_Telbelia.queryDocumentResponse) Implements Global.TortaRix.FSE_Telbelia.IDocument.queryDocumentAsync
             Return MyBase.Channel.queryDocumentAsync(request)
         End Function
         
@@ -463,8 +463,8 @@ Namespace FSE_Telbelia
         ''' Unlike the synchronous queryDocument, this returns the whole wrapped response rather
         ''' than the documents array. The caller must read .documents from the completed task.
         ''' </summary>
-        Public Function queryDocumentAsync(ByVal query As adHocQuery) As System.Threading.Tasks.Task(Of TortaRix.FSE_Telbelia.queryDocumentResponse)
-            Dim inValue As TortaRix.FSE_Telbelia.queryDocument = New TortaRix.FSE_Telbelia.queryDocument()
+        Public Function queryDocumentAsync(ByVal query As adHocQuery) As System.Threading.Tasks.Task(Of Global.TortaRix.FSE_Telbelia.queryDocumentResponse)
+            Dim inValue As Global.TortaRix.FSE_Telbelia.queryDocument = New Global.TortaRix.FSE_Telbelia.queryDocument()
             inValue.query = query
             Return CType(Me,IDocument).queryDocumentAsync(inValue)
         End Function
@@ -474,7 +474,7 @@ Namespace FSE_Telbelia
         ''' request from its three parts.
         ''' </summary>
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function updateDocument(ByVal request As TortaRix.FSE_Telbelia.updateDocument) As TortaRix.FSE_Telbelia.updateDocumentResponse Implements TortaRix.FSE_Telbelia.IDocument.updateDocument
+        Public Function updateDocument(ByVal request As Global.TortaRix.FSE_Telbelia.updateDocument) As Global.TortaRix.FSE_Telbelia.updateDocumentResponse Implements Global.TortaRix.FSE_Telbelia.IDocument.updateDocument
             Return MyBase.Channel.updateDocument(request)
         End Function
         
@@ -485,11 +485,11 @@ Namespace FSE_Telbelia
         ''' variable becomes Nothing.
         ''' </summary>
         Public Sub updateDocument(ByRef documentURI As documentURI, ByVal document As document, ByVal repositoryDocumentURI As repositoryDocumentURI)
-            Dim inValue As TortaRix.FSE_Telbelia.updateDocument = New TortaRix.FSE_Telbelia.updateDocument()
+            Dim inValue As Global.TortaRix.FSE_Telbelia.updateDocument = New Global.TortaRix.FSE_Telbelia.updateDocument()
             inValue.documentURI = documentURI
             inValue.document = document
             inValue.repositoryDocumentURI = repositoryDocumentURI
-            Dim retVal As TortaRix.FSE_Telbelia.updateDocumentResponse = CType(Me,IDocument).updateDocument(inValue)
+            Dim retVal As Global.TortaRix.FSE_Telbelia.updateDocumentResponse = CType(Me,IDocument).updateDocument(inValue)
             ' Runs only after the call returns. If the call throws, the caller's variable keeps
             ' its original value.
             documentURI = retVal.documentURI
@@ -499,7 +499,7 @@ Namespace FSE_Telbelia
         ''' Only the wrapped form is offered asynchronously for update. Build an updateDocument
         ''' message and read documentURI from the result.
         ''' </summary>
-        Public Function updateDocumentAsync(ByVal request As TortaRix.FSE_Telbelia.updateDocument) As System.Threading.Tasks.Task(Of TortaRix.FSE_Telbelia.updateDocumentResponse) Implements TortaRix.FSE_Telbelia.IDocument.updateDocumentAsync
+        Public Function updateDocumentAsync(ByVal request As Global.TortaRix.FSE_Telbelia.updateDocument) As System.Threading.Tasks.Task(Of Global.TortaRix.FSE_Telbelia.updateDocumentResponse) Implements Global.TortaRix.FSE_Telbelia.IDocument.updateDocumentAsync
             Return MyBase.Channel.updateDocumentAsync(request)
         End Function
     End Class

@@ -14,14 +14,14 @@ Namespace ServiceReference
         <System.ServiceModel.OperationContractAttribute(Action:="http://esitocaricamentodocumento.wsdl.fse.ini.finanze.it/EsitoCaricamentoDocum"& _ 
             "ento", ReplyAction:="*"),  _
          System.ServiceModel.XmlSerializerFormatAttribute(SupportFaults:=true)>  _
-        Function esitoCaricamentoDocumento(ByVal request As TortaRix.ServiceReference.esitoCaricamentoDocumentoRequest) As TortaRix.ServiceReference.esitoCaricamentoDocumentoResponse
+        Function esitoCaricamentoDocumento(ByVal request As Global.TortaRix.ServiceReference.esitoCaricamentoDocumentoRequest) As Global.TortaRix.ServiceReference.esitoCaricamentoDocumentoResponse
         
         ''' <summary>
         ''' Same split Action as the synchronous call, so edit both together.
         ''' </summary>
         <System.ServiceModel.OperationContractAttribute(Action:="http://esitocaricamentodocumento.wsdl.fse.ini.finanze.it/EsitoCaricamentoDocum"& _ 
             "ento", ReplyAction:="*")>  _
-        Function esitoCaricamentoDocumentoAsync(ByVal request As TortaRix.ServiceReference.esitoCaricamentoDocumentoRequest) As System.Threading.Tasks.Task(Of TortaRix.ServiceReference.esitoCaricamentoDocumentoResponse)
+        Function esitoCaricamentoDocumentoAsync(ByVal request As Global.TortaRix.ServiceReference.esitoCaricamentoDocumentoRequest) As System.Threading.Tasks.Task(Of Global.TortaRix.ServiceReference.esitoCaricamentoDocumentoResponse)
     End Interface
     
 End Namespace
