@@ -1,0 +1,38 @@
+' Host of the TortaRix control: places it on a form, hands it some report fields and the signer's
+' card (CName, PIN), asks for the certificate and shows what the control answers.
+' Arguments: [CName [PIN]] [--close]  (--close ends the program once the calls are done)
+Module Program
+    Sub Main(args As String())
+        Dim names = args.Where(Function(a) Not a.StartsWith("--")).ToArray()
+        Dim frm As New Form With {.Text = "TortaRix - host", .Width = 520, .Height = 320}
+        Dim ctl As New TortaRix.TortaRix With {.Dock = DockStyle.Top}
+        Dim txt As New TextBox With {.Multiline = True, .Dock = DockStyle.Fill, .ReadOnly = True}
+        frm.Controls.Add(txt)
+        frm.Controls.Add(ctl)
+        AddHandler ctl.Click, Sub() txt.AppendText("Click" & vbCrLf)
+        AddHandler ctl.DblClick, Sub() txt.AppendText("DblClick" & vbCrLf)
+
+        AddHandler frm.Shown,
+            Sub()
+                ctl.FSE_FieldValue("custodian") = "Laboratorio Analisi Esempio"
+                ctl.FSE_FieldValue("codStruttura") = "080101"
+                ctl.FSE_FieldValue("IdReferto") = "REF-0001"
+                ctl.FSE_FieldValue("cdaFilePath") = Path.Combine(Path.GetTempPath(), "REF-0001.xml")
+                ctl.CName = If(names.Length > 0, names(0), "Rossi Mario CNS")
+                ctl.PIN = If(names.Length > 1, names(1), "")
+                Dim found = ctl.CNS_GetCertificate()
+
+                Dim lines As New List(Of String)
+                For Each name In {"custodian", "codStruttura", "IdReferto", "cdaFilePath"}
+                    lines.Add(name & " = " & ctl.FSE_FieldValue(name))
+                Next
+                lines.Add("CNS_GetCertificate(" & ctl.CName & ") = " & found)
+                If found Then lines.Add("  " & ctl.pdfCert.Subject & ", chiave privata: " & ctl.pdfCert.HasPrivateKey)
+                txt.Text = String.Join(vbCrLf, lines)
+                Console.WriteLine(txt.Text)
+                If args.Contains("--close") Then frm.Close()
+            End Sub
+
+        Application.Run(frm)
+    End Sub
+End Module
