@@ -1,0 +1,56 @@
+Imports System.IO
+Imports System.Net.Sockets
+
+' Starts, once per test run, the servers the tests talk to on 127.0.0.1: Debian's pyftpdlib (FTP),
+' aiosmtpd (SMTP, each message stored in a Maildir) and the stand-in services of stubs/Services.
+' Each is stopped when the test process ends.
+Friend Module LocalServers
+    Public Const FtpPort As Integer = 2121, SmtpPort As Integer = 2525, ServicesPort As Integer = 8090
+    Public Const FtpUser As String = "referti", FtpPassword As String = "ftp-pw"
+    Public ReadOnly FtpRoot As String = Path.Combine(Path.GetTempPath(), "referti-ftp")
+    Public ReadOnly MailDir As String = Path.Combine(Path.GetTempPath(), "referti-mail")
+    Private ReadOnly Started As New Dictionary(Of Integer, Process)
+
+    Public Sub EnsureFtp()
+        Directory.CreateDirectory(FtpRoot)
+        Start(FtpPort, "/usr/bin/python3", $"-m pyftpdlib -i 127.0.0.1 -p {FtpPort} -w -d {FtpRoot} -u {FtpUser} -P {FtpPassword}")
+    End Sub
+
+    Public Sub EnsureSmtp()
+        Start(SmtpPort, "/usr/bin/python3", $"-m aiosmtpd -n -l 127.0.0.1:{SmtpPort} -c aiosmtpd.handlers.Mailbox {MailDir}")
+    End Sub
+
+    Public Sub EnsureServices()
+        Dim exe = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/Services/bin/Debug/net48/Services.exe"))
+        Start(ServicesPort, "mono", $"""{exe}"" {ServicesPort}")
+    End Sub
+
+    ' The messages the SMTP server received, as raw text.
+    Public Function ReceivedMails() As List(Of String)
+        Dim dir = Path.Combine(MailDir, "new")
+        Return If(Directory.Exists(dir), Directory.GetFiles(dir).Select(Function(f) File.ReadAllText(f)).ToList(), New List(Of String))
+    End Function
+
+    Private Sub Start(port As Integer, exe As String, args As String)
+        SyncLock Started
+            If Started.ContainsKey(port) OrElse Listening(port) Then Return
+            ' The server is stopped by a watcher once the test process is gone.
+            Dim watch = $"{exe} {args.Replace("""", "\""")} >/dev/null 2>&1 & s=$!; while kill -0 {Process.GetCurrentProcess().Id} 2>/dev/null; do sleep 1; done; kill $s"
+            Started(port) = Process.Start(New ProcessStartInfo("bash", $"-c ""{watch}""") With {.UseShellExecute = False})
+            Dim deadline = DateTime.Now.AddSeconds(20)
+            Do Until Listening(port) OrElse DateTime.Now > deadline
+                Threading.Thread.Sleep(200)
+            Loop
+        End SyncLock
+    End Sub
+
+    Private Function Listening(port As Integer) As Boolean
+        Try
+            Using c As New TcpClient("127.0.0.1", port)
+                Return True
+            End Using
+        Catch ex As SocketException
+            Return False
+        End Try
+    End Function
+End Module
