@@ -201,6 +201,7 @@ End Class
         Public RipTot As String
         Public NrPrelievi As String
         Public DatePrelievi As String
+        Public renderLine As String 'non vuoto: la riga non va nel referto (né tabella né observation)
 
     End Class
 

@@ -9,6 +9,8 @@ Imports System.Linq
 Imports System.IdentityModel.Tokens
 Imports System.Security.Cryptography.Xml
 Imports System.ServiceModel
+' The report's elements are HL7 v3 ones.
+Imports <xmlns="urn:hl7-org:v3">
 
 Partial Public Class TortaRix
     Inherits System.Windows.Forms.UserControl
@@ -132,7 +134,7 @@ Partial Public Class TortaRix
                                <%= If(secId.Item(0).SpecimenCode = "", Nothing,
                                               <specimen>
                                                   <specimenRole classCode="SPEC">
-                                                      <%= If(secId.Item(0).RipTot > 1,
+                                                      <%= If(Val(secId.Item(0).RipTot) > 1,
                                                               <id root="2.16.840.1.113883.2.9.99" extension=<%= secId.Item(0).Rip %>/>,
                                                               <id root="2.16.840.1.113883.18.227" extension="2339-0"/>
                                                           ) %>
@@ -176,7 +178,7 @@ Partial Public Class TortaRix
                                            <%= If(secId.Item(0).SpecimenCode = "", Nothing,
                                                  <specimen>
                                                      <specimenRole classCode="SPEC">
-                                                         <%= If(secId.Item(0).RipTot > 1,
+                                                         <%= If(Val(secId.Item(0).RipTot) > 1,
                                                                  <id root="2.16.840.1.113883.2.9.99" extension=<%= secId.Item(0).Rip %>/>,
                                                                  <id root="2.16.840.1.113883.18.227" extension="2339-0"/>
                                                               ) %>
@@ -240,7 +242,7 @@ Partial Public Class TortaRix
                                                        <%= If(secId.Item(0).SpecimenCode = "", Nothing,
                                                                       <specimen typeCode="SPC">
                                                                           <specimenRole classCode="SPEC">
-                                                                              <%= If(secId.Item(0).RipTot > 1,
+                                                                              <%= If(Val(secId.Item(0).RipTot) > 1,
                                                                                       <id root="2.16.840.1.113883.2.9.99" extension=<%= secId.Item(0).Rip %>/>,
                                                                                       <id root="2.16.840.1.113883.18.227" extension="2339-0"/>
                                                                                   ) %>
@@ -255,7 +257,7 @@ Partial Public Class TortaRix
                                                         )%>
                                                        <%= From colDett In secId
                                                            Where colDett.renderLine = ""
-                                                           Select cda2_OmViri(colDett)
+                                                           Select <component><%= cda2_OmViri(colDett) %></component>
                                                        %>
                                                    </organizer>,
                                                   (From colDett In secId
@@ -268,6 +270,29 @@ Partial Public Class TortaRix
                        </entry>
                    </section>
                </component>
+    End Function
+
+    ''' <summary>
+    ''' The cda2_ layout shows the same table as the cda_ one.
+    ''' </summary>
+    Private Function cda2_narrativeHeader(ByVal secId As List(Of cdaEsame)) As XElement
+        Return cda_narrativeHeader(secId)
+    End Function
+
+    Private Function cda2_narrativeRow(ByVal colDett As cdaEsame) As XElement
+        Return cda_narrative(colDett)
+    End Function
+
+    ''' <summary>
+    ''' The observation of one exam with the cda2_ code: the lab's code plus its LOINC translation.
+    ''' </summary>
+    Private Function cda2_OmViri(ByVal colDett As cdaEsame) As XElement
+        Return cda_observation(colDett,
+                   <code code=<%= colDett.observationCode %> codeSystemName="Codifica Interna Laboratorio" displayName=<%= colDett.observationCodeDisplay %>>
+                       <%= If(colDett.observationCodeLoinc = "", Nothing,
+                              <translation code=<%= colDett.observationCodeLoinc %> codeSystem="2.16.840.1.113883.6.1" codeSystemName="LOINC"
+                                  displayName=<%= colDett.observationCodeDisplay %>/>) %>
+                   </code>)
     End Function
 
 #End Region

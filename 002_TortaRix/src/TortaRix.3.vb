@@ -403,10 +403,10 @@ Partial Public Class TortaRix
                         MyDoc.DocumentDescription = "Prova invio referto"
                     Case "sectionCode" ' m_Esami(i)
                         ' Every exam field below writes into the entry at the current
-                        ' m_EsamiIndex, not into a new one. The caller must set that index to the
-                        ' exam it is filling before it sends the exam's fields. If it does not,
-                        ' the values overwrite the previous exam. An index outside m_Esami throws,
-                        ' and the catch block reports the error instead of raising it.
+                        ' m_EsamiIndex, not into a new one. The caller sets EsamiCount, then
+                        ' EsamiIndex to the exam it is filling before it sends the exam's fields.
+                        ' An index outside m_Esami throws, and the catch block reports the error
+                        ' instead of raising it.
                         m_Esami(m_EsamiIndex).sectionCode = value
                     Case "sectionCodeNaz" ' m_Esami(i)
                         m_Esami(m_EsamiIndex).sectionCodeNaz = value
@@ -503,6 +503,8 @@ Partial Public Class TortaRix
                         m_Esami(m_EsamiIndex).MethodCode = value
                     Case "MethodDisplay"
                         m_Esami(m_EsamiIndex).MethodDisplay = value
+                    Case "renderLine"
+                        m_Esami(m_EsamiIndex).renderLine = value
 
                     '- - -- - - -- - - -- - - - - - --  - - - - - - - - -- - - - - -- - - - - - - 
                     Case Else

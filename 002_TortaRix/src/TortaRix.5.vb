@@ -17,6 +17,9 @@ Imports System.Security
 
 
 Imports Newtonsoft
+' The report's elements are HL7 v3 ones; xsi:type marks the data type of a value.
+Imports <xmlns="urn:hl7-org:v3">
+Imports <xmlns:xsi="http://www.w3.org/2001/XMLSchema-instance">
 
 
 Partial Public Class TortaRix
@@ -146,7 +149,7 @@ Partial Public Class TortaRix
                             </thead>
 
                             <tbody>
-                                <%= From esami In secId Where esami Select cda_narrative(esami) %>
+                                <%= From esami In secId Where esami.renderLine = "" Select cda_narrative(esami) %>
                             </tbody>
                         </table>
                     </text>
@@ -165,7 +168,7 @@ Partial Public Class TortaRix
 
                         <entryRelationship typeCode="COMP">
                             <%= If(secId.Count() <= 2,
-                                   (From esami In secId Where esami Select cda_observation(esami)),
+                                   (From esami In secId Where esami.renderLine = "" Select cda_observation(esami)),
                                    <organizer classCode="BATTERY" moodCode="EVN">
                                        <%= cda_Code(secId(0).sectionCode, secId(0).sectionCodeReg, secId(0).sectionCodeNaz, secId(0).sectionCodeDisplay, secId(0).sectionCodeLoinc, secId(0).sectionCodeDisplayLoinc) %>
 
@@ -187,7 +190,7 @@ Partial Public Class TortaRix
                                               </specimen>
                                               ) %>
 
-                                       <%= From esami In secId Where esami Select cda2_Observation_CheckSpec(esami) %>
+                                       <%= From esami In secId Where esami.renderLine = "" Select cda2_Observation_CheckSpec(esami) %>
 
                                    </organizer>
                                    ) %>
@@ -201,6 +204,109 @@ Partial Public Class TortaRix
             </component>
 
 
+    End Function
+
+    ''' <summary>
+    ''' The code of a section or exam in the cda_ layout: the lab's own code, with a translation for
+    ''' each regional, national and LOINC code given. OIDs and names as in cda_Section.
+    ''' </summary>
+    Private Function cda_Code(code As String, codeReg As String, codeNaz As String, display As String, loinc As String, displayLoinc As String) As XElement
+        Return <code code=<%= code %> codeSystem=<%= "2.16.840.1.113883.2.9.2." & m_cda_custodian.Substring(0, 3) & ".6.11" %>
+                   codeSystemName="Codifica Interna Laboratorio" displayName=<%= display %>>
+                   <%= If(codeReg = "", Nothing,
+                          <translation code=<%= codeReg %>
+                              codeSystem=<%= IIf(m_cda_Regione = "80", "2.16.840.1.113883.2.9.2.80.6.1.11", "2.16.840.1.113883.2.9.2." & m_cda_Regione & ".6.12") %>
+                              codeSystemVersion="1.0" codeSystemName=<%= IIf(m_cda_Regione = "80", "Catalogo Unico SOLE", "Nomenclatore Tariffario") %>
+                              displayName=<%= display %>/>) %>
+                   <%= If(codeNaz = "", Nothing,
+                          <translation code=<%= codeNaz %> codeSystem="2.16.840.1.113883.2.9.2.0.6.12" codeSystemVersion="1.0"
+                              codeSystemName="Nomenclatore Nazionale" displayName=<%= display %>/>) %>
+                   <%= If(loinc = "", Nothing,
+                          <translation code=<%= loinc %> codeSystem="2.16.840.1.113883.6.1" codeSystemName="LOINC" displayName=<%= displayLoinc %>/>) %>
+               </code>
+    End Function
+
+    ''' <summary>
+    ''' Header row of a section's table. Repeated exams (RipTot above 1) add the collection time column.
+    ''' </summary>
+    Private Function cda_narrativeHeader(ByVal secId As List(Of cdaEsame)) As XElement
+        Return <tr>
+                   <th>Esame</th>
+                   <%= If(Val(secId(0).RipTot) > 1, <th>Prelievo</th>, Nothing) %>
+                   <th>Risultato</th>
+                   <th>Unità di misura</th>
+                   <th>Valori di riferimento</th>
+               </tr>
+    End Function
+
+    ''' <summary>
+    ''' One row of the table per exam, in the columns of cda_narrativeHeader. The range cell is written
+    ''' "low - high", e.g. "70 - 110", and left empty when neither bound is given.
+    ''' </summary>
+    Private Function cda_narrative(ByVal es As cdaEsame) As XElement
+        Return <tr>
+                   <td><%= es.observationCodeDisplay %></td>
+                   <%= If(Val(es.RipTot) > 1, <td><%= es.observationEffectiveTime %></td>, Nothing) %>
+                   <td><%= es.observationValue %></td>
+                   <td><%= es.observationValueUnit %></td>
+                   <td><%= If(es.referenceRangeLowValue & es.referenceRangeHighValue = "", "", es.referenceRangeLowValue & " - " & es.referenceRangeHighValue) %></td>
+               </tr>
+    End Function
+
+    ''' <summary>
+    ''' The observation of one exam: code (cda_Code unless another is given), value (PQ with its unit
+    ''' when the type is NM, else text), interpretation, method, specimen, media and reference range,
+    ''' in the order the CDA schema fixes. A repeated exam (RipTot above 1) names its specimen by Rip.
+    ''' </summary>
+    Private Function cda_observation(ByVal es As cdaEsame, Optional code As XElement = Nothing) As XElement
+        Return <observation classCode="OBS" moodCode="EVN">
+                   <%= If(code, cda_Code(es.observationCode, "", "", es.observationCodeDisplay, es.observationCodeLoinc, es.observationCodeDisplay)) %>
+                   <statusCode code=<%= If(es.StatusCode = "", "completed", es.StatusCode) %>/>
+                   <effectiveTime value=<%= If(es.observationEffectiveTime = "", TodayTime.Substring(0, 12), es.observationEffectiveTime) %>/>
+                   <%= If(es.observationValueType = "NM",
+                          <value xsi:type="PQ" value=<%= es.observationValue %> unit=<%= es.observationValueUnit %>/>,
+                          <value xsi:type="ST"><%= es.observationValue %></value>) %>
+                   <%= If(es.interpretationCodeCode = "", Nothing,
+                          <interpretationCode code=<%= es.interpretationCodeCode %> codeSystem="2.16.840.1.113883.5.83" codeSystemName="ObservationInterpretation"/>) %>
+                   <%= If(es.MethodCode = "", Nothing,
+                          <methodCode code=<%= es.MethodCode %> codeSystem="2.16.840.1.113883.5.84" codeSystemName="ObservationMethod" displayName=<%= es.MethodDisplay %>/>) %>
+                   <%= If(es.SpecimenCode = "", Nothing,
+                          <specimen typeCode="SPC">
+                              <specimenRole classCode="SPEC">
+                                  <%= If(Val(es.RipTot) > 1, <id root="2.16.840.1.113883.2.9.99" extension=<%= es.Rip %>/>, Nothing) %>
+                                  <specimenPlayingEntity>
+                                      <code code=<%= es.SpecimenCode %> codeSystem="2.16.840.1.113883.5.129" codeSystemName="SpecimenType"
+                                          displayName=<%= es.SpecimenCodeDisplay %>/>
+                                  </specimenPlayingEntity>
+                              </specimenRole>
+                          </specimen>) %>
+                   <%= If(es.observationMediaID = "", Nothing,
+                          <entryRelationship typeCode="COMP">
+                              <observationMedia classCode="OBS" moodCode="EVN" ID=<%= es.observationMediaID %>>
+                                  <value mediaType=<%= es.observationMediaType %> representation="B64"><%= If(es.observationMediaReference = "", Nothing, <reference value=<%= es.observationMediaReference %>/>) %><%= es.observationMedia %></value>
+                              </observationMedia>
+                          </entryRelationship>) %>
+                   <%= If(es.referenceRangeLowValue & es.referenceRangeHighValue = "", Nothing,
+                          <referenceRange>
+                              <observationRange>
+                                  <value xsi:type="IVL_PQ">
+                                      <low value=<%= es.referenceRangeLowValue %> unit=<%= es.observationValueUnit %>/>
+                                      <high value=<%= es.referenceRangeHighValue %> unit=<%= es.observationValueUnit %>/>
+                                  </value>
+                              </observationRange>
+                          </referenceRange>) %>
+               </observation>
+    End Function
+
+    ''' <summary>
+    ''' An exam's observation as a component of the section's BATTERY organizer. The organizer
+    ''' carries the section's specimen, so the observation keeps its own only for a repeated exam,
+    ''' whose specimen id tells the collections apart.
+    ''' </summary>
+    Private Function cda2_Observation_CheckSpec(ByVal es As cdaEsame) As XElement
+        Dim obs As XElement = cda_observation(es)
+        If Val(es.RipTot) <= 1 Then obs.<specimen>.Remove()
+        Return <component><%= obs %></component>
     End Function
 
 End Class

@@ -20,6 +20,8 @@ Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Serialization
 
 Imports System.Security.Cryptography.X509Certificates
+' The report's elements are HL7 v3 ones.
+Imports <xmlns="urn:hl7-org:v3">
 
 
 Partial Public Class TortaRix
@@ -77,7 +79,7 @@ Partial Public Class TortaRix
         ' simply left out rather than written empty.
         XMLres.Add(If(m_cda_custodian <> "80",
         Nothing,
-        New XElement(XName.Get("templateId", ""),
+        New XElement(XName.Get("templateId", "urn:hl7-org:v3"),
                 New XAttribute(XName.Get("root", ""), "2.16.840.1.113883.2.9.2.80.3.1.10.1"),
                 New XAttribute(XName.Get("extension", ""), "2018.05"))))
 
@@ -88,24 +90,24 @@ Partial Public Class TortaRix
         ' Both branches emit the same LOINC code. Only custodian "80" adds the regional
         ' translation with its priority qualifier.
         XMLres.Add(If(m_cda_custodian <> "80",
-        New XElement(XName.Get("code", ""), New XAttribute(XName.Get("code", ""), "11502-2"),
+        New XElement(XName.Get("code", "urn:hl7-org:v3"), New XAttribute(XName.Get("code", ""), "11502-2"),
                                             New XAttribute(XName.Get("codeSystem", ""), "2.16.840.1.113883.6.1"),
                                             New XAttribute(XName.Get("codeSystemName", ""), "LOINC"), New XAttribute(XName.Get("displayName", ""), "Referto di Laboratorio")),
-        New XElement(XName.Get("code", ""), New XAttribute(XName.Get("code", ""), "11502-2"),
+        New XElement(XName.Get("code", "urn:hl7-org:v3"), New XAttribute(XName.Get("code", ""), "11502-2"),
                                             New XAttribute(XName.Get("codeSystem", ""), "2.16.840.1.113883.6.1"),
                                             New XAttribute(XName.Get("codeSystemName", ""), "LOINC"),
                                             New XAttribute(XName.Get("displayName", ""), "Referto di Laboratorio"),
-                                              New XElement(XName.Get("translation", ""),
+                                              New XElement(XName.Get("translation", "urn:hl7-org:v3"),
                                                     New XAttribute(XName.Get("code", ""), "LAB"),
                                                     New XAttribute(XName.Get("codeSystem", ""), "2.16.840.1.113883.2.9.2.80.3.1.6.2"),
                                                     New XAttribute(XName.Get("codeSystemName", ""), "Tipologie documento SOLE"),
                                                     New XAttribute(XName.Get("displayName", ""), "Rapporto di Medicina di Laboratorio"),
-                                                    New XElement(XName.Get("qualifier", ""),
-                                                            New XElement(XName.Get("name", ""), New XAttribute(XName.Get("code", ""), "PR"),
+                                                    New XElement(XName.Get("qualifier", "urn:hl7-org:v3"),
+                                                            New XElement(XName.Get("name", "urn:hl7-org:v3"), New XAttribute(XName.Get("code", ""), "PR"),
                                                                                                 New XAttribute(XName.Get("codeSystem", ""), "2.16.840.1.113883.2.9.2.80.3.1.6.1"),
                                                                                                 New XAttribute(XName.Get("codeSystemName", ""), "SOLE"),
                                                                                                 New XAttribute(XName.Get("displayName", ""), "Priorita' Referto")),
-                                                            New XElement(XName.Get("value", ""), New XAttribute(XName.Get("code", ""), "PN"),
+                                                            New XElement(XName.Get("value", "urn:hl7-org:v3"), New XAttribute(XName.Get("code", ""), "PN"),
                                                                                                 New XAttribute(XName.Get("codeSystem", ""), "2.16.840.1.113883.2.9.2.80.3.1.6.1"),
                                                                                                 New XAttribute(XName.Get("codeSystemName", ""), "SOLE"),
                                                                                                 New XAttribute(XName.Get("displayName", ""), "Priorita Normale")))))))
@@ -121,7 +123,7 @@ Partial Public Class TortaRix
                 New XAttribute(XName.Get("displayName", ""), m_cda_confidentialityDisplay),
                                     If(m_cda_custodian <> "80",
                                         Nothing,
-                                        New XElement(XName.Get("translation", ""), New XAttribute(XName.Get("code", ""), "AN"),
+                                        New XElement(XName.Get("translation", "urn:hl7-org:v3"), New XAttribute(XName.Get("code", ""), "AN"),
                                                                                     New XAttribute(XName.Get("codeSystem", ""), "2.16.840.1.113883.2.9.2.80.3.1.6.1"),
                                                                                     New XAttribute(XName.Get("codeSystemName", ""), "SOLE"),
                                                                                     New XAttribute(XName.Get("displayName", ""), "Accesso Normale")))))
@@ -176,7 +178,7 @@ Partial Public Class TortaRix
 
         XMLres.Add(If(m_cda_Regione <> "80",
         Nothing,
-        New XElement(XName.Get("templateId", ""),
+        New XElement(XName.Get("templateId", "urn:hl7-org:v3"),
                 New XAttribute(XName.Get("root", ""), "2.16.840.1.113883.2.9.2.80.3.1.10.1"),
                 New XAttribute(XName.Get("extension", ""), "2018.05"))))
 
@@ -186,27 +188,27 @@ Partial Public Class TortaRix
         ' The same code element as in cda2_headers, plus codeSystemVersion "2.19" in both
         ' branches.
         XMLres.Add(If(m_cda_Regione <> "80",
-        New XElement(XName.Get("code", ""), New XAttribute(XName.Get("code", ""), "11502-2"),
+        New XElement(XName.Get("code", "urn:hl7-org:v3"), New XAttribute(XName.Get("code", ""), "11502-2"),
                                             New XAttribute(XName.Get("codeSystem", ""), "2.16.840.1.113883.6.1"),
                                             New XAttribute(XName.Get("codeSystemName", ""), "LOINC"),
                                             New XAttribute(XName.Get("codeSystemVersion", ""), "2.19"),
                                             New XAttribute(XName.Get("displayName", ""), "Referto di Laboratorio")),
-         New XElement(XName.Get("code", ""), New XAttribute(XName.Get("code", ""), "11502-2"),
+         New XElement(XName.Get("code", "urn:hl7-org:v3"), New XAttribute(XName.Get("code", ""), "11502-2"),
                                             New XAttribute(XName.Get("codeSystem", ""), "2.16.840.1.113883.6.1"),
                                             New XAttribute(XName.Get("codeSystemName", ""), "LOINC"),
                                             New XAttribute(XName.Get("codeSystemVersion", ""), "2.19"),
                                             New XAttribute(XName.Get("displayName", ""), "Referto di Laboratorio"),
-                                              New XElement(XName.Get("translation", ""),
+                                              New XElement(XName.Get("translation", "urn:hl7-org:v3"),
                                                     New XAttribute(XName.Get("code", ""), "LAB"),
                                                     New XAttribute(XName.Get("codeSystem", ""), "2.16.840.1.113883.2.9.2.80.3.1.6.2"),
                                                     New XAttribute(XName.Get("codeSystemName", ""), "Tipologie documento SOLE"),
                                                     New XAttribute(XName.Get("displayName", ""), "Rapporto di Medicina di Laboratorio"),
-                                                    New XElement(XName.Get("qualifier", ""),
-                                                            New XElement(XName.Get("name", ""), New XAttribute(XName.Get("code", ""), "PR"),
+                                                    New XElement(XName.Get("qualifier", "urn:hl7-org:v3"),
+                                                            New XElement(XName.Get("name", "urn:hl7-org:v3"), New XAttribute(XName.Get("code", ""), "PR"),
                                                                                                 New XAttribute(XName.Get("codeSystem", ""), "2.16.840.1.113883.2.9.2.80.3.1.6.1"),
                                                                                                 New XAttribute(XName.Get("codeSystemName", ""), "SOLE"),
                                                                                                 New XAttribute(XName.Get("displayName", ""), "Priorita' Referto")),
-                                                            New XElement(XName.Get("value", ""), New XAttribute(XName.Get("code", ""), "PN"),
+                                                            New XElement(XName.Get("value", "urn:hl7-org:v3"), New XAttribute(XName.Get("code", ""), "PN"),
                                                                                                 New XAttribute(XName.Get("codeSystem", ""), "2.16.840.1.113883.2.9.2.80.3.1.6.1"),
                                                                                                 New XAttribute(XName.Get("codeSystemName", ""), "SOLE"),
                                                                                                 New XAttribute(XName.Get("displayName", ""), "Priorita Normale")))))))
@@ -221,7 +223,7 @@ Partial Public Class TortaRix
                 New XAttribute(XName.Get("displayName", ""), "Normal"),
                                     If(m_cda_Regione <> "80",
                                         Nothing,
-                                        New XElement(XName.Get("translation", ""), New XAttribute(XName.Get("code", ""), "AN"),
+                                        New XElement(XName.Get("translation", "urn:hl7-org:v3"), New XAttribute(XName.Get("code", ""), "AN"),
                                                                                     New XAttribute(XName.Get("codeSystem", ""), "2.16.840.1.113883.2.9.2.80.3.1.6.1"),
                                                                                     New XAttribute(XName.Get("codeSystemName", ""), "SOLE"),
                                                                                     New XAttribute(XName.Get("displayName", ""), "Accesso Normale")))))
@@ -232,6 +234,75 @@ Partial Public Class TortaRix
         ' Marks this layout as version "2" of the header.
         XMLres.Add(New XElement(XName.Get("versionNumber", "urn:hl7-org:v3"), New XAttribute(XName.Get("value", ""), "2")))
         Return XMLres
+    End Function
+
+    ''' <summary>
+    ''' Builds the lab report the host described (FSE_FieldValue, EsamiCount and the exams) and writes
+    ''' it to cdaFilePath: the header of the cda_ layout, or of the cda2_ one when cda2 is True, then
+    ''' patient, author and custodian, then the body with one section per sectionCode over the exams
+    ''' in the order they were entered. Returns "" when the file is written, else what went wrong.
+    ''' </summary>
+    Public Function cda_CreaReferto(cda2 As Boolean) As String
+        Try
+            Dim doc As XElement = If(cda2, cda2_headers(TodayTime, m_cda_confidentialityCode), cda_headers(TodayTime, m_cda_confidentialityCode))
+            ' The birth date comes as dd/MM/yyyy and goes out as yyyyMMdd.
+            doc.Add(<recordTarget>
+                        <patientRole>
+                            <id root="2.16.840.1.113883.2.9.4.3.2" extension=<%= m_cda_PatientId %> assigningAuthorityName="MEF"/>
+                            <addr>
+                                <streetAddressLine><%= m_cda_PatientAddress %></streetAddressLine>
+                                <city><%= m_cda_PatientCity %></city>
+                                <county><%= m_cda_PatientProvince %></county>
+                                <country><%= m_cda_PatientCountry %></country>
+                                <postalCode><%= m_cda_PatientZipCode %></postalCode>
+                            </addr>
+                            <patient>
+                                <name>
+                                    <family><%= m_cda_PatientFamilyName %></family>
+                                    <given><%= m_cda_PatientGivenName %></given>
+                                </name>
+                                <administrativeGenderCode code=<%= m_cda_PatientGender %> codeSystem="2.16.840.1.113883.5.1"/>
+                                <birthTime value=<%= Mid(m_cda_PatientBirthDate, 7, 4) & Mid(m_cda_PatientBirthDate, 4, 2) & Mid(m_cda_PatientBirthDate, 1, 2) %>/>
+                            </patient>
+                        </patientRole>
+                    </recordTarget>,
+                    <author>
+                        <time value=<%= m_cda_AuthorDateTime %>/>
+                        <assignedAuthor>
+                            <id root="2.16.840.1.113883.2.9.4.3.2" extension=<%= m_cda_Author.Id %> assigningAuthorityName="MEF"/>
+                            <%= From tel In m_cda_Author.authorTelecommunication Select <telecom value=<%= tel %>/> %>
+                            <assignedPerson>
+                                <name>
+                                    <family><%= m_cda_Author.FamilyName %></family>
+                                    <given><%= m_cda_Author.GivenName %></given>
+                                </name>
+                            </assignedPerson>
+                        </assignedAuthor>
+                    </author>,
+                    <custodian>
+                        <assignedCustodian>
+                            <representedCustodianOrganization>
+                                <id root="2.16.840.1.113883.2.9.4.1.1" extension=<%= m_cda_custodian %>/>
+                                <addr>
+                                    <streetAddressLine><%= m_cda_custodianStreetName %></streetAddressLine>
+                                    <city><%= m_cda_custodianCity %></city>
+                                    <country><%= m_cda_custodianCountry %></country>
+                                    <postalCode><%= m_cda_custodianPostalcCode %></postalCode>
+                                </addr>
+                            </representedCustodianOrganization>
+                        </assignedCustodian>
+                    </custodian>,
+                    <component>
+                        <structuredBody>
+                            <%= From es In m_Esami Group By es.sectionCode Into g = Group
+                                Select If(cda2, cda2_Section(g.ToList()), cda_Section(g.ToList())) %>
+                        </structuredBody>
+                    </component>)
+            doc.Save(m_cda_FilePath)
+            Return ""
+        Catch ex As Exception
+            Return ex.Message
+        End Try
     End Function
 
     ''' <summary>

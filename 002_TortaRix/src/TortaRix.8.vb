@@ -88,6 +88,44 @@ Partial Public Class TortaRix
         End Set
     End Property
 
+    ''' <summary>
+    ''' Number of exams of the report. Setting it starts the report's list anew with that many empty
+    ''' exams, which the exam names of FSE_FieldValue then fill one by one (see EsamiIndex).
+    ''' </summary>
+    Public Property EsamiCount As Integer
+        Get
+            Return m_EsamiCount
+        End Get
+        Set(value As Integer)
+            m_EsamiCount = value
+            m_Esami.Clear()
+            For i As Integer = 1 To value
+                m_Esami.Add(New cdaEsame)
+            Next
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The exam, from 0 to EsamiCount - 1, that the exam names of FSE_FieldValue fill.
+    ''' </summary>
+    Public Property EsamiIndex As Integer
+        Get
+            Return m_EsamiIndex
+        End Get
+        Set(value As Integer)
+            m_EsamiIndex = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Now as an HL7 time stamp with its offset, e.g. "20240115103000+0100".
+    ''' </summary>
+    Private ReadOnly Property TodayTime As String
+        Get
+            Return Now.ToString("yyyyMMddHHmmsszzz", Globalization.CultureInfo.InvariantCulture).Replace(":", "")
+        End Get
+    End Property
+
 End Class
 #Region "XmlValidationErrorBuilder"
 ''' <summary>

@@ -75,7 +75,6 @@ Partial Public Class TortaRix
     Dim m_ZCS_codiceAccettazione As String
     Dim m_ZCS_MedPrescrittoreCF, m_ZCS_MedPrescrittoreCognome, m_ZCS_MedPrescrittoreNome, m_ZCS_MedPrescrittoreCodRegle As String
 
-    Private TodayTime As String
     Private m_XmlMsg As String
     Private m_LAB_FtpEnabled As Boolean
     Private m_LAB_EmailEnabled As Boolean
