@@ -415,6 +415,8 @@ SkipSMS:
             Dim fOut As New FileStream(fileOut, FileMode.Create)
             Dim stamper As iTextSharp.text.pdf.PdfStamper
             stamper = iTextSharp.text.pdf.PdfStamper.CreateSignature(reader, fOut, vbNullChar)
+            ' A protected report stays protected with its password.
+            If isPDfPasswPrtd Then stamper.SetEncryption(True, Password, "", iTextSharp.text.pdf.PdfWriter.ALLOW_PRINTING Or iTextSharp.text.pdf.PdfWriter.ALLOW_SCREENREADERS)
             Dim appear As iTextSharp.text.pdf.PdfSignatureAppearance
             appear = stamper.SignatureAppearance
             appear.Reason = ""
@@ -422,6 +424,8 @@ SkipSMS:
             appear.SignatureCreator = CertCN
             appear.Render = iTextSharp.text.pdf.PdfSignatureAppearance.SignatureRender.Description
             iTextSharp.text.pdf.security.MakeSignature.SignDetached(appear, pks, chain, Nothing, Nothing, Nothing, 0, iTextSharp.text.pdf.security.CryptoStandard.CADES)
+            fOut.Close()
+            reader.Close()
 
             Dim flagok As Boolean = False
             Do Until flagok
@@ -485,6 +489,8 @@ SkipSMS:
         fos = New FileStream(tempFile, FileMode.Create, FileAccess.Write)
 
         Dim stamper As New iTextSharp.text.pdf.PdfStamper(reader, fos)
+        ' A protected report stays protected with its password.
+        If reader.IsEncrypted() Then stamper.SetEncryption(True, Password, "", iTextSharp.text.pdf.PdfWriter.ALLOW_PRINTING Or iTextSharp.text.pdf.PdfWriter.ALLOW_SCREENREADERS)
         Dim bf As iTextSharp.text.pdf.BaseFont
         bf = iTextSharp.text.pdf.BaseFont.CreateFont(iTextSharp.text.pdf.BaseFont.HELVETICA, iTextSharp.text.pdf.BaseFont.CP1252, iTextSharp.text.pdf.BaseFont.NOT_EMBEDDED)
 
@@ -505,6 +511,7 @@ SkipSMS:
         End While
 
         stamper.Close()
+        fos.Close()
         reader.Close()
 
         File.Delete(nomeFile)

@@ -292,7 +292,7 @@ Partial Public Class MainForm
             MsgBox("Funzione non abilitata ... contattare GalreTix!")
             Exit Sub
         End If
-        PasswordMng(LstPDF.SelectedItems(0).SubItems(9).Text)
+        PasswordMng(txtPdfPath.Text & LstPDF.SelectedItems(0).SubItems(9).Text)
     End Sub
     Public Function PasswordMng(InputPdf As String) As Boolean
         Dim pdfFileName As String
@@ -467,7 +467,8 @@ Partial Public Class MainForm
 
         If File.Exists(PdfPath) Then
             Clipboard.SetText(CreatePdfPassword(Path.GetFileNameWithoutExtension(PdfPath)))
-            Process.Start(PdfPath)
+            ' Mono 6 no longer hands a document to the desktop's opener by itself (mono/mono#19836).
+            If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", """" & PdfPath.Replace("\", "/") & """") Else Process.Start(PdfPath)
         End If
 
     End Sub
@@ -491,7 +492,7 @@ Partial Public Class MainForm
             reader.Close()
             Return False
 
-        Catch ex As iTextSharp.text.exceptions.BadPasswordException
+        Catch ex As iTextSharp.text.pdf.BadPasswordException
             Return True
         End Try
     End Function

@@ -1,0 +1,343 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Text
+Imports System.Text.RegularExpressions
+Imports iTextSharp.text.pdf
+
+' The jobs of the tab "Elabora Referti", run from MainForm's own buttons, menu items and viewer.
+<Collection("MainForm")>
+Public Class ElaboraRefertiTests
+    Private Const Rossi As String = "ROSSI_MARIO_RSSMRA80A01H501U_15-03-2024_A123__mario.rossi@example.com_§3331234567"
+    Private Const Verdi As String = "VERDI_LUCA_VRDLCU70C10F205Z_17-03-2024_B201__luca.verdi@example.com_3471112223"
+    Private Const Bianchi As String = "BIANCHI_ANNA_BNCNNA75B41F205X_16-03-2024_A124_SC_anna.b@example.com_3339876543"
+    Private Const CertName As String = "Firma Prova CNS"
+    ' Mono's user store stands in for the signer's card: a throw-away certificate in a store of our own.
+    Private Shared ReadOnly Store As New Lazy(Of String)(AddressOf MakeCertificate)
+
+    <Fact>
+    Public Sub LoadListsReportsWithTheirState()
+        Dim dir = NewFolder(), frm = Start(dir, Rossi)
+        Try
+            MakeProtectedPdf(dir & Verdi & ".pdf", frm.CreatePdfPassword(Verdi))
+            MakePdf(dir & "Documento.pdf", "Altro")
+            frm.btnLoadPdf.PerformClick()
+            Assert.Equal({"", "Pw ", ""}, {Row(frm, Rossi).SubItems(8).Text, Row(frm, Verdi).SubItems(8).Text, Row(frm, "Documento").SubItems(8).Text})
+            Assert.Equal("Documento|||||||||Documento.pdf", String.Join("|", Row(frm, "Documento").SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(s) s.Text)))
+            Assert.Empty(frm.lstCollection.Items)
+        Finally
+            Finish(dir)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SelectAllAndNone()
+        Dim dir = NewFolder(), frm = Start(dir, Rossi, Verdi)
+        Try
+            frm.btnChkAll.PerformClick()
+            Assert.Equal(2, frm.LstPDF.CheckedItems.Count)
+            frm.btnUnchkAll.PerformClick()
+            Assert.Equal(0, frm.LstPDF.CheckedItems.Count)
+        Finally
+            Finish(dir)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SignChecksStampsAndSignsKeepingPasswords()
+        Dim dir = NewFolder(), frm = Start(dir, Rossi)
+        Try
+            Dim pw = frm.CreatePdfPassword(Verdi)
+            MakeProtectedPdf(dir & Verdi & ".pdf", pw)
+            frm.btnLoadPdf.PerformClick()
+            frm.fDecPdf = False
+            Assert.Equal({"Funzione non abilitata ... contattare Esempio Software!"}, Dialogs(AddressOf frm.CmdSign.PerformClick))
+            UseCertificate(frm)
+            frm.btnChkAll.PerformClick()
+            Assert.Equal("Elaborazione completata! ... proseguire con l'Upload/Email?", Dialogs(AddressOf frm.CmdSign.PerformClick, "Yes").Last())
+            Assert.Equal({"Firmato", "Firmato"}, frm.LstPDF.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(8).Text))
+            Assert.False(File.Exists(dir & Rossi & ".pdf") Or File.Exists(dir & Verdi & ".pdf"))
+            AssertSigned(dir & Rossi & "_F.pdf", "")
+            AssertSigned(dir & Verdi & "_F.pdf", pw)
+            Assert.True(FtpUpload.MainForm.IsPasswordProtected(dir & Verdi & "_F.pdf"))
+            Assert.Contains("(Firmato da " & CertName & ")Tj", PageText(dir & Verdi & "_F.pdf", pw, 1))
+        Finally
+            Finish(dir)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SignatureTextFollowsItsCodes()
+        Dim dir = NewFolder(), frm = Start(dir, Rossi, Verdi)
+        Try
+            frm.CName = CertName
+            Assert.True(frm.AddTextSign(dir & Rossi & ".pdf", "", "§FS7§PY30Referto firmato da §CN il 01/04"))
+            Assert.Matches("7 Tf\s+1 0 0 1 5 30 Tm\s+\(Referto firmato da " & CertName & " il 01/04\)Tj", PageText(dir & Rossi & ".pdf", "", 1))
+            Assert.True(frm.AddTextSign(dir & Verdi & ".pdf", "", "Firmato: "))
+            Assert.Matches("10 Tf\s+1 0 0 1 5 5 Tm\s+\(Firmato: " & CertName & "\)Tj", PageText(dir & Verdi & ".pdf", "", 1))
+        Finally
+            Finish(dir)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PasswordProtectsCheckedReports()
+        Dim dir = NewFolder(), frm = Start(dir, Rossi)
+        Try
+            MakeProtectedPdf(dir & Verdi & ".pdf", "altra")
+            frm.btnLoadPdf.PerformClick()
+            frm.btnChkAll.PerformClick()
+            Assert.Equal("Processo terminato.", Dialogs(AddressOf frm.CmdPassword.PerformClick, "Yes").Last())
+            Dim pw = frm.CreatePdfPassword(Rossi & ".pdf")
+            Assert.Equal({"Ok > " & pw, "Già Protetto"}, {Row(frm, Rossi).SubItems(8).Text, Row(frm, Verdi).SubItems(8).Text})
+            Assert.Throws(Of BadPasswordException)(Function() New PdfReader(dir & Rossi & ".pdf"))
+            Assert.Contains("(Referto)Tj", PageText(dir & Rossi & ".pdf", pw, 1))
+        Finally
+            Finish(dir)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ContextMenuPasswordProtectsChangesAndRemoves()
+        Dim dir = NewFolder(), frm = Start(dir, Rossi)
+        Try
+            Dim file = dir & Rossi & ".pdf", pw = frm.CreatePdfPassword(Rossi)
+            Row(frm, Rossi).Selected = True
+            MenuClick(frm, frm.ProteggiRefertoConPaswordToolStripMenuItem, "OK", "OK")
+            Assert.Contains("(Referto)Tj", PageText(file, pw, 1))
+            Assert.True(FtpUpload.MainForm.IsPasswordProtected(file))
+            MenuClick(frm, frm.ProteggiRefertoConPaswordToolStripMenuItem, "Yes", "OK", "=nuova1", "OK")
+            Assert.Contains("(Referto)Tj", PageText(file, "nuova1", 1))
+            MenuClick(frm, frm.ProteggiRefertoConPaswordToolStripMenuItem, "Yes", "=nuova1", "=", "Yes")
+            Assert.False(FtpUpload.MainForm.IsPasswordProtected(file))
+        Finally
+            Finish(dir)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AttachmentsAreAppendedToTheReport()
+        Dim dir = NewFolder(), att = NewFolder(), frm = Start(dir, Rossi, Verdi & "_F")
+        Try
+            MakePdf(att & "a1.pdf", "Allegato 1")
+            MakePdf(att & "a2.pdf", "Allegato 2")
+            frm.PathAllegati = att
+            Row(frm, Rossi).Selected = True
+            Assert.Equal("Elaborazione terminata!", MenuClick(frm, frm.AggiungiAllegatoPDFToolStripMenuItem, $"""{att}a1.pdf"" ""{att}a2.pdf""", "Yes").Last())
+            Dim result = dir & Rossi & "_+2.pdf"
+            Assert.False(File.Exists(dir & Rossi & ".pdf"))
+            Assert.Equal({"(Referto)", "(Allegato 1)", "(Allegato 2)"}, {1, 2, 3}.Select(Function(p) Regex.Match(PageText(result, "", p), "\(.*\)").Value))
+            Assert.NotNull(Row(frm, Rossi & "_+2"))
+            Row(frm, Verdi & "_F").Selected = True
+            Assert.Equal({"Il referto risulta firmato digitalmente ... !!"}, MenuClick(frm, frm.AggiungiAllegatoPDFToolStripMenuItem))
+            MakeProtectedPdf(dir & Verdi & ".pdf", "x")
+            frm.btnLoadPdf.PerformClick()
+            Row(frm, Verdi).Selected = True
+            Assert.Equal({"Pdf protetto da Password ... non modificabile!"}, MenuClick(frm, frm.AggiungiAllegatoPDFToolStripMenuItem))
+        Finally
+            Finish(dir)
+            Directory.Delete(att, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DuplicateCopiesScReportsForPatients()
+        Dim dir = NewFolder(), frm = Start(dir, Rossi, Bianchi)
+        Try
+            frm.btnChkAll.PerformClick()
+            MenuClick(frm, frm.DuplicaMenuItem, "Yes")
+            Assert.Equal(3, Directory.GetFiles(dir, "*.pdf").Length)
+            Dim copy = Row(frm, Bianchi.Replace("_SC_", "__"))
+            Assert.Equal({"", "anna.b@example.com", "3339876543"}, {copy.SubItems(5).Text, copy.SubItems(6).Text, copy.SubItems(7).Text})
+        Finally
+            Finish(dir)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DeleteAndOpenWithPdfReader()
+        Dim dir = NewFolder(), frm = Start(dir, Rossi, Verdi)
+        Dim path = Environment.GetEnvironmentVariable("PATH")
+        Try
+            ' The system's PDF reader is a host program: a script here notes what it is handed.
+            File.WriteAllText(dir & "xdg-open", "#!/bin/sh" & vbLf & "echo ""$1"" > " & dir & "opened.txt" & vbLf)
+            Process.Start("chmod", "+x " & dir & "xdg-open").WaitForExit()
+            Environment.SetEnvironmentVariable("PATH", dir & ":" & path)
+            Row(frm, Verdi).Selected = True
+            MenuClick(frm, frm.ApriConPDFReaderToolStripMenuItem)
+            Assert.Equal(frm.CreatePdfPassword(Verdi), Clipboard.GetText())
+            Dim deadline = DateTime.Now.AddSeconds(10)
+            Do Until File.Exists(dir & "opened.txt") OrElse DateTime.Now > deadline
+                Threading.Thread.Sleep(100)
+            Loop
+            Assert.Equal(dir & "/" & Verdi & ".pdf", File.ReadAllText(dir & "opened.txt").Trim())
+            Assert.StartsWith("Conferma eliminazione del file: ", MenuClick(frm, frm.EliminaToolStripMenuItem, "Yes").Single())
+            Assert.False(File.Exists(dir & Verdi & ".pdf"))
+            Assert.Equal({Rossi & ".pdf"}, frm.LstPDF.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(9).Text))
+        Finally
+            Environment.SetEnvironmentVariable("PATH", path)
+            Finish(dir)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ViewerShowsTheReportAndItsButtonsWork()
+        Dim dir = NewFolder(), att = NewFolder(), frm = Start(dir, Rossi), pdfs = frm.txtPdfPath.Text
+        Try
+            MakePdf(att & "a1.pdf", "Allegato 1")
+            frm.PathAllegati = att
+            UseCertificate(frm)
+            frm.ChkView.Checked = True
+            Row(frm, Rossi).Selected = True
+            DoubleClick(frm.LstPDF)
+            Dim viewer = FtpUpload.My.MyProject.Forms.FrmPdf
+            Assert.True(viewer.Visible)
+            Assert.Equal({pdfs & Rossi & ".pdf", pdfs & Rossi & ".pdf"}, {viewer.Text, viewer.PdfReader.src})
+            Assert.False(viewer.lblClipboard.Visible)
+            Assert.Equal(frm.CreatePdfPassword(Rossi), Clipboard.GetText())
+
+            Dialogs(AddressOf viewer.btnAllega.PerformClick, $"""{att}a1.pdf""", "Yes")
+            Dim attached = pdfs & Rossi & "_+1.pdf"
+            Assert.Equal({attached, attached}, {viewer.Text, viewer.PdfReader.src})
+            Dialogs(AddressOf viewer.btnPw.PerformClick, "OK", "OK")
+            Dim pw = frm.CreatePdfPassword(Rossi & "_+1")
+            Assert.True(FtpUpload.MainForm.IsPasswordProtected(attached))
+            Dialogs(AddressOf viewer.btnSign.PerformClick, "Yes", "OK")
+            Assert.Equal(pdfs & Rossi & "_+1_F.pdf", viewer.Text)
+            AssertSigned(viewer.Text, pw)
+            Assert.Equal({"(Referto)", "(Allegato 1)"}, {1, 2}.Select(Function(p) Regex.Match(PageText(viewer.Text, pw, p), "\((R|A).*?\)").Value))
+            viewer.btnEsc.PerformClick()
+            Assert.False(viewer.Visible)
+            Assert.Equal("Pw / Firmato", Row(frm, Rossi & "_+1_F").SubItems(8).Text)
+
+            frm.TabFiles.SelectedTab = frm.Upload
+            frm.btnAddReady.PerformClick()
+            frm.lstCollection.Items(0).Selected = True
+            DoubleClick(frm.lstCollection)
+            Assert.True(viewer.Visible And viewer.lblClipboard.Visible)
+            Assert.Equal(pdfs & Rossi & "_+1_F.pdf", viewer.Text)
+        Finally
+            Finish(dir)
+            Directory.Delete(att, True)
+        End Try
+    End Sub
+
+    ' MainForm started with the switches on a folder holding the given reports.
+    Private Shared Function Start(dir As String, ParamArray reports As String()) As FtpUpload.MainForm
+        For Each r In reports
+            MakePdf(dir & r & ".pdf", "Referto")
+        Next
+        Dim frm = LoadMainForm(WriteSettings(dir))
+        frm.fDecPdf = True
+        frm.fDecWeb = True
+        frm.fDecMail = True
+        Return frm
+    End Function
+
+    Private Shared Sub Finish(dir As String)
+        If FtpUpload.My.MyProject.Forms.m_FrmPdf IsNot Nothing Then FtpUpload.My.MyProject.Forms.FrmPdf = Nothing
+        CloseMainForm()
+        Directory.Delete(dir, True)
+    End Sub
+
+    Private Shared Function Row(frm As FtpUpload.MainForm, name As String) As ListViewItem
+        Return frm.LstPDF.Items.Cast(Of ListViewItem).SingleOrDefault(Function(i) IO.Path.GetFileName(i.SubItems(9).Text) = name & ".pdf")
+    End Function
+
+    ' The user's right click on the list, then a click on the item.
+    Private Shared Function MenuClick(frm As FtpUpload.MainForm, item As ToolStripMenuItem, ParamArray answers As String()) As List(Of String)
+        frm.ContextMenuStrip1.Show(frm.LstPDF, New Drawing.Point(10, 10))
+        frm.ContextMenuStrip1.Close()
+        Return Dialogs(AddressOf item.PerformClick, answers)
+    End Function
+
+    Private Shared Sub DoubleClick(c As Control)
+        GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
+    End Sub
+
+    ' Answers, in turn, the modal dialogs opened while action runs and returns what each said.
+    ' "Yes"/"No"/"OK" is the button pressed; "=text" is typed into an input box before OK; quoted
+    ' paths go into a file dialog's name box before Open; with no answer left the dialog is closed.
+    Private Shared Function Dialogs(action As Action, ParamArray answers As String()) As List(Of String)
+        Dim seen As New List(Of String), handled As New HashSet(Of Form)
+        Using t As New Timer With {.Interval = 100}
+            AddHandler t.Tick,
+                Sub()
+                    For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso handled.Add(x)).ToList()
+                        Dim ctls = AllControls(f), text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                        seen.Add(If(text IsNot Nothing, CStr(text.GetValue(f)), If(ctls.OfType(Of Label).FirstOrDefault()?.Text, f.Text)))
+                        Dim ans = If(seen.Count <= answers.Length, answers(seen.Count - 1), "")
+                        If ans.StartsWith("=") Then
+                            ctls.OfType(Of TextBox).First().Text = ans.Substring(1)
+                            f.DialogResult = DialogResult.OK
+                        ElseIf ans.StartsWith("""") Then
+                            ctls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = ans
+                            ctls.OfType(Of Button).First(Function(b) b.Text.Contains("Open")).PerformClick()
+                        ElseIf ans <> "" Then
+                            f.DialogResult = CType([Enum].Parse(GetType(DialogResult), ans), DialogResult)
+                        Else
+                            f.Close()
+                        End If
+                    Next
+                End Sub
+            t.Start()
+            action()
+        End Using
+        Return seen
+    End Function
+
+    Private Shared Function AllControls(c As Control) As List(Of Control)
+        Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(AllControls(x))).ToList()
+    End Function
+
+    Private Shared Sub MakeProtectedPdf(file As String, pw As String)
+        MakePdf(file & ".src", "Referto")
+        Using fs As New FileStream(file, FileMode.Create)
+            PdfEncryptor.Encrypt(New PdfReader(file & ".src"), fs, True, pw, "", PdfWriter.ALLOW_PRINTING)
+        End Using
+        IO.File.Delete(file & ".src")
+    End Sub
+
+    Private Shared Function PageText(file As String, pw As String, page As Integer) As String
+        Dim r As New PdfReader(file, Encoding.ASCII.GetBytes(pw))
+        PageText = Encoding.GetEncoding(1252).GetString(r.GetPageContent(page))
+        r.Close()
+    End Function
+
+    Private Shared Sub AssertSigned(file As String, pw As String)
+        Dim r As New PdfReader(file, Encoding.ASCII.GetBytes(pw)), fields = r.AcroFields
+        Dim name = fields.GetSignatureNames().Single()
+        Dim pk = fields.VerifySignature(name)
+        Assert.True(pk.Verify())
+        Assert.True(fields.SignatureCoversWholeDocument(name))
+        Assert.Contains("CN=" & CertName, pk.SigningCertificate.SubjectDN.ToString())
+        r.Close()
+    End Sub
+
+    Private Shared Sub UseCertificate(frm As FtpUpload.MainForm)
+        Assert.NotNull(Store.Value)
+        frm.CName = CertName
+        frm.PIN = "1234"
+        frm.fDecPdf = True
+        frm.flagSignText = True
+        frm.signText = "§FS8Firmato da §CN"
+    End Sub
+
+    Private Shared Function MakeCertificate() As String
+        Dim dir = NewFolder()
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", dir)
+        Run("openssl", $"req -x509 -newkey rsa:2048 -nodes -subj ""/CN={CertName}"" -days 2 -keyout {dir}k.pem -out {dir}c.pem")
+        Run("openssl", $"pkcs12 -export -legacy -passout pass:pw -inkey {dir}k.pem -in {dir}c.pem -out {dir}c.pfx")
+        Run("certmgr", $"-add -c -p pw My {dir}c.pfx")
+        Run("certmgr", $"-importKey -c -p pw My {dir}c.pfx")
+        Return dir
+    End Function
+
+    Private Shared Sub Run(exe As String, args As String)
+        Dim psi As New ProcessStartInfo(exe, args) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
+        Using p = Process.Start(psi)
+            p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Assert.True(p.ExitCode = 0, exe & " " & args & ": " & p.StandardError.ReadToEnd())
+        End Using
+    End Sub
+End Class
