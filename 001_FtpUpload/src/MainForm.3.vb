@@ -474,7 +474,12 @@ SkipSMS:
         encPdfFilePassw = System.Text.Encoding.ASCII.GetBytes(Password)
 
         Dim reader As iTextSharp.text.pdf.PdfReader
-        reader = New iTextSharp.text.pdf.PdfReader(nomeFile, encPdfFilePassw)
+        ' A wrong password fails the stamp, which the callers report.
+        Try
+            reader = New iTextSharp.text.pdf.PdfReader(nomeFile, encPdfFilePassw)
+        Catch ex As iTextSharp.text.pdf.BadPasswordException
+            Return False
+        End Try
         If reader.IsEncrypted() Then
             iTextSharp.text.pdf.PdfReader.AllowOpenWithFullPermissions = True
         End If

@@ -66,6 +66,22 @@ Public Class ElaboraRefertiTests
     End Sub
 
     <Fact>
+    Public Sub SignReportsAnErrorForAWrongPassword()
+        Dim dir = NewFolder(), frm = Start(dir)
+        Try
+            MakeProtectedPdf(dir & Verdi & ".pdf", "altra")
+            frm.btnLoadPdf.PerformClick()
+            UseCertificate(frm)
+            frm.btnChkAll.PerformClick()
+            Assert.Equal({"Errore su apposizione testo di firma sul referto!", "1 Errore(i) durante la firma dei files"}, Dialogs(AddressOf frm.CmdSign.PerformClick, "Yes").Skip(1))
+            Assert.Equal("Errore", Row(frm, Verdi).SubItems(8).Text)
+            Assert.Equal({dir & Verdi & ".pdf"}, Directory.GetFiles(dir, "*.pdf"))
+        Finally
+            Finish(dir)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SignatureTextFollowsItsCodes()
         Dim dir = NewFolder(), frm = Start(dir, Rossi, Verdi)
         Try
