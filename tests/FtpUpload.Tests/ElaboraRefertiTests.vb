@@ -339,7 +339,10 @@ Public Class ElaboraRefertiTests
     End Sub
 
     Private Shared Function MakeCertificate() As String
-        Dim dir = NewFolder()
+        ' One folder, made anew by each run, so no run leaves more than one behind.
+        Dim dir = Path.Combine(Path.GetTempPath(), "ftpu-cns") & "/"
+        If Directory.Exists(dir) Then Directory.Delete(dir, True)
+        Directory.CreateDirectory(dir)
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", dir)
         Run("openssl", $"req -x509 -newkey rsa:2048 -nodes -subj ""/CN={CertName}"" -days 2 -keyout {dir}k.pem -out {dir}c.pem")
         Run("openssl", $"pkcs12 -export -legacy -passout pass:pw -inkey {dir}k.pem -in {dir}c.pem -out {dir}c.pfx")
