@@ -9,6 +9,7 @@ Module Program
 
     Sub Main(args As String())
         Dim port = If(args.Length > 0, args(0), "8090")
+        FseGateway.Start()
         Dim listener As New HttpListener()
         listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
         listener.Start()
