@@ -249,7 +249,17 @@ Partial Public Class TortaRix
         request.ClientCertificates.Add(cert)
         request.Headers.Add("Authorization", jwtAuthorization)
         request.Headers.Add("FSE-JWT-Signature", jwtSign)
+        request.Accept = json_Type
 
+        Try
+            Using response As HttpWebResponse = request.GetResponse
+                FSE_ResponseText = New StreamReader(response.GetResponseStream).ReadToEnd
+            End Using
+        Catch ex As WebException
+            FSE_SendError = True
+            FSE_SendErrorDes = ex.Message
+            If Not ex.Response Is Nothing Then FSE_Problem = New StreamReader(ex.Response.GetResponseStream).ReadToEnd
+        End Try
     End Sub
     Public Function FSE_AttachFile(ByVal pdfSourcePath As String, ByVal attachfilePath As String, ByVal outputFilePath As String) As String
         If Not System.IO.File.Exists(pdfSourcePath) Then Return "File di origine: " & pdfSourcePath & " non trovato!"
