@@ -17,13 +17,13 @@ Module FseGateway
     Private ReadOnly Latin1 As Encoding = Encoding.GetEncoding(28591)
 
     Public Sub Start()
+        Dim listener As New TcpListener(IPAddress.Loopback, Port)
+        listener.Start()
         Dim dir = Path.Combine(Path.GetTempPath(), "fse-gateway")
         Directory.CreateDirectory(dir)
         Openssl(dir, "req -x509 -newkey rsa:2048 -nodes -subj /CN=127.0.0.1 -days 30 -keyout key.pem -out server.cer")
         Openssl(dir, "pkcs12 -export -legacy -passout pass:fse -inkey key.pem -in server.cer -out server.pfx")
         Dim cert As New X509Certificate2(Path.Combine(dir, "server.pfx"), "fse")
-        Dim listener As New TcpListener(IPAddress.Loopback, Port)
-        listener.Start()
         Dim accept As New Threading.Thread(Sub()
                                                Do
                                                    Dim client = listener.AcceptTcpClient()
@@ -91,8 +91,10 @@ Module FseGateway
                 Return Problem(status, 400, "/msg/invalid-format", "Richiesta non multipart", "Content-Type: " & contentType)
             End If
             Dim boundary = contentType.Substring(contentType.IndexOf("boundary=") + 9)
-            Dim parts = body.Split({"--" & boundary}, StringSplitOptions.None).Where(Function(p) p.Contains(vbCrLf & vbCrLf)).
-                ToDictionary(Function(p) p.Substring(p.IndexOf("name=""") + 6).Split(""""c)(0), Function(p) p.Substring(p.IndexOf(vbCrLf & vbCrLf) + 4))
+            ' A part's headers end with a blank line: CRLF CRLF, or LF LF as StringBuilder.AppendLine writes on Mono.
+            Dim contentStart = Function(p As String) If(p.IndexOf(vbLf & vbLf) < 0 OrElse (p.Contains(vbCrLf & vbCrLf) AndAlso p.IndexOf(vbCrLf & vbCrLf) < p.IndexOf(vbLf & vbLf)), p.IndexOf(vbCrLf & vbCrLf) + 4, p.IndexOf(vbLf & vbLf) + 2)
+            Dim parts = body.Split({"--" & boundary}, StringSplitOptions.None).Where(Function(p) p.Contains("name=""")).
+                ToDictionary(Function(p) p.Substring(p.IndexOf("name=""") + 6).Split(""""c)(0), Function(p) p.Substring(contentStart(p)))
             Dim requestBody As JObject = Nothing
             Try
                 requestBody = JObject.Parse(parts("requestBody"))
