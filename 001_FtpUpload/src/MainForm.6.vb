@@ -256,6 +256,8 @@ Partial Public Class MainForm
                 .recipient = {numTel}
             }
             result = sendSMS(myAuth, sndSms)
+            ' The callers read the message id from order_id as JSON, the shape service 0 answers.
+            result.order_id = New JObject(New JProperty("id", result.order_id)).ToString()
             Return result
         Else
             Dim numTel1 As String = IIf(numTel.Substring(0, 3) <> "+39", "+39" & numTel, numTel)
@@ -273,7 +275,7 @@ Partial Public Class MainForm
                     client.Headers.Add("CustomerCode", smsUsername)
                     client.Headers.Add("ApiKey", smsPassword)
                     client.Headers.Set(HttpRequestHeader.ContentType, "application/json")
-                    response = client.UploadString("https://api.dillo.cloud/api/sendaction", "POST", requestJson)
+                    response = client.UploadString(SmsUrl("DilloApiUrl", "https://api.dillo.cloud/api/") & "sendaction", "POST", requestJson)
                     Dim resParseJs As New SMSSent With {
                         .result = "OK",
                         .order_id = response
@@ -296,7 +298,7 @@ Partial Public Class MainForm
         Dim session As String()
 
         session = Nothing
-        BASEURL = IIf(username.Substring(0, 3) = "Sms", "https://adminsms.aruba.it/API/v1.0/REST/", "https://sms.arubabusiness.it/API/v1.0/REST/")
+        BASEURL = IIf(username.Substring(0, 3) = "Sms", SmsUrl("ArubaSmsUrl", "https://adminsms.aruba.it/API/v1.0/REST/"), SmsUrl("ArubaBusinessSmsUrl", "https://sms.arubabusiness.it/API/v1.0/REST/"))
         Using webClient = New WebClient()
             Dim result As String
             Try
@@ -308,6 +310,10 @@ Partial Public Class MainForm
         End Using
         Return session
 
+    End Function
+    ' A provider's API address: the appSettings key of the program's .config, else today's URL.
+    Friend Shared Function SmsUrl(key As String, url As String) As String
+        Return If(Configuration.ConfigurationManager.AppSettings(key), url)
     End Function
     Private Shared Function sendSMS(ByVal auth As String(), ByVal sndSMS As SendSMS) As SMSSent
         Using webClient = New WebClient()
@@ -364,7 +370,7 @@ Partial Public Class MainForm
                     client.Headers.Add("CustomerCode", smsUsername)
                     client.Headers.Add("ApiKey", smsPassword)
                     client.Headers.Set(HttpRequestHeader.ContentType, "application/json")
-                    response = client.DownloadString("https://api.dillo.cloud/api/customercredit")
+                    response = client.DownloadString(SmsUrl("DilloApiUrl", "https://api.dillo.cloud/api/") & "customercredit")
                     Return response.Replace(".0", "")
                 Catch wexc As WebException
                     Dim statusCode As HttpStatusCode = (CType(wexc.Response, HttpWebResponse)).StatusCode
@@ -432,7 +438,7 @@ Partial Public Class MainForm
                     client.Headers.Add("CustomerCode", smsUsername)
                     client.Headers.Add("ApiKey", smsPassword)
                     client.Headers.Set(HttpRequestHeader.ContentType, "application/x-www-form-urlencoded")
-                    response = client.DownloadString("https://api.dillo.cloud/api/sendaction/sms/" & smsId)
+                    response = client.DownloadString(SmsUrl("DilloApiUrl", "https://api.dillo.cloud/api/") & "sendaction/sms/" & smsId)
                     Dim logOrderJS As String = ParseJson(response)
                     Return logOrderJS
                 Catch wexc As WebException

@@ -49,8 +49,8 @@ Namespace Dillo.Sms
                 Catch ex As WebException When ex.Response IsNot Nothing
                     answer = New StreamReader(ex.Response.GetResponseStream()).ReadToEnd()
                 End Try
-                ' The send action answers the bare id of the message it queued.
-                Return New SmsResult With {.Content = answer, .Id = If(method = "POST", answer.Trim(""""c), id)}
+                ' The send action answers JSON holding the id of the message it queued (as MainForm reads it).
+                Return New SmsResult With {.Content = answer, .Id = If(method = "POST" AndAlso answer.StartsWith("{"), CStr(JObject.Parse(answer)("id")), id)}
             End Using
         End Function
     End Module
