@@ -313,7 +313,7 @@ Partial Public Class MainForm
     End Function
     ' A provider's API address: the appSettings key of the program's .config, else today's URL.
     Friend Shared Function SmsUrl(key As String, url As String) As String
-        Return If(Configuration.ConfigurationManager.AppSettings(key), url)
+        Return If(System.Configuration.ConfigurationManager.AppSettings(key), url)
     End Function
     Private Shared Function sendSMS(ByVal auth As String(), ByVal sndSMS As SendSMS) As SMSSent
         Using webClient = New WebClient()

@@ -1,0 +1,231 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Threading
+
+' The SMS jobs against the providers' stand-in (stubs/Services, keys in this project's App.config).
+<Collection("MainForm")>
+Public Class SmsTests
+    Private Const Marked As String = "ROSSI_MARIO_RSSMRA80A01H501U_15-03-2024_A123__mario.rossi@example.com_§3331234567.pdf"
+    Private Const Unmarked As String = "BIANCHI_ANNA_BNCNNA75B41F205X_16-03-2024_A124__anna.bianchi@example.com_3339876543.pdf"
+
+    <Fact>
+    Public Sub EmailJobSendsThePasswordBySmsToMarkedReportsAndLogsTheId()
+        Dim dir = NewFolder(), cwd = Environment.CurrentDirectory
+        MakePdf(dir & Marked, "Referto 1")
+        MakePdf(dir & Unmarked, "Referto 2")
+        EnsureSmtp()
+        EnsureServices()
+        Try
+            Environment.CurrentDirectory = dir
+            Dim frm = Start(dir, 0, "cliente1")
+            frm.fDecMail = True
+            frm.TabFiles.SelectedTab = frm.Upload
+            frm.LoadReadyFiles()
+            Dim credit = CInt(frm.HowManySMS())
+            Dialogs(Sub() frm.CmdEmail2.PerformClick())
+            ' only the report whose phone starts with § got an SMS, and the caption shows the credit left
+            Assert.Equal($"SMS ({credit - 1})", frm.cmdSms.Text)
+            Dim log = LogLines(dir)
+            Assert.Single(log)
+            Dim fields = log(0).Split(";"c)
+            Assert.Equal({"A123", "15-03-2024", "RSSMRA80A01H501U", "ROSSI", "MARIO", "3331234567"}, fields.Skip(1).Take(6))
+            Dim status = frm.SMSStatus(fields(7))
+            Assert.Contains("Primary Status: 200 (Delivered)", status)
+            Assert.Contains("""+393331234567""", status)
+            Assert.Contains("""Password referto: " & frm.CreatePdfPassword(Marked) & """", status)
+        Finally
+            Environment.CurrentDirectory = cwd
+            CloseMainForm()
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub UploadJobSendsCodeAndPasswordBySmsThroughTheRestService()
+        Dim dir = NewFolder(), cwd = Environment.CurrentDirectory
+        MakePdf(dir & Marked, "Referto 1")
+        EnsureFtp()
+        EnsureSmtp()
+        EnsureServices()
+        Try
+            Environment.CurrentDirectory = dir
+            ' a username starting with "Sms" takes the first of the service's two addresses
+            Dim frm = Start(dir, 1, "SmsLab", $"<ServerName>ftp://127.0.0.1:{FtpPort}</ServerName><Username>{FtpUser}</Username>")
+            frm.FtpPassword = FtpPassword
+            frm.fDecWeb = True
+            frm.TabFiles.SelectedTab = frm.Upload
+            frm.LoadReadyFiles()
+            Dialogs(Sub() frm.btnUpload.PerformClick())
+            Dim fields = LogLines(dir).Single().Split(";"c)
+            Assert.Equal("3331234567", fields(6))
+            Dim status = frm.SMSStatus(fields(7))
+            Assert.Contains("""/adminsms/API/v1.0/REST/sms""", status)
+            ' §NA: the year's last digit, the month, the acceptance number
+            Assert.Contains("""Codice 403A123 password " & frm.CreatePdfPassword(Marked) & """", status)
+        Finally
+            Environment.CurrentDirectory = cwd
+            CloseMainForm()
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SmsButtonMarksReportsAndShowsTheCredit()
+        Dim dir = NewFolder(), name = "VERDI_LUCA_VRDLCU70C03L219K_17-03-2024_A125__luca@example.com_3334445556.pdf"
+        MakePdf(dir & name, "Referto")
+        EnsureServices()
+        Try
+            Dim frm = Start(dir, 0, "cliente1")
+            frm.LstPDF.Items(0).Checked = True
+            Dim texts = Dialogs(Sub() frm.cmdSms.PerformClick())
+            Assert.StartsWith("Funzione non abilitata", texts.Single())
+            Assert.True(File.Exists(dir & name))
+            frm.fDecMail = True
+            Dialogs(Sub() frm.cmdSms.PerformClick())
+            Assert.True(File.Exists(dir & name.Replace("_333", "_§333")))
+            Assert.Equal("§3334445556", frm.LstPDF.Items(0).SubItems(7).Text)
+            Assert.Equal($"SMS ({frm.HowManySMS()})", frm.cmdSms.Text)
+            ' "No" takes the mark away again
+            Dialogs(Sub() frm.cmdSms.PerformClick(), "No")
+            Assert.True(File.Exists(dir & name))
+        Finally
+            CloseMainForm()
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub LogTabListsSortsAndAsksTheStatus()
+        Dim dir = NewFolder(), cwd = Environment.CurrentDirectory
+        EnsureServices()
+        Try
+            Environment.CurrentDirectory = dir
+            Dim frm = Start(dir, 0, "cliente1")
+            For Each p In {({"ZANI", "3330000001"}), ({"ALBA", "3330000002"})}
+                Dim r = frm.SMSSend(p(1), "Avviso " & p(0))
+                frm.UpdateLogFile("A1", "15-03-2024", "CF", p(0), "MARIO", p(1), CStr(Newtonsoft.Json.Linq.JObject.Parse(r.order_id)("id")))
+            Next
+            frm.TabFiles.SelectedTab = frm.TabPage1
+            frm.DataLog.Value = Now.AddDays(-1)
+            Assert.StartsWith("Nessun SMS inviato", Dialogs(Sub() frm.btnLog.PerformClick()).Single())
+            frm.DataLog.Value = Now
+            frm.btnLog.PerformClick()
+            Assert.Equal({"ALBA", "ZANI"}, frm.lstSMS.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(4).Text))
+            frm.cbxSelect.SelectedIndex = 6
+            Assert.Equal({"ZANI", "ALBA"}, frm.lstSMS.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(4).Text))
+            frm.lstSMS.Items(0).Selected = True
+            Dim status = Dialogs(Sub() frm.btnQuery.PerformClick()).Single()
+            Assert.Contains("Primary Status: 200 (Delivered)", status)
+            Assert.Contains("""Avviso ZANI""", status)
+        Finally
+            Environment.CurrentDirectory = cwd
+            CloseMainForm()
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TestDialogFillsTheTemplateSendsAndAsksTheStatus()
+        Dim dir = NewFolder(), msg = "", status = ""
+        EnsureServices()
+        Try
+            Start(dir, 0, "cliente1")
+            Dim settings = FtpUpload.My.MyProject.Forms.FrmSettings
+            settings.Show()
+            settings.TabSettings.SelectedTab = settings.TabPage1
+            Dialogs(Sub() settings.btnSMSWeb.PerformClick(),
+                    onDialog:=Sub(f)
+                                  Dim sms = DirectCast(f, FtpUpload.FrmSMS)
+                                  sms.txtNumTel.Text = "3331112223"
+                                  sms.txtPw.Text = "Pw1"
+                                  sms.TxtNumAcc.Text = "A77"
+                                  msg = sms.txtMsg.Text
+                                  sms.btnSend.PerformClick()
+                                  sms.btnStatus.PerformClick()
+                                  status = sms.txtStatus.Text
+                                  sms.btnExit.PerformClick()
+                              End Sub)
+            Assert.Equal("Codice A77 password Pw1", msg)
+            Assert.Contains("Primary Status: 200 (Delivered)", status)
+            Assert.Contains("""Codice A77 password Pw1""", status)
+            Assert.Contains("""+393331112223""", status)
+        Finally
+            FtpUpload.My.MyProject.Forms.FrmSettings.Close()
+            FtpUpload.My.MyProject.Forms.FrmSettings = Nothing
+            CloseMainForm()
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CreditButtonSendsThroughTheLibraryAndKeepsTheAnswer()
+        ' beside the program: under the test run, the test host's folder, left as it was found
+        Dim dir = NewFolder(), dillo = Path.Combine(Application.StartupPath, "dillo.txt")
+        Dim before = If(File.Exists(dillo), File.ReadAllText(dillo), Nothing)
+        EnsureServices()
+        Try
+            Dim frm = Start(dir, 0, "cliente1")
+            Dim settings = FtpUpload.My.MyProject.Forms.FrmSettings
+            settings.Show()
+            settings.TabSettings.SelectedTab = settings.TabPage1
+            Dim texts = Dialogs(Sub()
+                                    settings.btnSMS.PerformClick()
+                                    Dim until = Now.AddSeconds(20)
+                                    Do Until (File.Exists(dillo) AndAlso File.ReadAllText(dillo) <> before) OrElse Now > until
+                                        Application.DoEvents()
+                                        Thread.Sleep(50)
+                                    Loop
+                                End Sub)
+            Assert.Equal(before & texts.Single(), File.ReadAllText(dillo))
+            Dim status = frm.SMSStatus(CStr(Newtonsoft.Json.Linq.JObject.Parse(texts.Single())("id")))
+            Assert.Contains("""Buongiorno, questo è un """, status)
+            Assert.Contains("""AppNotifica""", status)
+        Finally
+            If before Is Nothing Then File.Delete(dillo) Else File.WriteAllText(dillo, before)
+            FtpUpload.My.MyProject.Forms.FrmSettings.Close()
+            FtpUpload.My.MyProject.Forms.FrmSettings = Nothing
+            CloseMainForm()
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+    ' MainForm on a folder of reports, e-mail through the local SMTP server, SMS through `service`.
+    Private Shared Function Start(dir As String, service As Integer, user As String, Optional extraFtp As String = "") As FtpUpload.MainForm
+        Dim ini = WriteSettings(dir, extraFtp)
+        File.WriteAllText(ini, File.ReadAllText(ini).Replace("</Settings>",
+            $"<Email><EmailEnabled>true</EmailEnabled><EmailNoPassword>true</EmailNoPassword><SmtpServer>127.0.0.1</SmtpServer><SmtpPort>{SmtpPort}</SmtpPort>" &
+            "<EmailSender>lab@example.com</EmailSender><EmailObject>Referto</EmailObject><EmailBody>Gentile §N&amp;C</EmailBody><EmailObject2>Referto</EmailObject2><EmailBody2>In allegato</EmailBody2></Email>" &
+            $"<SMS><Service>{service}</Service><Sender>Lab</Sender><Username>{user}</Username><EmailMsg>Password referto: §PW</EmailMsg><WebMsg>Codice §NA password §PW</WebMsg></SMS></Settings>"))
+        Dim frm = LoadMainForm(ini)
+        frm.smsPassword = "api-key"
+        Return frm
+    End Function
+
+    Private Shared Function LogLines(dir As String) As String()
+        Return File.ReadAllLines(Path.Combine(dir, "SMSLog", Now.Year.ToString(), $"SMSLog{Now:MM-dd}.csv"))
+    End Function
+
+    ' Runs action while a timer answers the modal windows it opens: a message box (Mono's, whose
+    ' text is in msgbox_text) gets the button `answer` (or its only one) and its text is kept; any other dialog is handed to onDialog, run
+    ' outside the tick so that the timer answers the message boxes it opens.
+    Private Shared Function Dialogs(action As Action, Optional answer As String = "Yes", Optional onDialog As Action(Of Form) = Nothing) As List(Of String)
+        Dim texts As New List(Of String), seen As New HashSet(Of Form)
+        Using t As New System.Windows.Forms.Timer With {.Interval = 100}
+            AddHandler t.Tick, Sub()
+                                   For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso x.Visible AndAlso seen.Add(x)).ToList()
+                                       Dim text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                                       If text Is Nothing Then
+                                           f.BeginInvoke(onDialog, f)
+                                       Else
+                                           texts.Add(CStr(text.GetValue(f)))
+                                           Dim buttons = f.Controls.OfType(Of Button)()
+                                           Call If(buttons.FirstOrDefault(Function(b) b.Text = answer), buttons.First()).PerformClick()
+                                       End If
+                                   Next
+                               End Sub
+            t.Start()
+            action()
+        End Using
+        Return texts
+    End Function
+End Class
