@@ -44,7 +44,7 @@ Public Class FrmSMS
         Dim CurId As New SMSSent
         CurId = MainForm.SMSSend(txtNumTel.Text, txtMsg.Text)
         Dim JsonReply As JObject
-        ' Only for service 0 does order_id hold JSON whose "id" is the message id. Any other case
+        ' Only for service 0 is the message id (the "id" of order_id's JSON) shown. Any other case
         ' shows the result text instead.
         If CurId.result = "OK" And MainForm.smsService = 0 Then
             JsonReply = JObject.Parse(CurId.order_id)

@@ -55,7 +55,9 @@ Public Class SmsTests
             frm.fDecWeb = True
             frm.TabFiles.SelectedTab = frm.Upload
             frm.LoadReadyFiles()
+            Dim credit = CInt(frm.HowManySMS())
             Dialogs(Sub() frm.btnUpload.PerformClick())
+            Assert.Equal(CStr(credit - 1), frm.HowManySMS())
             Dim fields = LogLines(dir).Single().Split(";"c)
             Assert.Equal("3331234567", fields(6))
             Dim status = frm.SMSStatus(fields(7))
