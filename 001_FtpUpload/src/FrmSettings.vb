@@ -87,7 +87,7 @@ Public Class FrmSettings
         ' imposta lo stream da caricare
         xmlDoc.LoadXml("<?xml version='1.0' encoding='UTF-8'?>" & configDoc.ToString)
         ' salva il documento XML su disco
-        xmlDoc.Save(Application.StartupPath & "\RefertiWeb.xml")
+        xmlDoc.Save(MainForm.IniFileName)
         Me.Close()
     End Sub
 

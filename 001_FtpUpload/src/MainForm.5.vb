@@ -491,7 +491,7 @@ Partial Public Class MainForm
             reader.Close()
             Return False
 
-        Catch ex As iTextSharp.text.exceptions.BadPasswordException
+        Catch ex As iTextSharp.text.pdf.BadPasswordException
             Return True
         End Try
     End Function
