@@ -361,6 +361,7 @@ Public Class FrmSettings
         txtAllegati.Text = fpMain.PathAllegati
         txtPathArch.Text = fpMain.PathArchPdf
         ChkSigned.Checked = fpMain.UploadSigned
+        TxtSigned.Text = fpMain.SignedString
         ChkDeleteFiles.Checked = fpMain.DeleteFiles
         chkDeleteAfterEmail.Checked = fpMain.DeleteAfterEmail
         chkSC.Checked = fpMain.flagSC

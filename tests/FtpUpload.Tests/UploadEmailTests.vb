@@ -1,0 +1,172 @@
+Imports System.IO
+Imports System.Reflection
+Imports iTextSharp.text.pdf
+
+' Tab "Upload / Email": the processed reports, their FTP upload with the notification e-mail and
+' the e-mail with the report, driven through MainForm's buttons against the local servers.
+<Collection("MainForm")>
+Public Class UploadEmailTests
+
+    <Fact>
+    Public Sub TabAndButtonListOnlySignedOrProtectedReportsWhenUploadSigned()
+        Dim dir = NewFolder()
+        MakePdf(dir & "ROSSI_MARIO_RSSMRA80A01H501U_15-03-2024_A123___3331234567_F.pdf", "firmato")
+        MakePdf(dir & "VERDI_LUCA_VRDLCU70C03H501Z_17-03-2024_A125___3331112223.pdf", "protetto")
+        Protect(dir & "VERDI_LUCA_VRDLCU70C03H501Z_17-03-2024_A125___3331112223.pdf")
+        MakePdf(dir & "NERI_ANNA_NRENNA80A41H501Y_18-03-2024_A126___3330000000.pdf", "da firmare")
+        Try
+            Dim frm = Start(WriteSettings(dir, "<UploadSigned>true</UploadSigned>"), "/decweb")
+            frm.TabFiles.SelectedTab = frm.Upload
+            Click(frm.TabFiles)
+            Assert.Equal({"ROSSI|Firmato", "VERDI|Pw "}, Rows(frm))
+            MakePdf(dir & "BIANCHI_ANNA_BNCNNA75B41F205X_16-03-2024_A124___3339876543_F.pdf", "firmato")
+            frm.btnAddReady.PerformClick()
+            Assert.Equal({"BIANCHI|Firmato", "ROSSI|Firmato", "VERDI|Pw "}, Rows(frm))
+        Finally
+            [Stop](dir)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub UploadStoresEncryptedReportsAndMailsTheNotice()
+        Dim u = Unique(), dir = NewFolder()
+        Dim rossi = dir & $"ROSSI{u}_MARIO_RSSMRA80A01H501U_15-03-2024_A123__{u}@example.com_3331234567.pdf"
+        MakePdf(rossi, "Referto 1")
+        MakePdf(dir & $"BIANCHI{u}_ANNA_BNCNNA75B41F205X_16-03-2024_A124_SC_{u}.sc@example.com_3339876543.pdf", "Referto 2")
+        Dim size = New FileInfo(rossi).Length
+        EnsureFtp() : EnsureSmtp()
+        Directory.CreateDirectory(Path.Combine(FtpRoot, "Referti"))
+        Try
+            Dim frm = Start(ServerSettings(dir, "<FlagSC>true</FlagSC><DeleteFiles>true</DeleteFiles>",
+                                          "<EmailObject>Referto di §N&amp;C</EmailObject><EmailBody>Gentile §N&amp;C, il referto è online.</EmailBody>"), "/decweb")
+            frm.TabFiles.SelectedTab = frm.Upload
+            frm.btnAddReady.PerformClick()
+            Assert.True(frm.ChkEmail.Checked And frm.chkSc.Checked)
+
+            Assert.Equal({"Confermare pubblicazione files ed invio Email/SMS di Notifica?", "Upload di 2 File(s) terminato con successo! "},
+                         Answer(Sub() frm.btnUpload.PerformClick()))
+
+            ' CF or, for an S.C. row with chkSc, mmdd; then DataAcc, NumAcc, S.C. or "--", Cognome, Nome
+            Dim stored = File.ReadAllBytes(Path.Combine(FtpRoot, $"Referti/2024/RSSMRA80A01H501U_15-03-2024_A123_--_ROSSI{u}_MARIO.enc"))
+            Assert.Equal((size \ 8 + 1) * 8, stored.Length)
+            Assert.NotEqual("%PDF", Text.Encoding.ASCII.GetString(stored, 0, 4))
+            Assert.True(File.Exists(Path.Combine(FtpRoot, $"Referti/2024/0316_16-03-2024_A124_SC_BIANCHI{u}_ANNA.enc")))
+            Assert.Empty(Directory.GetFiles(dir, "*.pdf").Concat(Directory.GetFiles(dir, "*.enc")))
+            Assert.Equal(0, frm.lstCollection.Items.Count)
+
+            Dim mail = ReceivedMails().Single(Function(m) m.Contains($"{u}@example.com"))
+            Assert.Contains($"Subject: Referto di MARIO ROSSI{u}", mail)
+            Assert.DoesNotContain(ReceivedMails(), Function(m) m.Contains($"{u}.sc@example.com"))
+        Finally
+            [Stop](dir)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub EmailSendsProtectedReportsAttachedAndSkipsTheOthers()
+        Dim u = Unique(), dir = NewFolder()
+        Dim verdi = dir & $"VERDI{u}_LUCA_VRDLCU70C03H501Z_17-03-2024_A125__{u}.verdi@example.com_3331112223.pdf"
+        Dim neri = dir & $"NERI{u}_ANNA_NRENNA80A41H501Y_18-03-2024_A126__{u}.neri@example.com_3330000000.pdf"
+        MakePdf(verdi, "Referto protetto") : Protect(verdi)
+        MakePdf(neri, "Referto senza password")
+        EnsureSmtp()
+        Try
+            Dim frm = Start(ServerSettings(dir, "<DeleteAfterEmail>true</DeleteAfterEmail>",
+                                          $"<SmtpTimeout>30000</SmtpTimeout><EmailCC>segreteria.{u}@example.com</EmailCC><EmailCCN>archivio.{u}@example.com</EmailCCN>" &
+                                          "<EmailObject2>Referto di §N&amp;C</EmailObject2><EmailBody2>In allegato il referto di §N&amp;C.</EmailBody2>"), "/decmail")
+            frm.TabFiles.SelectedTab = frm.Upload
+            frm.btnAddReady.PerformClick()
+
+            Dim msgs = Answer(Sub() frm.CmdEmail2.PerformClick())
+            Assert.Equal({"Confermare l'invio delle email con Referto in allegato?", $"Referto NON PROTETTO da password per: NERI{u} ANNA", "Processo terminato."}.OrderBy(Function(s) s), msgs.OrderBy(Function(s) s))
+
+            Dim mail = ReceivedMails().Single(Function(m) m.Contains($"{u}.verdi@example.com"))
+            Assert.Contains($"Subject: Referto di LUCA VERDI{u}", mail)
+            Assert.Contains($"Cc: segreteria.{u}@example.com", mail)
+            Assert.Contains($"archivio.{u}@example.com", mail.Substring(mail.IndexOf("X-RcptTo:")))
+            Assert.Contains("Referto_Analisi.pdf", mail)
+            Assert.DoesNotContain(ReceivedMails(), Function(m) m.Contains($"{u}.neri@example.com"))
+            Assert.Equal({neri}, Directory.GetFiles(dir, "*.pdf"))
+        Finally
+            [Stop](dir)
+        End Try
+    End Sub
+
+    Private Shared Function Rows(frm As FtpUpload.MainForm) As String()
+        Return frm.lstCollection.Items.Cast(Of ListViewItem).Select(Function(i) i.Text & "|" & i.SubItems(8).Text).OrderBy(Function(s) s).ToArray()
+    End Function
+
+    Private Shared Sub Protect(pdf As String)
+        Dim plain = File.ReadAllBytes(pdf)
+        Using fs As New FileStream(pdf, FileMode.Create)
+            PdfEncryptor.Encrypt(New PdfReader(plain), fs, True, "pw", "", PdfWriter.ALLOW_PRINTING)
+        End Using
+    End Sub
+
+    Private Shared Function Unique() As String
+        Return Guid.NewGuid().ToString("N").Substring(0, 6).ToUpper()
+    End Function
+End Class
+
+' How the tests start MainForm and answer its windows.
+Friend Module ProgramRun
+    Private Const Hidden = BindingFlags.NonPublic Or BindingFlags.Instance
+
+    ' RefertiWeb.xml pointing the program at the report folder, the local FTP server (the server
+    ' name carries the port, as the program joins it into ftp:// URLs) and the local SMTP server.
+    Public Function ServerSettings(dir As String, Optional ftp As String = "", Optional email As String = "") As String
+        Dim pw = FtpUpload.My.MyProject.Forms.MainForm.EncryptData(FtpPassword)
+        Dim ini = WriteSettings(dir, $"<ServerName>ftp://127.0.0.1:{FtpPort}</ServerName><Username>{FtpUser}</Username><Password>{pw}</Password>" & ftp)
+        File.WriteAllText(ini, File.ReadAllText(ini).Replace("</Settings>", $"<Email><EmailEnabled>true</EmailEnabled><SmtpServer>127.0.0.1</SmtpServer><SmtpPort>{SmtpPort}</SmtpPort>" &
+                                                           $"<EmailSender>laboratorio@example.com</EmailSender>{email}</Email></Settings>"))
+        Return ini
+    End Function
+
+    ' MainForm as the program starts it with these command-line switches.
+    Public Function Start(ini As String, ParamArray switches As String()) As FtpUpload.MainForm
+        SetSwitches(New ObjectModel.ReadOnlyCollection(Of String)(switches))
+        Return LoadMainForm(ini)
+    End Function
+
+    Public Sub [Stop](dir As String)
+        CloseMainForm()
+        SetSwitches(Nothing)
+        Directory.Delete(dir, True)
+    End Sub
+
+    Private Sub SetSwitches(args As ObjectModel.ReadOnlyCollection(Of String))
+        GetType(ApplicationServices.ConsoleApplicationBase).GetProperty("InternalCommandLine", Hidden).SetValue(FtpUpload.My.MyProject.Application, args)
+    End Sub
+
+    ' The user's click on a control without a PerformClick (the tab strip).
+    Public Sub Click(ctl As Control)
+        GetType(Control).GetMethod("OnClick", Hidden).Invoke(ctl, {EventArgs.Empty})
+    End Sub
+
+    ' Runs a job, answering each message box with its first button (Sì / OK) and keeping its
+    ' text; any other modal window is handed to onDialog (closed when there is none).
+    Public Function Answer(job As Action, Optional onDialog As Action(Of Form) = Nothing) As List(Of String)
+        Dim seen As New List(Of String), handled As New HashSet(Of Form)
+        Using t As New Timer With {.Interval = 150}
+            AddHandler t.Tick, Sub()
+                                   For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso x.Visible AndAlso handled.Add(x)).ToList()
+                                       Dim text = f.GetType().GetField("msgbox_text", Hidden)
+                                       If text IsNot Nothing Then
+                                           seen.Add(CStr(text.GetValue(f)))
+                                           CType(f.GetType().GetField("buttons", Hidden).GetValue(f), Button())(0).PerformClick()
+                                       Else
+                                           seen.Add(f.GetType().Name)
+                                           ' posted, so that a dialog it opens is answered by the next tick
+                                           f.BeginInvoke(New MethodInvoker(Sub()
+                                                                               If onDialog Is Nothing Then f.Close() Else onDialog(f)
+                                                                               handled.Remove(f) ' a dialog object may be shown again
+                                                                           End Sub))
+                                       End If
+                                   Next
+                               End Sub
+            t.Start()
+            job()
+        End Using
+        Return seen
+    End Function
+End Module
