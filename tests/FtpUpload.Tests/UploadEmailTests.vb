@@ -37,7 +37,8 @@ Public Class UploadEmailTests
         EnsureFtp() : EnsureSmtp()
         Directory.CreateDirectory(Path.Combine(FtpRoot, "Referti"))
         Try
-            Dim frm = Start(ServerSettings(dir, "<FlagSC>true</FlagSC><DeleteFiles>true</DeleteFiles>",
+            Directory.CreateDirectory(dir & "Archivio")
+            Dim frm = Start(ServerSettings(dir, $"<FlagSC>true</FlagSC><DeleteFiles>true</DeleteFiles><FlagArchPdf>true</FlagArchPdf><PathArchPdf>{dir}Archivio</PathArchPdf>",
                                           "<EmailObject>Referto di §N&amp;C</EmailObject><EmailBody>Gentile §N&amp;C, il referto è online.</EmailBody>"), "/decweb")
             frm.TabFiles.SelectedTab = frm.Upload
             frm.btnAddReady.PerformClick()
@@ -52,6 +53,7 @@ Public Class UploadEmailTests
             Assert.NotEqual("%PDF", Text.Encoding.ASCII.GetString(stored, 0, 4))
             Assert.True(File.Exists(Path.Combine(FtpRoot, $"Referti/2024/0316_16-03-2024_A124_SC_BIANCHI{u}_ANNA.enc")))
             Assert.Empty(Directory.GetFiles(dir, "*.pdf").Concat(Directory.GetFiles(dir, "*.enc")))
+            Assert.Equal(size, New FileInfo(rossi.Replace(dir, dir & "Archivio/")).Length) ' the archive copy
             Assert.Equal(0, frm.lstCollection.Items.Count)
 
             Dim mail = ReceivedMails().Single(Function(m) m.Contains($"{u}@example.com"))
