@@ -87,7 +87,7 @@ Public Class FrmSettings
         ' imposta lo stream da caricare
         xmlDoc.LoadXml("<?xml version='1.0' encoding='UTF-8'?>" & configDoc.ToString)
         ' salva il documento XML su disco
-        xmlDoc.Save(Application.StartupPath & "\RefertiWeb.xml")
+        xmlDoc.Save(MainForm.IniFileName)
         Me.Close()
     End Sub
 
@@ -361,6 +361,7 @@ Public Class FrmSettings
         txtAllegati.Text = fpMain.PathAllegati
         txtPathArch.Text = fpMain.PathArchPdf
         ChkSigned.Checked = fpMain.UploadSigned
+        TxtSigned.Text = fpMain.SignedString
         ChkDeleteFiles.Checked = fpMain.DeleteFiles
         chkDeleteAfterEmail.Checked = fpMain.DeleteAfterEmail
         chkSC.Checked = fpMain.flagSC
