@@ -467,10 +467,15 @@ Partial Public Class MainForm
 
         If File.Exists(PdfPath) Then
             Clipboard.SetText(CreatePdfPassword(Path.GetFileNameWithoutExtension(PdfPath)))
-            ' Mono 6 no longer hands a document to the desktop's opener by itself (mono/mono#19836).
-            If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", """" & PdfPath.Replace("\", "/") & """") Else Process.Start(PdfPath)
+            OpenWithReader(PdfPath)
         End If
 
+    End Sub
+
+    ' Hands a document to the system's PDF reader. Mono 6 no longer does it by itself for a
+    ' document (mono/mono#19836): there the desktop's opener is asked.
+    Private Sub OpenWithReader(fileName As String)
+        If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", """" & fileName.Replace("\", "/") & """") Else Process.Start(fileName)
     End Sub
 
     Private Sub ContextMenuStrip1_Opened(sender As Object, e As EventArgs) Handles ContextMenuStrip1.Opened

@@ -144,7 +144,7 @@ Partial Public Class MainForm
     End Function
 
     Private Sub btnHelp_Click(sender As Object, e As EventArgs) Handles btnHelp.Click
-        Process.Start(IO.Path.Combine(Application.StartupPath, Application.ProductName & ".pdf"))
+        OpenWithReader(IO.Path.Combine(Application.StartupPath, Application.ProductName & ".pdf"))
     End Sub
 
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles CmdPassword.Click
