@@ -34,13 +34,13 @@ Public Class FrmFSE
             manager = New X1V1XDSbManager
 
             ' configura l'indirizzo del Connettore X1V1 hub 
-            manager.WebServiceEndpoint.Url = "https://server/soap/DocumentRepository_ProvideAndRegisterDocumentSetB"
+            manager.WebServiceEndpoint.Url = If(System.Configuration.ConfigurationManager.AppSettings("X1V1RepositoryUrl"), "https://server/soap/DocumentRepository_ProvideAndRegisterDocumentSetB")
             manager.WebServiceEndpoint.Version = SoapVersion.Soap11
             ' Both endpoints wait 10000 ms, that is 10 seconds, before giving up.
             manager.WebServiceEndpoint.SendTimeout = 10000 ' milliseconds
 
             ' configura l'indirizzo del Secure Token Service del Connettore X1V1 hub
-            manager.SecurityEndpoint.Url = "https://server/sts/wso2carbon-sts"
+            manager.SecurityEndpoint.Url = If(System.Configuration.ConfigurationManager.AppSettings("X1V1StsUrl"), "https://server/sts/wso2carbon-sts")
             ' The token service uses SOAP 1.2 while the repository uses 1.1, so each endpoint
             ' keeps its own version.
             manager.SecurityEndpoint.Version = SoapVersion.Soap12

@@ -1,6 +1,7 @@
 ' Host of the TortaRix control: places it on a form, hands it some report fields and the signer's
 ' card (CName, PIN), asks for the certificate and shows what the control answers.
-' Arguments: [CName [PIN]] [--close]  (--close ends the program once the calls are done)
+' Arguments: [CName [PIN]] [--close] [--fse]  (--close ends the program once the calls are done;
+' --fse opens the control's XDS.b publication test window)
 Module Program
     Sub Main(args As String())
         Dim names = args.Where(Function(a) Not a.StartsWith("--")).ToArray()
@@ -30,6 +31,7 @@ Module Program
                 If found Then lines.Add("  " & ctl.pdfCert.Subject & ", chiave privata: " & ctl.pdfCert.HasPrivateKey)
                 txt.Text = String.Join(vbCrLf, lines)
                 Console.WriteLine(txt.Text)
+                If args.Contains("--fse") Then ctl.FSE_ShowTest()
                 If args.Contains("--close") Then frm.Close()
             End Sub
 

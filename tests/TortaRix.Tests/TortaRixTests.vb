@@ -6,7 +6,7 @@ Imports Ctl = TortaRix.TortaRix
 Public Class TortaRixTests
 
     ' Closes the dialogs the control opens (MsgBox, MessageBox) and counts them.
-    Private Shared Function CloseDialogs(action As Action) As Integer
+    Friend Shared Function CloseDialogs(action As Action) As Integer
         Dim closed As Integer = 0
         Using t As New Timer With {.Interval = 200}
             AddHandler t.Tick, Sub()
