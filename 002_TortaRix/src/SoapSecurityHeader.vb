@@ -174,11 +174,10 @@ Public Class SoapSecurityHeader
         End If
 
         writer.WriteStartElement("wsse", "Security", NAMESPACEURI_WSSECURITY_WSSE)
-        ' The qualified name is written as literal text, so it depends on the prefix s being bound
-        ' by the envelope WCF writes around this header.
-        writer.WriteAttributeString("s:mustUnderstand", "1")
-        ' Declaring wsu here lets OnWriteHeaderContents write "wsu:Id" as literal text, and the
-        ' Timestamp copied from reqDoc keeps the same prefix.
+        ' Prefix s with the SOAP 1.1 envelope namespace, as WCF writes the envelope around this header.
+        writer.WriteAttributeString("s", "mustUnderstand", NAMESPACEURI_SOAPENV, "1")
+        ' Declaring wsu here keeps the prefix wsu for the token's wsu:Id and for the Timestamp
+        ' copied from reqDoc.
         writer.WriteXmlnsAttribute("wsu", NAMESPACEURI_WSSECURITY_WSU)
     End Sub
 
@@ -1041,7 +1040,7 @@ Public Class SoapSecurityHeader
 
             writer.WriteAttributeString("EncodingType", "http://docs.oasis-open.org/wss/2004/01/oasis-200401-wss-soap-message-security-1.0#Base64Binary")
             writer.WriteAttributeString("ValueType", "http://docs.oasis-open.org/wss/2004/01/oasis-200401-wss-x509-token-profile-1.0#X509v3")
-            writer.WriteAttributeString("wsu:Id", "cert")
+            writer.WriteAttributeString("wsu", "Id", NAMESPACEURI_WSSECURITY_WSU, "cert")
 
 
             writer.WriteValue(x)

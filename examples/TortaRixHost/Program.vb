@@ -1,7 +1,8 @@
 ' Host of the TortaRix control: places it on a form, hands it some report fields and the signer's
 ' card (CName, PIN), asks for the certificate and shows what the control answers.
 ' Arguments: [CName [PIN]] [--close] [--fse]  (--close ends the program once the calls are done;
-' --fse opens the control's XDS.b publication test window)
+' --fse opens the control's XDS.b publication test window; --doc=URL adds a document signed with
+' the card to the regional document service at URL and queries the patient's documents)
 Module Program
     Sub Main(args As String())
         Dim names = args.Where(Function(a) Not a.StartsWith("--")).ToArray()
@@ -29,6 +30,15 @@ Module Program
                 Next
                 lines.Add("CNS_GetCertificate(" & ctl.CName & ") = " & found)
                 If found Then lines.Add("  " & ctl.pdfCert.Subject & ", chiave privata: " & ctl.pdfCert.HasPrivateKey)
+                Dim docUrl = args.FirstOrDefault(Function(a) a.StartsWith("--doc="))?.Substring(6)
+                If docUrl IsNot Nothing Then
+                    Dim client As New TortaRix.FSE_Telbelia.DocumentClient(New ServiceModel.BasicHttpBinding(), New ServiceModel.EndpointAddress(docUrl))
+                    client.Endpoint.Behaviors.Add(New TortaRix.SecurityBehavior With {.CertCN = ctl.CName, .PinCNS = ctl.PIN, .datiAss = New TortaRix.DatiAssertion With {.addAssertions = True, .action = "C"}})
+                    Dim uri = client.addDocument(New TortaRix.FSE_Telbelia.document With {.document1 = Text.Encoding.UTF8.GetBytes("REF-0001"), .documentName = "REF-0001.pdf"},
+                                                 New TortaRix.FSE_Telbelia.repositoryDocumentURI With {.documentID = "REF-0001", .localNode = "080101", .regionalNode = "080"}, "PAI-0001")
+                    Dim docs = client.queryDocument(New TortaRix.FSE_Telbelia.adHocQuery With {.patientId = New TortaRix.FSE_Telbelia.patientIdentifier With {.extension = "PAI-0001"}})
+                    lines.Add("addDocument = " & uri.documentID & ", queryDocument(PAI-0001) = " & docs.Length & " documenti")
+                End If
                 txt.Text = String.Join(vbCrLf, lines)
                 Console.WriteLine(txt.Text)
                 If args.Contains("--fse") Then ctl.FSE_ShowTest()

@@ -5,7 +5,7 @@
 Imports System.Text
 
 Module Program
-    Private ReadOnly Handlers As Func(Of HttpListenerContext, String, Boolean)() = {AddressOf X1V1.Handle}
+    Private ReadOnly Handlers As Func(Of HttpListenerContext, String, Boolean)() = {AddressOf X1V1.Handle, AddressOf DocumentService.Handle}
 
     Sub Main(args As String())
         Dim port = If(args.Length > 0, args(0), "8090")

@@ -67,16 +67,7 @@ Public Class TortaRixTests
 
     <Fact>
     Public Sub CnsCertificateIsFoundWithItsKey()
-        ' Mono's user store stands in for the card: a throw-away certificate in a store of our own.
-        Dim dir = Path.Combine(Path.GetTempPath(), "trx-cns-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(dir)
-        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", dir)
-        Dim pfx = Path.Combine(dir, "cns.pfx")
-        Run("openssl", $"req -x509 -newkey rsa:2048 -nodes -subj ""/CN=Rossi Mario CNS"" -days 2 -keyout {dir}/k.pem -out {dir}/c.pem", dir)
-        Run("openssl", $"pkcs12 -export -legacy -passout pass:pw -inkey {dir}/k.pem -in {dir}/c.pem -out {pfx}", dir)
-        Run("certmgr", $"-add -c -p pw My {pfx}", dir)
-        Run("certmgr", $"-importKey -c -p pw My {pfx}", dir)
-
+        EnsureCnsStore()
         Dim ctl As New Ctl()
         ctl.CName = "Rossi Mario CNS"
         ctl.PIN = "1234"
@@ -86,7 +77,22 @@ Public Class TortaRixTests
         Dim found As Boolean = True
         Assert.Equal(1, CloseDialogs(Sub() found = ctl.CNS_GetCertificate()))
         Assert.False(found)
-        Directory.Delete(dir, True)
+    End Sub
+
+    ' Mono's user store stands in for the card: a throw-away certificate "Rossi Mario CNS" in a
+    ' store of our own, made once per run (Mono keeps the store's folder once it has read it).
+    Private Shared m_cnsStore As String
+    Friend Shared Sub EnsureCnsStore()
+        If m_cnsStore IsNot Nothing Then Return
+        Dim dir = Path.Combine(Path.GetTempPath(), "trx-cns-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", dir)
+        Dim pfx = Path.Combine(dir, "cns.pfx")
+        Run("openssl", $"req -x509 -newkey rsa:2048 -nodes -subj ""/CN=Rossi Mario CNS"" -days 2 -keyout {dir}/k.pem -out {dir}/c.pem", dir)
+        Run("openssl", $"pkcs12 -export -legacy -passout pass:pw -inkey {dir}/k.pem -in {dir}/c.pem -out {pfx}", dir)
+        Run("certmgr", $"-add -c -p pw My {pfx}", dir)
+        Run("certmgr", $"-importKey -c -p pw My {pfx}", dir)
+        m_cnsStore = dir
     End Sub
 
     Private Shared Sub Run(exe As String, args As String, dir As String)
