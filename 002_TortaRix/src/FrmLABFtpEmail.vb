@@ -638,7 +638,7 @@ Public Class FrmLABFtpEmail
             Dim pwd As Byte() = System.Text.ASCIIEncoding.ASCII.GetBytes("")
             If IsPasswordProtected(OrgFile) Then pwd = System.Text.ASCIIEncoding.ASCII.GetBytes(Password)
             Dim reader As New iTextSharp.text.pdf.PdfReader(OrgFile, pwd)
-            If reader.IsEncrypted() Then iTextSharp.text.pdf.PdfReader.unethicalreading = True
+            If reader.IsEncrypted() Then iTextSharp.text.pdf.PdfReader.AllowOpenWithFullPermissions = True
 
             ' creo uno stamper che firma il documento
             Dim fos As New IO.FileStream(DestFile, IO.FileMode.Create)
@@ -650,7 +650,7 @@ Public Class FrmLABFtpEmail
             appe.Reason = ""
             appe.Location = ""
             appe.SignatureCreator = CertCN
-            appe.SignatureRenderingMode = iTextSharp.text.pdf.PdfSignatureAppearance.RenderingMode.DESCRIPTION
+            appe.Render = iTextSharp.text.pdf.PdfSignatureAppearance.SignatureRender.Description
 
             ' eseguo la firma vera e propria
             iTextSharp.text.pdf.security.MakeSignature.SignDetached(appe, pks, chain, Nothing, Nothing, Nothing, 0, iTextSharp.text.pdf.security.CryptoStandard.CADES)
@@ -699,7 +699,7 @@ Public Class FrmLABFtpEmail
         OrgFile = nomeFile
         data = System.Text.ASCIIEncoding.ASCII.GetBytes(Password)
         Myreader = New iTextSharp.text.pdf.PdfReader(OrgFile, data)
-        If Myreader.IsEncrypted() Then iTextSharp.text.pdf.PdfReader.unethicalreading = True
+        If Myreader.IsEncrypted() Then iTextSharp.text.pdf.PdfReader.AllowOpenWithFullPermissions = True
         TempFile = IO.Path.GetDirectoryName(OrgFile) & "\" & IO.Path.GetFileNameWithoutExtension(OrgFile) & ".tmp"
         If IO.File.Exists(TempFile) Then IO.File.Delete(TempFile)
         fos = New IO.FileStream(TempFile, IO.FileMode.Create, IO.FileAccess.Write)
@@ -774,7 +774,7 @@ Public Class FrmLABFtpEmail
             Dim certenchash = sha256.ComputeHash(cert.RawData)
 
             Dim essCertIdv2 = New EssCertIDv2(
-             New Org.BouncyCastle.Asn1.X509.AlgorithmIdentifier("2.16.840.1.101.3.4.2.1"),
+             New Org.BouncyCastle.Asn1.X509.AlgorithmIdentifier(New DerObjectIdentifier("2.16.840.1.101.3.4.2.1")),
              certenchash)
 
             Dim signingCertificateV2 = New SigningCertificateV2(New EssCertIDv2() {essCertIdv2})
@@ -796,10 +796,9 @@ Public Class FrmLABFtpEmail
             Dim certChain As Org.BouncyCastle.X509.X509Certificate = Org.BouncyCastle.Security.DotNetUtilities.FromX509Certificate(cert)
             cmsGen.MyAddSigner(rsaCsp, certChain, Pkcs.PkcsObjectIdentifiers.RsaEncryption.Id, "2.16.840.1.101.3.4.2.1", attrval, Nothing)
 
-            Dim chain As New ArrayList()
+            Dim chain As New List(Of Org.BouncyCastle.X509.X509Certificate)
             chain.Add(certChain)
-            Dim storeParameters As Org.BouncyCastle.X509.Store.X509CollectionStoreParameters = New Org.BouncyCastle.X509.Store.X509CollectionStoreParameters(chain)
-            Dim store As Org.BouncyCastle.X509.Store.IX509Store = Org.BouncyCastle.X509.Store.X509StoreFactory.Create("CERTIFICATE/COLLECTION", storeParameters)
+            Dim store = Org.BouncyCastle.Utilities.Collections.CollectionUtilities.CreateStore(chain)
             cmsGen.AddCertificates(store)
 
             Dim myFile As New IO.FileInfo(NomeFile)
@@ -1346,7 +1345,7 @@ Err_Array2File:
 
             Dim pwd As Byte() = System.Text.ASCIIEncoding.ASCII.GetBytes(oldPassword)
             Dim PdfDoc2 As New iTextSharp.text.pdf.PdfReader(fs, pwd)
-            If PdfDoc2.IsEncrypted() Then iTextSharp.text.pdf.PdfReader.unethicalreading = True
+            If PdfDoc2.IsEncrypted() Then iTextSharp.text.pdf.PdfReader.AllowOpenWithFullPermissions = True
             iTextSharp.text.pdf.PdfEncryptor.Encrypt(PdfDoc2, fsTemp, True, pdfPassword, "", iTextSharp.text.pdf.PdfWriter.AllowPrinting Or iTextSharp.text.pdf.PdfWriter.AllowScreenReaders)
             fs.Close()
             fsTemp.Close()
