@@ -643,6 +643,7 @@ Public Class FrmLABFtpEmail
             ' creo uno stamper che firma il documento
             Dim fos As New IO.FileStream(DestFile, IO.FileMode.Create)
             Dim stamper As iTextSharp.text.pdf.PdfStamper = iTextSharp.text.pdf.PdfStamper.CreateSignature(reader, fos, Nothing)
+            If reader.IsEncrypted() Then stamper.SetEncryption(True, Password, "", iTextSharp.text.pdf.PdfWriter.AllowPrinting Or iTextSharp.text.pdf.PdfWriter.AllowScreenReaders)
 
 
             ' configuro l'aspetto della firma
@@ -654,6 +655,7 @@ Public Class FrmLABFtpEmail
 
             ' eseguo la firma vera e propria
             iTextSharp.text.pdf.security.MakeSignature.SignDetached(appe, pks, chain, Nothing, Nothing, Nothing, 0, iTextSharp.text.pdf.security.CryptoStandard.CADES)
+            fos.Close()
 
             ' cancello il file non firmato
             Dim appo As Boolean
@@ -704,6 +706,7 @@ Public Class FrmLABFtpEmail
         If IO.File.Exists(TempFile) Then IO.File.Delete(TempFile)
         fos = New IO.FileStream(TempFile, IO.FileMode.Create, IO.FileAccess.Write)
         stamper = New iTextSharp.text.pdf.PdfStamper(Myreader, fos)
+        If Myreader.IsEncrypted() Then stamper.SetEncryption(True, Password, "", iTextSharp.text.pdf.PdfWriter.AllowPrinting Or iTextSharp.text.pdf.PdfWriter.AllowScreenReaders)
 
         tb = iTextSharp.text.pdf.BaseFont.CreateFont(iTextSharp.text.pdf.BaseFont.HELVETICA, iTextSharp.text.pdf.BaseFont.CP1252, iTextSharp.text.pdf.BaseFont.NOT_EMBEDDED)
 
@@ -718,6 +721,7 @@ Public Class FrmLABFtpEmail
         Next
 
         stamper.Close()
+        fos.Close()
         Myreader.Close()
         IO.File.Delete(OrgFile)
         Rename(TempFile, OrgFile)
@@ -961,6 +965,7 @@ Err_Array2File:
             frm.Text = myFileName
             frm.PdfReader.src = myFileName
             Clipboard.SetText(CreatePdfPassword(System.IO.Path.GetFileNameWithoutExtension(myFileName)))
+            SetPdfModule(myFileName)
             frm.Show()
         End If
     End Sub
@@ -981,8 +986,20 @@ Err_Array2File:
             frm.Text = myFileName
             frm.PdfReader.src = myFileName
             Clipboard.SetText(CreatePdfPassword(System.IO.Path.GetFileNameWithoutExtension(myFileName)))
+            SetPdfModule(myFileName)
             frm.Show()
         End If
+    End Sub
+
+    ' FrmPDF works on ModCNS_PDF's values: it gets this form's settings and the report's password.
+    Private Sub SetPdfModule(ByVal myFileName As String)
+        m_CNS_CName = CName
+        m_CNS_Pin = PIN
+        m_CNS_SignedString = SignedString
+        PDF_FlagSignText = flagSignText
+        m_PDF_SignText = signText
+        m_PDF_PathAllegati = PathAllegati
+        m_PDF_Password = CreatePdfPassword(System.IO.Path.GetFileNameWithoutExtension(myFileName))
     End Sub
 
     Private Sub LstPDF_SelectedIndexChanged_1(sender As Object, e As EventArgs) Handles LstPDF.SelectedIndexChanged
@@ -1200,7 +1217,7 @@ Err_Array2File:
                     InputFile = System.IO.Path.GetFileNameWithoutExtension(InputFile)
                 End If
 
-                Dim TrgOut As String = Me.txtPdfPath.Text & fileName & ".pd"
+                Dim TrgOut As String = Me.txtPdfPath.Text & fileName & ".pdf"
                 InputFile = Me.txtPdfPath.Text & InputFile & "_+" & CStr(offset + openFileDialog1.FileNames.Length) & ".pdf"
 
                 Dim f As New List(Of String)
@@ -1290,7 +1307,7 @@ Err_Array2File:
             Return
         End If
 
-        Dim appo As Boolean = PasswordMng(Me.LstPDF.SelectedItems(0).SubItems(9).Text)
+        Dim appo As Boolean = PasswordMng(Me.txtPdfPath.Text & Me.LstPDF.SelectedItems(0).SubItems(9).Text)
     End Sub
     Public Function PasswordMng(ByVal InputPdf As String) As Boolean
 
@@ -1414,7 +1431,7 @@ Err_Array2File:
             Dim reader As New iTextSharp.text.pdf.PdfReader(pdfFullname)
             reader.Close()
             Return False
-        Catch e As iTextSharp.text.exceptions.BadPasswordException
+        Catch e As iTextSharp.text.pdf.BadPasswordException
             Return True
         End Try
     End Function

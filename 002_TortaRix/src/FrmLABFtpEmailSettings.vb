@@ -69,9 +69,7 @@ Public Class FrmLABFtpEmailSettings
         ' XDocument.ToString leaves out the XML declaration, so it is added here and the text is
         ' parsed again so the saved file starts with a UTF-8 declaration.
         Txml.LoadXml("<?xml version='1.0' encoding='UTF-8'?>" & Doc.ToString)
-        ' CurDir() is the process working directory, so the file lands wherever the program was
-        ' started from, not always beside the executable.
-        Txml.Save(CurDir() & "\RefertiWeb.xml")
+        Txml.Save(MainForm.IniFileName)
 
         Me.Close()
     End Sub

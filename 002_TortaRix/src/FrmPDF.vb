@@ -50,7 +50,7 @@ Public Class FrmPDF
         ' gives C:\Ref\r1_F.pdf.
         If PDF_FlagSignText Then
             'se richiesto aggiunge il testo di firma sul referto
-            pdfSign = PDF_AddTextSign(pdfSign & ".pdf", PWstr, m_PDF_SignText)
+            pdfSign = PDF_AddTextSign(pdfSign, PWstr, m_PDF_SignText)
             ' An empty result means stamping failed; the cursor is reset before leaving.
             If pdfSign = "" Then
                 MsgBox("Errore su apposizione testo di firma sul referto!")
@@ -63,8 +63,8 @@ Public Class FrmPDF
         If PDF_SignWithSC(pdfSign, PWstr, m_CNS_Cert, m_CNS_CName) Then
             ' Retitling to the signed path makes the password and attach buttons refuse further
             ' changes.
-            Me.Text = pdfSign & m_CNS_SignedString & ".pdf"
-            PdfReader.src = pdfSign & m_CNS_SignedString & ".pdf"
+            Me.Text = pdfSign.Replace(".tmp", "") & m_CNS_SignedString & ".pdf"
+            PdfReader.src = Me.Text
             PdfReader.Refresh()
         Else
             MsgBox("Errore inaspettato durante la firma del file .... ")

@@ -220,7 +220,7 @@ Module ModCNS_PDF
             Dim reader As New PdfReader(pdfFullname)
             reader.Close()
             Return False
-        Catch ex As text.exceptions.BadPasswordException
+        Catch ex As BadPasswordException
             Return True
         Catch ex As Exception
             Return False
@@ -247,6 +247,7 @@ Module ModCNS_PDF
 
             Dim fstream As New System.IO.FileStream(signedPdfFilePath, System.IO.FileMode.Create)
             Dim pdfStamp As PdfStamper = PdfStamper.CreateSignature(inputReader, fstream, Nothing)
+            If inputReader.IsEncrypted Then pdfStamp.SetEncryption(True, Password, "", PdfWriter.ALLOW_PRINTING Or PdfWriter.ALLOW_SCREENREADERS)
 
             Dim signatureAppearance As PdfSignatureAppearance = pdfStamp.SignatureAppearance
 
@@ -259,6 +260,7 @@ Module ModCNS_PDF
 
             iTextSharp.text.pdf.security.MakeSignature.SignDetached(signatureAppearance,
                                                        signature, chain, Nothing, Nothing, Nothing, 0, iTextSharp.text.pdf.security.CryptoStandard.CADES)
+            fstream.Close()
 
 
             If pdfFilePath.Contains(".tmp.pdf") Then
@@ -338,6 +340,7 @@ Module ModCNS_PDF
             If File.Exists(dest) Then File.Delete(dest)
             Dim stream As New FileStream(dest, FileMode.Create, FileAccess.Write)
             Dim stamper As New PdfStamper(reader, stream)
+            If reader.IsEncrypted Then stamper.SetEncryption(True, Password, "", PdfWriter.ALLOW_PRINTING Or PdfWriter.ALLOW_SCREENREADERS)
             Dim bf As BaseFont = BaseFont.CreateFont(BaseFont.HELVETICA, BaseFont.CP1252, BaseFont.NOT_EMBEDDED)
             Dim cb As PdfContentByte
             Dim i As Integer = 0
@@ -352,6 +355,7 @@ Module ModCNS_PDF
                 System.Threading.Interlocked.Increment(i)
             End While
             stamper.Close()
+            stream.Close()
             reader.Close()
             Return nomeFile & ".tmp"
 
