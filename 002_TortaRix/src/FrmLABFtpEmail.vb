@@ -1399,7 +1399,7 @@ Err_Array2File:
     End Function
 
     Private Sub txtPdfPath_TextChanged(sender As Object, e As EventArgs) Handles txtPdfPath.TextChanged
-        If Not Mid(txtPdfPath.Text, txtPdfPath.Text.Length, 1) = "\" Then txtPdfPath.Text = txtPdfPath.Text & "\"
+        If Not Mid(txtPdfPath.Text, txtPdfPath.Text.Length, 1) = IO.Path.DirectorySeparatorChar Then txtPdfPath.Text = txtPdfPath.Text & IO.Path.DirectorySeparatorChar
     End Sub
 
     Private Sub ApriConPDFReaderToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ApriConPDFReaderToolStripMenuItem.Click

@@ -158,6 +158,7 @@ Public Class FrmLABFtpEmailSettings
             txtFTPUsername.Text = .FtpUsername
             txtFTPPassword.Text = .FtpPassword
             TxtPdfFolder.Text = .PdfPath
+            TxtSigned.Text = .SignedString
             txtAllegati.Text = .PathAllegati
             ChkSigned.Checked = .UploadSigned
             ChkDeleteFiles.Checked = .DeleteFiles

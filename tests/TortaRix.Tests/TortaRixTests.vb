@@ -68,7 +68,7 @@ Public Class TortaRixTests
     <Fact>
     Public Sub CnsCertificateIsFoundWithItsKey()
         ' Mono's user store stands in for the card: a throw-away certificate in a store of our own.
-        Dim dir = Path.Combine(Path.GetTempPath(), "trx-cns-" & Guid.NewGuid().ToString("N"))
+        Dim dir = LabFormsTests.CertHome()
         Directory.CreateDirectory(dir)
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", dir)
         Dim pfx = Path.Combine(dir, "cns.pfx")

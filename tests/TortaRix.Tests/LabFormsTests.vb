@@ -1,0 +1,309 @@
+Imports System.IO
+Imports System.Reflection
+Imports iTextSharp.text
+Imports iTextSharp.text.pdf
+Imports TortaRix
+
+' The forms share module values and Mono's certificate store; they run one test at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Public Class LabFormsTests
+    Private Const A As String = "ROSSI_MARIO_RSSMRA80A01H501U_15-03-2024_A123__mario.rossi@example.com_3331234567.pdf"
+    Private Const B As String = "BIANCHI_ANNA_BNCNNA75B41F205X_16-03-2024_A124_SC__3339876543.pdf"
+    Private Const NotEnabled As String = "Funzione non abilitata ... contattare GalreTix!"
+    Private Shared ReadOnly Cns As String = AddCnsCertificate()
+
+    ' Answers the modal dialogs in turn: a button's text, text for an InputBox (then OK), a file
+    ' name for the file dialog (then Open), or an Action(Of Form). Gives back each dialog's message.
+    Private Shared Function Answer(action As Action, ParamArray answers() As Object) As List(Of String)
+        Dim shown As New List(Of String), seen As New HashSet(Of Form)
+        Using t As New Timer With {.Interval = 150}
+            AddHandler t.Tick,
+                Sub()
+                    For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso x.Visible AndAlso Not seen.Contains(x)).ToList()
+                        seen.Add(f)
+                        Dim msg = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                        shown.Add(If(msg IsNot Nothing, CStr(msg.GetValue(f)), If(f.Controls.OfType(Of TextBox).Any(), f.Controls.OfType(Of Label).First().Text, f.Text)))
+                        Dim a = If(shown.Count <= answers.Length, answers(shown.Count - 1), Nothing)
+                        Dim buttons = f.Controls.OfType(Of Button)()
+                        If a Is Nothing Then
+                            f.Close()
+                        ElseIf TypeOf a Is Action(Of Form) Then
+                            CType(a, Action(Of Form))(f)
+                        ElseIf buttons.Any(Function(b) b.Text = CStr(a)) Then
+                            buttons.First(Function(b) b.Text = CStr(a)).PerformClick()
+                        Else
+                            Dim owner = f.GetType().GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(f)
+                            Dim box As Control = If(owner Is Nothing, f.Controls.OfType(Of TextBox).First(), GetType(FileDialog).GetField("fileNameComboBox", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(owner))
+                            box.Text = CStr(a)
+                            buttons.First(Function(b) b.Text = "OK" OrElse b.Text = "Open").PerformClick()
+                        End If
+                    Next
+                End Sub
+            t.Start()
+            action()
+        End Using
+        Return shown
+    End Function
+
+    ' Mono reads the user store under the first XDG_CONFIG_HOME it sees and keeps it, so every test
+    ' of the process that needs the card uses one throw-away store.
+    Friend Shared Function CertHome() As String
+        Dim home = Path.Combine(Path.GetTempPath(), "trx-cns-")
+        Dim cfg = Environment.GetEnvironmentVariable("XDG_CONFIG_HOME")
+        If cfg Is Nothing OrElse Not cfg.StartsWith(home) Then cfg = home & Guid.NewGuid().ToString("N")
+        Directory.CreateDirectory(cfg)
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", cfg)
+        Return cfg
+    End Function
+
+    ' Mono's user store stands in for the card: a throw-away certificate with its key.
+    Private Shared Function AddCnsCertificate() As String
+        Dim cn = "Lab Firma " & Guid.NewGuid().ToString("N").Substring(0, 8)
+        CertHome()
+        Dim dir = Path.Combine(Path.GetTempPath(), "lab-cns-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Dim psi As New ProcessStartInfo("bash", "-c ""openssl req -x509 -newkey rsa:2048 -nodes -subj '/CN=" & cn & "' -days 2 -keyout k.pem -out c.pem" &
+            " && openssl pkcs12 -export -legacy -passout pass:pw -inkey k.pem -in c.pem -out c.pfx && certmgr -add -c -p pw My c.pfx && certmgr -importKey -c -p pw My c.pfx""") With
+            {.UseShellExecute = False, .WorkingDirectory = dir, .RedirectStandardOutput = True, .RedirectStandardError = True}
+        Using p = Process.Start(psi)
+            p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            If p.ExitCode <> 0 Then Throw New Exception(p.StandardError.ReadToEnd())
+        End Using
+        Directory.Delete(dir, True)
+        Return cn
+    End Function
+
+    Private Shared Sub MakePdf(fileName As String, text As String)
+        Using fs As New FileStream(fileName, FileMode.Create)
+            Dim doc As New Document()
+            PdfWriter.GetInstance(doc, fs)
+            doc.Open()
+            doc.Add(New Paragraph(text))
+            doc.Close()
+        End Using
+    End Sub
+
+    ' A report folder (with Allegati/allegato.pdf) and its RefertiWeb.xml; the form, as a host
+    ' creates and shows it.
+    Private Shared Function NewLab(extra As String, ParamArray reports() As String) As FrmLABFtpEmail
+        Dim dir = Path.Combine(Path.GetTempPath(), "lab-" & Guid.NewGuid().ToString("N")) & "/"
+        Directory.CreateDirectory(dir & "Allegati")
+        MakePdf(dir & "Allegati/allegato.pdf", "Allegato")
+        For Each r In reports
+            MakePdf(dir & r, r)
+        Next
+        File.WriteAllText(dir & "RefertiWeb.xml", $"<Settings><Ftp><ServerName>ftp://127.0.0.1:{FtpPort}</ServerName><Username>{FtpUser}</Username>" &
+            $"<PdfPath>{dir}</PdfPath><PathAllegati>{dir}Allegati/</PathAllegati><SignedString>_F</SignedString><UploadSigned>false</UploadSigned>" &
+            $"<DigitalSign>true</DigitalSign><PartIVA>01234567890</PartIVA></Ftp><CNS><CName>{Cns}</CName><FlagText>true</FlagText>" &
+            $"<SignText>Firmato digitalmente da </SignText></CNS>{extra}</Settings>")
+        Dim frm As New FrmLABFtpEmail With {.IniFileName = dir & "RefertiWeb.xml"}
+        frm.Show()
+        frm.FtpPassword = FtpPassword
+        Return frm
+    End Function
+
+    Private Shared Sub Done(frm As FrmLABFtpEmail)
+        For Each f In Application.OpenForms.OfType(Of FrmPDF).ToList()
+            f.Dispose()
+        Next
+        frm.Close()
+        Directory.Delete(frm.PdfPath, True)
+    End Sub
+
+    Private Shared Function IsProtected(file As String) As Boolean
+        Try
+            Call New PdfReader(file).Close()
+            Return False
+        Catch ex As BadPasswordException
+            Return True
+        End Try
+    End Function
+
+    ' The text of the first page's content, after checking the file's one signature.
+    Private Shared Function SignedText(file As String, password As String) As String
+        Dim reader As New PdfReader(file, Text.Encoding.ASCII.GetBytes(password))
+        Dim names = reader.AcroFields.GetSignatureNames()
+        Assert.Equal(1, names.Count)
+        Assert.True(reader.AcroFields.VerifySignature(names(0)).Verify())
+        Return Text.Encoding.GetEncoding(1252).GetString(reader.GetPageContent(1))
+    End Function
+
+    Private Shared Sub Pick(lst As ListView, name As String)
+        lst.SelectedItems.Clear()
+        lst.Items.Cast(Of ListViewItem).First(Function(i) i.SubItems(9).Text = name).Selected = True
+    End Sub
+
+    Private Shared Sub DoubleClick(lst As ListView, name As String)
+        Pick(lst, name)
+        GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lst, {EventArgs.Empty})
+    End Sub
+
+    <Fact>
+    Public Sub LabFormProtectsAndSignsTheCheckedReports()
+        Dim frm = NewLab("", A, B)
+        Dim dir = frm.PdfPath
+        Try
+            Assert.Equal(2, frm.LstPDF.Items.Count)
+            Assert.Equal({NotEnabled}, Answer(Sub() frm.CmdSign.PerformClick(), "OK"))
+            Assert.Equal({NotEnabled}, Answer(Sub() frm.CmdPassword.PerformClick(), "OK"))
+            frm.fDecPdf = True
+            frm.btnChkAll.PerformClick()
+            Assert.True(frm.LstPDF.Items.Cast(Of ListViewItem).All(Function(i) i.Checked))
+            frm.btnUnchkAll.PerformClick()
+            Assert.Equal({"Selezionare i files da firmare ... "}, Answer(Sub() frm.CmdSign.PerformClick(), "OK"))
+
+            frm.LstPDF.Items.Cast(Of ListViewItem).First(Function(i) i.SubItems(9).Text = A).Checked = True
+            Answer(Sub() frm.CmdPassword.PerformClick(), "Yes", "OK")
+            Dim pw = frm.CreatePdfPassword(A)
+            Assert.True(IsProtected(dir & A))
+
+            frm.btnChkAll.PerformClick()
+            Assert.Single(Answer(Sub() frm.CmdSign.PerformClick(), "Yes"))
+            Assert.False(File.Exists(dir & A) OrElse File.Exists(dir & B))
+            ' the protected report stays protected; both carry the signature text
+            Assert.True(IsProtected(dir & A.Replace(".pdf", "_F.pdf")))
+            Assert.Contains("Firmato digitalmente da " & Cns, SignedText(dir & A.Replace(".pdf", "_F.pdf"), pw))
+            Assert.Contains("Firmato digitalmente da " & Cns, SignedText(dir & B.Replace(".pdf", "_F.pdf"), ""))
+        Finally
+            Done(frm)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub LabFormContextMenuWorksOnTheSelectedReport()
+        Dim frm = NewLab("", A, B)
+        Dim dir = frm.PdfPath
+        Try
+            Pick(frm.LstPDF, A)
+            Assert.Equal({NotEnabled}, Answer(Sub() frm.ProteggiRefertoConPaswordToolStripMenuItem.PerformClick(), "OK"))
+            frm.fDecPdf = True
+            Dim shown = Answer(Sub() frm.ProteggiRefertoConPaswordToolStripMenuItem.PerformClick(), "OK", "OK")
+            Assert.Equal("Il documento è ora protetto dalla Password: " & frm.CreatePdfPassword(A.Replace(".pdf", "")), shown(1))
+            Assert.True(IsProtected(dir & A))
+            Assert.Equal({"Pdf protetto da Password ... non modificabile!"}, Answer(Sub() frm.AggiungiAllegatoPDFToolStripMenuItem.PerformClick(), "OK"))
+
+            Pick(frm.LstPDF, B)
+            Answer(Sub() frm.AggiungiAllegatoPDFToolStripMenuItem.PerformClick(), frm.PathAllegati & "allegato.pdf", "Yes", "OK")
+            Assert.False(File.Exists(dir & B))
+            Assert.Equal(2, New PdfReader(dir & B.Replace(".pdf", "_+1.pdf")).NumberOfPages)
+
+            Pick(frm.LstPDF, A)
+            Answer(Sub() frm.EliminaToolStripMenuItem.PerformClick(), "Yes")
+            Assert.False(File.Exists(dir & A))
+            Assert.Equal({B.Replace(".pdf", "_+1.pdf")}, frm.LstPDF.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(9).Text))
+        Finally
+            Done(frm)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub LabFormUploadsAndMailsTheProcessedReports()
+        EnsureFtp()
+        EnsureSmtp()
+        Dim id = Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim a1 = A.Replace("mario.rossi@", "mario.rossi." & id & "@"), b1 = B.Replace("_SC__", "_SC_anna." & id & "@example.com_")
+        Dim frm = NewLab($"<Email><EmailEnabled>true</EmailEnabled><SmtpServer>127.0.0.1</SmtpServer><SmtpPort>{SmtpPort}</SmtpPort>" &
+                         $"<EmailSender>lab@example.com</EmailSender><EmailObject>Notifica {id}</EmailObject><EmailBody>Referto pronto</EmailBody>" &
+                         $"<EmailObject2>Referto {id}</EmailObject2><EmailBody2>Referto allegato</EmailBody2></Email>", a1, b1)
+        Dim dir = frm.PdfPath
+        Dim encName = $"RSSMRA80A01H501U_15-03-2024_A123_--_ROSSI_MARIO.enc"
+        Try
+            frm.PasswordAssign(dir & a1, "", frm.CreatePdfPassword(a1))
+            frm.TabFiles.SelectedTab = frm.Upload
+            frm.btnAddReady.PerformClick()
+            Assert.Equal(2, frm.lstCollection.Items.Count)
+            Assert.Equal({NotEnabled}, Answer(Sub() frm.btnUpload.PerformClick(), "OK"))
+            Assert.Equal({NotEnabled}, Answer(Sub() frm.CmdEmail2.PerformClick(), "OK"))
+            frm.fGosanital = True
+            frm.fDecWeb = True
+            frm.fDecMail = True
+
+            ' encrypted, under the year's folder, with a notification to each patient
+            Directory.CreateDirectory(Path.Combine(FtpRoot, "Referti/2024"))
+            File.Delete(Path.Combine(FtpRoot, "Referti/2024", encName))
+            Dim shown = Answer(Sub() frm.btnUpload.PerformClick(), "Yes", "OK")
+            Assert.Equal("Upload di 2 File(s) terminato con successo! ", shown.Last())
+            Dim enc = File.ReadAllBytes(Path.Combine(FtpRoot, "Referti/2024", encName))
+            Assert.Equal(File.ReadAllBytes(dir & a1.Replace(".pdf", ".enc")), enc)
+            Assert.NotEqual(File.ReadAllBytes(dir & a1).Take(8), enc.Take(8))
+            Assert.Equal(2, ReceivedMails().Where(Function(m) m.Contains("Subject: Notifica " & id)).Count())
+
+            ' GoSanital: the report itself under its plain name
+            frm.goSanital = True
+            frm.ChkEmail.Checked = False
+            Answer(Sub() frm.btnUpload.PerformClick(), "Yes", "OK")
+            Assert.Equal(File.ReadAllBytes(dir & b1), File.ReadAllBytes(Path.Combine(FtpRoot, $"ANNA_BIANCHI_BNCNNA75B41F205X_anna.{id}@example.com_REFERTOMEDICO_01234567890.pdf")))
+
+            ' only the protected report goes out, attached; it then leaves the folder
+            shown = Answer(Sub() frm.CmdEmail2.PerformClick(), "Yes", "OK", "OK")
+            Assert.Contains("Referto NON PROTETTO da password per: BIANCHI ANNA", shown)
+            Dim mails = ReceivedMails().Where(Function(m) m.Contains("Subject: Referto " & id)).ToList()
+            Assert.Single(mails)
+            Assert.Contains("mario.rossi." & id & "@example.com", mails(0))
+            Assert.Contains("Referto_Analisi.pdf", mails(0))
+            Assert.False(File.Exists(dir & a1))
+            Assert.True(File.Exists(dir & b1))
+        Finally
+            Done(frm)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SettingsDialogSavesWhereTheFormReadsThem()
+        Dim frm = NewLab("")
+        Try
+            Dim before = ""
+            Answer(Sub() frm.btnSettings.PerformClick(),
+                   New Action(Of Form)(Sub(f)
+                                           Dim s = CType(f, FrmLABFtpEmailSettings)
+                                           before = s.txtFTPServer.Text
+                                           s.txtFTPServer.Text = "ftp://127.0.0.1:2122"
+                                           s.txtFTPPassword.Text = "nuova-pw"
+                                           s.btnOk.PerformClick()
+                                       End Sub))
+            Assert.Equal($"ftp://127.0.0.1:{FtpPort}", before)
+            Assert.Equal("ftp://127.0.0.1:2122", frm.txtFTPServer.Text)
+            Dim xml = XElement.Load(frm.IniFileName)
+            Assert.Equal("ftp://127.0.0.1:2122", xml.<Ftp>.<ServerName>.Value)
+            Assert.Equal("_F", xml.<Ftp>.<SignedString>.Value)
+            Assert.NotEqual("nuova-pw", xml.<Ftp>.<Password>.Value)
+            Assert.Equal("nuova-pw", frm.FtpPassword)
+            Assert.Equal(Cns, frm.CName)
+        Finally
+            Done(frm)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PdfViewerSignsProtectsAndAttaches()
+        Dim host As New Global.TortaRix.TortaRix() With {.PDF_PasswordEnabled = True}
+        Dim frm = NewLab("", A, B)
+        Dim dir = frm.PdfPath
+        Try
+            DoubleClick(frm.LstPDF, A)
+            Dim pdf = Application.OpenForms.OfType(Of FrmPDF).Last()
+            Dim pw = frm.CreatePdfPassword(A.Replace(".pdf", ""))
+            Answer(Sub() pdf.btnPw.PerformClick(), "OK", "OK")
+            Assert.True(IsProtected(dir & A))
+            Dim shown = Answer(Sub() pdf.btnSign.PerformClick(), "Yes", "OK")
+            Assert.Equal({"Conferma apposizione firma digitale?", "Digitare l'attuale Password di protezione"}, shown)
+            Dim signed = dir & A.Replace(".pdf", "_F.pdf")
+            Assert.True(File.Exists(pdf.Text) AndAlso File.Exists(signed) AndAlso IsProtected(signed))
+            Assert.EndsWith(A.Replace(".pdf", "_F.pdf"), pdf.Text)
+            Assert.Contains("Firmato digitalmente da " & Cns, SignedText(signed, pw))
+            Assert.Equal({"Documento firmato .. l'aggiunta della password invaliderebbe la firma!!"}, Answer(Sub() pdf.btnPw.PerformClick(), "OK"))
+
+            DoubleClick(frm.LstPDF, B)
+            pdf = Application.OpenForms.OfType(Of FrmPDF).Last()
+            Answer(Sub() pdf.btnAllega.PerformClick(), frm.PathAllegati & "allegato.pdf", "Yes", "OK")
+            Assert.EndsWith(B.Replace(".pdf", "_+1.pdf"), pdf.Text)
+            Assert.Equal(2, New PdfReader(dir & B.Replace(".pdf", "_+1.pdf")).NumberOfPages)
+            pdf.btnEsc.PerformClick()
+            Assert.False(pdf.Visible)
+        Finally
+            Done(frm)
+        End Try
+    End Sub
+End Class
