@@ -11,7 +11,7 @@ Public Class LabFormsTests
     Private Const A As String = "ROSSI_MARIO_RSSMRA80A01H501U_15-03-2024_A123__mario.rossi@example.com_3331234567.pdf"
     Private Const B As String = "BIANCHI_ANNA_BNCNNA75B41F205X_16-03-2024_A124_SC__3339876543.pdf"
     Private Const NotEnabled As String = "Funzione non abilitata ... contattare GalreTix!"
-    Private Shared ReadOnly Cns As String = AddCnsCertificate()
+    Private Shared ReadOnly CnsName As New Lazy(Of String)(AddressOf AddCnsCertificate)
 
     ' Answers the modal dialogs in turn: a button's text, text for an InputBox (then OK), a file
     ' name for the file dialog (then Open), or an Action(Of Form). Gives back each dialog's message.
@@ -96,7 +96,7 @@ Public Class LabFormsTests
         Next
         File.WriteAllText(dir & "RefertiWeb.xml", $"<Settings><Ftp><ServerName>ftp://127.0.0.1:{FtpPort}</ServerName><Username>{FtpUser}</Username>" &
             $"<PdfPath>{dir}</PdfPath><PathAllegati>{dir}Allegati/</PathAllegati><SignedString>_F</SignedString><UploadSigned>false</UploadSigned>" &
-            $"<DigitalSign>true</DigitalSign><PartIVA>01234567890</PartIVA></Ftp><CNS><CName>{Cns}</CName><FlagText>true</FlagText>" &
+            $"<DigitalSign>true</DigitalSign><PartIVA>01234567890</PartIVA></Ftp><CNS><CName>{CnsName.Value}</CName><FlagText>true</FlagText>" &
             $"<SignText>Firmato digitalmente da </SignText></CNS>{extra}</Settings>")
         Dim frm As New FrmLABFtpEmail With {.IniFileName = dir & "RefertiWeb.xml"}
         frm.Show()
@@ -164,8 +164,8 @@ Public Class LabFormsTests
             Assert.False(File.Exists(dir & A) OrElse File.Exists(dir & B))
             ' the protected report stays protected; both carry the signature text
             Assert.True(IsProtected(dir & A.Replace(".pdf", "_F.pdf")))
-            Assert.Contains("Firmato digitalmente da " & Cns, SignedText(dir & A.Replace(".pdf", "_F.pdf"), pw))
-            Assert.Contains("Firmato digitalmente da " & Cns, SignedText(dir & B.Replace(".pdf", "_F.pdf"), ""))
+            Assert.Contains("Firmato digitalmente da " & CnsName.Value, SignedText(dir & A.Replace(".pdf", "_F.pdf"), pw))
+            Assert.Contains("Firmato digitalmente da " & CnsName.Value, SignedText(dir & B.Replace(".pdf", "_F.pdf"), ""))
         Finally
             Done(frm)
         End Try
@@ -270,7 +270,7 @@ Public Class LabFormsTests
             Assert.Equal("_F", xml.<Ftp>.<SignedString>.Value)
             Assert.NotEqual("nuova-pw", xml.<Ftp>.<Password>.Value)
             Assert.Equal("nuova-pw", frm.FtpPassword)
-            Assert.Equal(Cns, frm.CName)
+            Assert.Equal(CnsName.Value, frm.CName)
         Finally
             Done(frm)
         End Try
@@ -292,7 +292,7 @@ Public Class LabFormsTests
             Dim signed = dir & A.Replace(".pdf", "_F.pdf")
             Assert.True(File.Exists(pdf.Text) AndAlso File.Exists(signed) AndAlso IsProtected(signed))
             Assert.EndsWith(A.Replace(".pdf", "_F.pdf"), pdf.Text)
-            Assert.Contains("Firmato digitalmente da " & Cns, SignedText(signed, pw))
+            Assert.Contains("Firmato digitalmente da " & CnsName.Value, SignedText(signed, pw))
             Assert.Equal({"Documento firmato .. l'aggiunta della password invaliderebbe la firma!!"}, Answer(Sub() pdf.btnPw.PerformClick(), "OK"))
 
             DoubleClick(frm.LstPDF, B)
