@@ -247,6 +247,7 @@ Public Class LabFormsTests
             Assert.True(File.Exists(dir & b1))
         Finally
             Done(frm)
+            Array.ForEach(Directory.GetFiles(FtpRoot, "*" & id & "*"), AddressOf File.Delete)
         End Try
     End Sub
 
