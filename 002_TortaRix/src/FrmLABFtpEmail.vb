@@ -638,11 +638,12 @@ Public Class FrmLABFtpEmail
             Dim pwd As Byte() = System.Text.ASCIIEncoding.ASCII.GetBytes("")
             If IsPasswordProtected(OrgFile) Then pwd = System.Text.ASCIIEncoding.ASCII.GetBytes(Password)
             Dim reader As New iTextSharp.text.pdf.PdfReader(OrgFile, pwd)
-            If reader.IsEncrypted() Then iTextSharp.text.pdf.PdfReader.unethicalreading = True
+            If reader.IsEncrypted() Then iTextSharp.text.pdf.PdfReader.AllowOpenWithFullPermissions = True
 
             ' creo uno stamper che firma il documento
             Dim fos As New IO.FileStream(DestFile, IO.FileMode.Create)
             Dim stamper As iTextSharp.text.pdf.PdfStamper = iTextSharp.text.pdf.PdfStamper.CreateSignature(reader, fos, Nothing)
+            If reader.IsEncrypted() Then stamper.SetEncryption(True, Password, "", iTextSharp.text.pdf.PdfWriter.AllowPrinting Or iTextSharp.text.pdf.PdfWriter.AllowScreenReaders)
 
 
             ' configuro l'aspetto della firma
@@ -650,10 +651,11 @@ Public Class FrmLABFtpEmail
             appe.Reason = ""
             appe.Location = ""
             appe.SignatureCreator = CertCN
-            appe.SignatureRenderingMode = iTextSharp.text.pdf.PdfSignatureAppearance.RenderingMode.DESCRIPTION
+            appe.Render = iTextSharp.text.pdf.PdfSignatureAppearance.SignatureRender.Description
 
             ' eseguo la firma vera e propria
             iTextSharp.text.pdf.security.MakeSignature.SignDetached(appe, pks, chain, Nothing, Nothing, Nothing, 0, iTextSharp.text.pdf.security.CryptoStandard.CADES)
+            fos.Close()
 
             ' cancello il file non firmato
             Dim appo As Boolean
@@ -699,11 +701,12 @@ Public Class FrmLABFtpEmail
         OrgFile = nomeFile
         data = System.Text.ASCIIEncoding.ASCII.GetBytes(Password)
         Myreader = New iTextSharp.text.pdf.PdfReader(OrgFile, data)
-        If Myreader.IsEncrypted() Then iTextSharp.text.pdf.PdfReader.unethicalreading = True
+        If Myreader.IsEncrypted() Then iTextSharp.text.pdf.PdfReader.AllowOpenWithFullPermissions = True
         TempFile = IO.Path.GetDirectoryName(OrgFile) & "\" & IO.Path.GetFileNameWithoutExtension(OrgFile) & ".tmp"
         If IO.File.Exists(TempFile) Then IO.File.Delete(TempFile)
         fos = New IO.FileStream(TempFile, IO.FileMode.Create, IO.FileAccess.Write)
         stamper = New iTextSharp.text.pdf.PdfStamper(Myreader, fos)
+        If Myreader.IsEncrypted() Then stamper.SetEncryption(True, Password, "", iTextSharp.text.pdf.PdfWriter.AllowPrinting Or iTextSharp.text.pdf.PdfWriter.AllowScreenReaders)
 
         tb = iTextSharp.text.pdf.BaseFont.CreateFont(iTextSharp.text.pdf.BaseFont.HELVETICA, iTextSharp.text.pdf.BaseFont.CP1252, iTextSharp.text.pdf.BaseFont.NOT_EMBEDDED)
 
@@ -718,6 +721,7 @@ Public Class FrmLABFtpEmail
         Next
 
         stamper.Close()
+        fos.Close()
         Myreader.Close()
         IO.File.Delete(OrgFile)
         Rename(TempFile, OrgFile)
@@ -774,7 +778,7 @@ Public Class FrmLABFtpEmail
             Dim certenchash = sha256.ComputeHash(cert.RawData)
 
             Dim essCertIdv2 = New EssCertIDv2(
-             New Org.BouncyCastle.Asn1.X509.AlgorithmIdentifier("2.16.840.1.101.3.4.2.1"),
+             New Org.BouncyCastle.Asn1.X509.AlgorithmIdentifier(New DerObjectIdentifier("2.16.840.1.101.3.4.2.1")),
              certenchash)
 
             Dim signingCertificateV2 = New SigningCertificateV2(New EssCertIDv2() {essCertIdv2})
@@ -796,10 +800,9 @@ Public Class FrmLABFtpEmail
             Dim certChain As Org.BouncyCastle.X509.X509Certificate = Org.BouncyCastle.Security.DotNetUtilities.FromX509Certificate(cert)
             cmsGen.MyAddSigner(rsaCsp, certChain, Pkcs.PkcsObjectIdentifiers.RsaEncryption.Id, "2.16.840.1.101.3.4.2.1", attrval, Nothing)
 
-            Dim chain As New ArrayList()
+            Dim chain As New List(Of Org.BouncyCastle.X509.X509Certificate)
             chain.Add(certChain)
-            Dim storeParameters As Org.BouncyCastle.X509.Store.X509CollectionStoreParameters = New Org.BouncyCastle.X509.Store.X509CollectionStoreParameters(chain)
-            Dim store As Org.BouncyCastle.X509.Store.IX509Store = Org.BouncyCastle.X509.Store.X509StoreFactory.Create("CERTIFICATE/COLLECTION", storeParameters)
+            Dim store = Org.BouncyCastle.Utilities.Collections.CollectionUtilities.CreateStore(chain)
             cmsGen.AddCertificates(store)
 
             Dim myFile As New IO.FileInfo(NomeFile)
@@ -962,6 +965,7 @@ Err_Array2File:
             frm.Text = myFileName
             frm.PdfReader.src = myFileName
             Clipboard.SetText(CreatePdfPassword(System.IO.Path.GetFileNameWithoutExtension(myFileName)))
+            SetPdfModule(myFileName)
             frm.Show()
         End If
     End Sub
@@ -982,8 +986,20 @@ Err_Array2File:
             frm.Text = myFileName
             frm.PdfReader.src = myFileName
             Clipboard.SetText(CreatePdfPassword(System.IO.Path.GetFileNameWithoutExtension(myFileName)))
+            SetPdfModule(myFileName)
             frm.Show()
         End If
+    End Sub
+
+    ' FrmPDF works on ModCNS_PDF's values: it gets this form's settings and the report's password.
+    Private Sub SetPdfModule(ByVal myFileName As String)
+        m_CNS_CName = CName
+        m_CNS_Pin = PIN
+        m_CNS_SignedString = SignedString
+        PDF_FlagSignText = flagSignText
+        m_PDF_SignText = signText
+        m_PDF_PathAllegati = PathAllegati
+        m_PDF_Password = CreatePdfPassword(System.IO.Path.GetFileNameWithoutExtension(myFileName))
     End Sub
 
     Private Sub LstPDF_SelectedIndexChanged_1(sender As Object, e As EventArgs) Handles LstPDF.SelectedIndexChanged
@@ -1201,7 +1217,7 @@ Err_Array2File:
                     InputFile = System.IO.Path.GetFileNameWithoutExtension(InputFile)
                 End If
 
-                Dim TrgOut As String = Me.txtPdfPath.Text & fileName & ".pd"
+                Dim TrgOut As String = Me.txtPdfPath.Text & fileName & ".pdf"
                 InputFile = Me.txtPdfPath.Text & InputFile & "_+" & CStr(offset + openFileDialog1.FileNames.Length) & ".pdf"
 
                 Dim f As New List(Of String)
@@ -1291,7 +1307,7 @@ Err_Array2File:
             Return
         End If
 
-        Dim appo As Boolean = PasswordMng(Me.LstPDF.SelectedItems(0).SubItems(9).Text)
+        Dim appo As Boolean = PasswordMng(Me.txtPdfPath.Text & Me.LstPDF.SelectedItems(0).SubItems(9).Text)
     End Sub
     Public Function PasswordMng(ByVal InputPdf As String) As Boolean
 
@@ -1346,7 +1362,7 @@ Err_Array2File:
 
             Dim pwd As Byte() = System.Text.ASCIIEncoding.ASCII.GetBytes(oldPassword)
             Dim PdfDoc2 As New iTextSharp.text.pdf.PdfReader(fs, pwd)
-            If PdfDoc2.IsEncrypted() Then iTextSharp.text.pdf.PdfReader.unethicalreading = True
+            If PdfDoc2.IsEncrypted() Then iTextSharp.text.pdf.PdfReader.AllowOpenWithFullPermissions = True
             iTextSharp.text.pdf.PdfEncryptor.Encrypt(PdfDoc2, fsTemp, True, pdfPassword, "", iTextSharp.text.pdf.PdfWriter.AllowPrinting Or iTextSharp.text.pdf.PdfWriter.AllowScreenReaders)
             fs.Close()
             fsTemp.Close()
@@ -1383,7 +1399,7 @@ Err_Array2File:
     End Function
 
     Private Sub txtPdfPath_TextChanged(sender As Object, e As EventArgs) Handles txtPdfPath.TextChanged
-        If Not Mid(txtPdfPath.Text, txtPdfPath.Text.Length, 1) = "\" Then txtPdfPath.Text = txtPdfPath.Text & "\"
+        If Not Mid(txtPdfPath.Text, txtPdfPath.Text.Length, 1) = IO.Path.DirectorySeparatorChar Then txtPdfPath.Text = txtPdfPath.Text & IO.Path.DirectorySeparatorChar
     End Sub
 
     Private Sub ApriConPDFReaderToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ApriConPDFReaderToolStripMenuItem.Click
@@ -1415,7 +1431,7 @@ Err_Array2File:
             Dim reader As New iTextSharp.text.pdf.PdfReader(pdfFullname)
             reader.Close()
             Return False
-        Catch e As iTextSharp.text.exceptions.BadPasswordException
+        Catch e As iTextSharp.text.pdf.BadPasswordException
             Return True
         End Try
     End Function

@@ -84,9 +84,7 @@ Public Class TortaRixTests
     Private Shared m_cnsStore As String
     Friend Shared Sub EnsureCnsStore()
         If m_cnsStore IsNot Nothing Then Return
-        Dim dir = Path.Combine(Path.GetTempPath(), "trx-cns-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(dir)
-        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", dir)
+        Dim dir = LabFormsTests.CertHome()
         Dim pfx = Path.Combine(dir, "cns.pfx")
         Run("openssl", $"req -x509 -newkey rsa:2048 -nodes -subj ""/CN=Rossi Mario CNS"" -days 2 -keyout {dir}/k.pem -out {dir}/c.pem", dir)
         Run("openssl", $"pkcs12 -export -legacy -passout pass:pw -inkey {dir}/k.pem -in {dir}/c.pem -out {pfx}", dir)
