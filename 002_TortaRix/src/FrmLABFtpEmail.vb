@@ -1410,7 +1410,8 @@ Err_Array2File:
             File = Me.txtPdfPath.Text & Me.lstCollection.SelectedItems(0).SubItems(9).Text
         End If
         If IO.File.Exists(File) Then
-            System.Diagnostics.Process.Start(File)
+            ' Mono 6 no longer hands a document to the desktop's opener by itself (mono/mono#19836).
+            If Environment.OSVersion.Platform = PlatformID.Unix Then System.Diagnostics.Process.Start("xdg-open", """" & File & """") Else System.Diagnostics.Process.Start(File)
         End If
 
     End Sub

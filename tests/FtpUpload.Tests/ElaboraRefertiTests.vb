@@ -172,25 +172,14 @@ Public Class ElaboraRefertiTests
     <Fact>
     Public Sub DeleteAndOpenWithPdfReader()
         Dim dir = NewFolder(), frm = Start(dir, Rossi, Verdi)
-        Dim path = Environment.GetEnvironmentVariable("PATH")
         Try
-            ' The system's PDF reader is a host program: a script here notes what it is handed.
-            File.WriteAllText(dir & "xdg-open", "#!/bin/sh" & vbLf & "echo ""$1"" > " & dir & "opened.txt" & vbLf)
-            Process.Start("chmod", "+x " & dir & "xdg-open").WaitForExit()
-            Environment.SetEnvironmentVariable("PATH", dir & ":" & path)
             Row(frm, Verdi).Selected = True
-            MenuClick(frm, frm.ApriConPDFReaderToolStripMenuItem)
+            Assert.Equal(dir & "/" & Verdi & ".pdf", OpenedByReader(dir, Sub() MenuClick(frm, frm.ApriConPDFReaderToolStripMenuItem)))
             Assert.Equal(frm.CreatePdfPassword(Verdi), Clipboard.GetText())
-            Dim deadline = DateTime.Now.AddSeconds(10)
-            Do Until File.Exists(dir & "opened.txt") OrElse DateTime.Now > deadline
-                Threading.Thread.Sleep(100)
-            Loop
-            Assert.Equal(dir & "/" & Verdi & ".pdf", File.ReadAllText(dir & "opened.txt").Trim())
             Assert.StartsWith("Conferma eliminazione del file: ", MenuClick(frm, frm.EliminaToolStripMenuItem, "Yes").Single())
             Assert.False(File.Exists(dir & Verdi & ".pdf"))
             Assert.Equal({Rossi & ".pdf"}, frm.LstPDF.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(9).Text))
         Finally
-            Environment.SetEnvironmentVariable("PATH", path)
             Finish(dir)
         End Try
     End Sub

@@ -53,4 +53,22 @@ Friend Module LocalServers
             Return False
         End Try
     End Function
+    ' The system's PDF reader is a host program: a script put first on PATH notes the file it is
+    ' handed. Gives back that file, or Nothing when nothing was handed within 10 seconds.
+    Public Function OpenedByReader(dir As String, open As Action) As String
+        Dim oldPath = Environment.GetEnvironmentVariable("PATH")
+        File.WriteAllText(dir & "xdg-open", "#!/bin/sh" & vbLf & "echo ""$1"" > " & dir & "opened.txt" & vbLf)
+        Process.Start("chmod", "+x " & dir & "xdg-open").WaitForExit()
+        Environment.SetEnvironmentVariable("PATH", dir & ":" & oldPath)
+        Try
+            open()
+            Dim deadline = DateTime.Now.AddSeconds(10)
+            Do Until File.Exists(dir & "opened.txt") OrElse DateTime.Now > deadline
+                Threading.Thread.Sleep(100)
+            Loop
+            Return If(File.Exists(dir & "opened.txt"), File.ReadAllText(dir & "opened.txt").Trim(), Nothing)
+        Finally
+            Environment.SetEnvironmentVariable("PATH", oldPath)
+        End Try
+    End Function
 End Module

@@ -95,22 +95,11 @@ Public Class SettingsTests
             Assert.Contains(s, page)
         Next
         Dim dir = NewFolder()
-        Dim oldPath = Environment.GetEnvironmentVariable("PATH")
         Try
-            ' The system's PDF reader is a host program: a script here notes what it is handed.
-            File.WriteAllText(dir & "xdg-open", "#!/bin/sh" & vbLf & "echo ""$1"" > " & dir & "opened.txt" & vbLf)
-            Process.Start("chmod", "+x " & dir & "xdg-open").WaitForExit()
-            Environment.SetEnvironmentVariable("PATH", dir & ":" & oldPath)
             Dim frm = Start(WriteSettings(dir), "/decweb")
-            frm.btnHelp.PerformClick()
-            Dim deadline = DateTime.Now.AddSeconds(10)
-            Do Until File.Exists(dir & "opened.txt") OrElse DateTime.Now > deadline
-                Threading.Thread.Sleep(100)
-            Loop
             ' Under the test host StartupPath is the host's folder.
-            Assert.Equal(IO.Path.Combine(Application.StartupPath, "FtpUpload.pdf"), File.ReadAllText(dir & "opened.txt").Trim())
+            Assert.Equal(IO.Path.Combine(Application.StartupPath, "FtpUpload.pdf"), OpenedByReader(dir, Sub() frm.btnHelp.PerformClick()))
         Finally
-            Environment.SetEnvironmentVariable("PATH", oldPath)
             [Stop](dir)
         End Try
     End Sub

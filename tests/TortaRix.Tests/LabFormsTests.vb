@@ -188,6 +188,7 @@ Public Class LabFormsTests
             Assert.Equal(2, New PdfReader(dir & B.Replace(".pdf", "_+1.pdf")).NumberOfPages)
 
             Pick(frm.LstPDF, A)
+            Assert.Equal(dir & A, OpenedByReader(dir, Sub() frm.ApriConPDFReaderToolStripMenuItem.PerformClick()))
             Answer(Sub() frm.EliminaToolStripMenuItem.PerformClick(), "Yes")
             Assert.False(File.Exists(dir & A))
             Assert.Equal({B.Replace(".pdf", "_+1.pdf")}, frm.LstPDF.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(9).Text))
