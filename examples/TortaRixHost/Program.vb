@@ -2,7 +2,8 @@
 ' card (CName, PIN), asks for the certificate and shows what the control answers.
 ' Arguments: [CName [PIN]] [--close] [--fse]  (--close ends the program once the calls are done;
 ' --fse opens the control's XDS.b publication test window; --doc=URL adds a document signed with
-' the card to the regional document service at URL and queries the patient's documents)
+' the card to the regional document service at URL and queries the patient's documents; --lab
+' opens the control's report form on the RefertiWeb.xml of the current folder, all functions on)
 Module Program
     Sub Main(args As String())
         Dim names = args.Where(Function(a) Not a.StartsWith("--")).ToArray()
@@ -42,6 +43,7 @@ Module Program
                 txt.Text = String.Join(vbCrLf, lines)
                 Console.WriteLine(txt.Text)
                 If args.Contains("--fse") Then ctl.FSE_ShowTest()
+                If args.Contains("--lab") Then Call New TortaRix.FrmLABFtpEmail With {.fDecWeb = True, .fDecMail = True, .fDecPdf = True}.Show()
                 If args.Contains("--close") Then frm.Close()
             End Sub
 
