@@ -50,10 +50,10 @@ Public Class ElaboraRefertiTests
             MakeProtectedPdf(dir & Verdi & ".pdf", pw)
             frm.btnLoadPdf.PerformClick()
             frm.fDecPdf = False
-            Assert.Equal({"Funzione non abilitata ... contattare Esempio Software!"}, Dialogs(AddressOf frm.CmdSign.PerformClick))
+            Assert.Equal({"Funzione non abilitata ... contattare Esempio Software!"}, Answer(AddressOf frm.CmdSign.PerformClick))
             UseCertificate(frm)
             frm.btnChkAll.PerformClick()
-            Assert.Equal("Elaborazione completata! ... proseguire con l'Upload/Email?", Dialogs(AddressOf frm.CmdSign.PerformClick, "Yes").Last())
+            Assert.Equal("Elaborazione completata! ... proseguire con l'Upload/Email?", Answer(AddressOf frm.CmdSign.PerformClick, "Yes").Last())
             Assert.Equal({"Firmato", "Firmato"}, frm.LstPDF.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(8).Text))
             Assert.False(File.Exists(dir & Rossi & ".pdf") Or File.Exists(dir & Verdi & ".pdf"))
             AssertSigned(dir & Rossi & "_F.pdf", "")
@@ -73,7 +73,7 @@ Public Class ElaboraRefertiTests
             frm.btnLoadPdf.PerformClick()
             UseCertificate(frm)
             frm.btnChkAll.PerformClick()
-            Assert.Equal({"Errore su apposizione testo di firma sul referto!", "1 Errore(i) durante la firma dei files"}, Dialogs(AddressOf frm.CmdSign.PerformClick, "Yes").Skip(1))
+            Assert.Equal({"Errore su apposizione testo di firma sul referto!", "1 Errore(i) durante la firma dei files"}, Answer(AddressOf frm.CmdSign.PerformClick, "Yes").Skip(1))
             Assert.Equal("Errore", Row(frm, Verdi).SubItems(8).Text)
             Assert.Equal({dir & Verdi & ".pdf"}, Directory.GetFiles(dir, "*.pdf"))
         Finally
@@ -102,7 +102,7 @@ Public Class ElaboraRefertiTests
             MakeProtectedPdf(dir & Verdi & ".pdf", "altra")
             frm.btnLoadPdf.PerformClick()
             frm.btnChkAll.PerformClick()
-            Assert.Equal("Processo terminato.", Dialogs(AddressOf frm.CmdPassword.PerformClick, "Yes").Last())
+            Assert.Equal("Processo terminato.", Answer(AddressOf frm.CmdPassword.PerformClick, "Yes").Last())
             Dim pw = frm.CreatePdfPassword(Rossi & ".pdf")
             Assert.Equal({"Ok > " & pw, "Già Protetto"}, {Row(frm, Rossi).SubItems(8).Text, Row(frm, Verdi).SubItems(8).Text})
             Assert.Throws(Of BadPasswordException)(Function() New PdfReader(dir & Rossi & ".pdf"))
@@ -121,9 +121,9 @@ Public Class ElaboraRefertiTests
             MenuClick(frm, frm.ProteggiRefertoConPaswordToolStripMenuItem, "OK", "OK")
             Assert.Contains("(Referto)Tj", PageText(file, pw, 1))
             Assert.True(FtpUpload.MainForm.IsPasswordProtected(file))
-            MenuClick(frm, frm.ProteggiRefertoConPaswordToolStripMenuItem, "Yes", "OK", "=nuova1", "OK")
+            MenuClick(frm, frm.ProteggiRefertoConPaswordToolStripMenuItem, "Yes", "OK", "nuova1", "OK")
             Assert.Contains("(Referto)Tj", PageText(file, "nuova1", 1))
-            MenuClick(frm, frm.ProteggiRefertoConPaswordToolStripMenuItem, "Yes", "=nuova1", "=", "Yes")
+            MenuClick(frm, frm.ProteggiRefertoConPaswordToolStripMenuItem, "Yes", "nuova1", "", "Yes")
             Assert.False(FtpUpload.MainForm.IsPasswordProtected(file))
         Finally
             Finish(dir)
@@ -200,13 +200,13 @@ Public Class ElaboraRefertiTests
             Assert.False(viewer.lblClipboard.Visible)
             Assert.Equal(frm.CreatePdfPassword(Rossi), Clipboard.GetText())
 
-            Dialogs(AddressOf viewer.btnAllega.PerformClick, $"""{att}a1.pdf""", "Yes")
+            Answer(AddressOf viewer.btnAllega.PerformClick, $"""{att}a1.pdf""", "Yes")
             Dim attached = pdfs & Rossi & "_+1.pdf"
             Assert.Equal({attached, attached}, {viewer.Text, viewer.PdfReader.src})
-            Dialogs(AddressOf viewer.btnPw.PerformClick, "OK", "OK")
+            Answer(AddressOf viewer.btnPw.PerformClick, "OK", "OK")
             Dim pw = frm.CreatePdfPassword(Rossi & "_+1")
             Assert.True(FtpUpload.MainForm.IsPasswordProtected(attached))
-            Dialogs(AddressOf viewer.btnSign.PerformClick, "Yes", "OK")
+            Answer(AddressOf viewer.btnSign.PerformClick, "Yes", "OK")
             Assert.Equal(pdfs & Rossi & "_+1_F.pdf", viewer.Text)
             AssertSigned(viewer.Text, pw)
             Assert.Equal({"(Referto)", "(Allegato 1)"}, {1, 2}.Select(Function(p) Regex.Match(PageText(viewer.Text, pw, p), "\((R|A).*?\)").Value))
@@ -252,47 +252,12 @@ Public Class ElaboraRefertiTests
     Private Shared Function MenuClick(frm As FtpUpload.MainForm, item As ToolStripMenuItem, ParamArray answers As String()) As List(Of String)
         frm.ContextMenuStrip1.Show(frm.LstPDF, New Drawing.Point(10, 10))
         frm.ContextMenuStrip1.Close()
-        Return Dialogs(AddressOf item.PerformClick, answers)
+        Return Answer(AddressOf item.PerformClick, answers)
     End Function
 
     Private Shared Sub DoubleClick(c As Control)
         GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
     End Sub
-
-    ' Answers, in turn, the modal dialogs opened while action runs and returns what each said.
-    ' "Yes"/"No"/"OK" is the button pressed; "=text" is typed into an input box before OK; quoted
-    ' paths go into a file dialog's name box before Open; with no answer left the dialog is closed.
-    Private Shared Function Dialogs(action As Action, ParamArray answers As String()) As List(Of String)
-        Dim seen As New List(Of String), handled As New HashSet(Of Form)
-        Using t As New Timer With {.Interval = 100}
-            AddHandler t.Tick,
-                Sub()
-                    For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso handled.Add(x)).ToList()
-                        Dim ctls = AllControls(f), text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-                        seen.Add(If(text IsNot Nothing, CStr(text.GetValue(f)), If(ctls.OfType(Of Label).FirstOrDefault()?.Text, f.Text)))
-                        Dim ans = If(seen.Count <= answers.Length, answers(seen.Count - 1), "")
-                        If ans.StartsWith("=") Then
-                            ctls.OfType(Of TextBox).First().Text = ans.Substring(1)
-                            f.DialogResult = DialogResult.OK
-                        ElseIf ans.StartsWith("""") Then
-                            ctls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = ans
-                            ctls.OfType(Of Button).First(Function(b) b.Text.Contains("Open")).PerformClick()
-                        ElseIf ans <> "" Then
-                            f.DialogResult = CType([Enum].Parse(GetType(DialogResult), ans), DialogResult)
-                        Else
-                            f.Close()
-                        End If
-                    Next
-                End Sub
-            t.Start()
-            action()
-        End Using
-        Return seen
-    End Function
-
-    Private Shared Function AllControls(c As Control) As List(Of Control)
-        Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(AllControls(x))).ToList()
-    End Function
 
     Private Shared Sub MakeProtectedPdf(file As String, pw As String)
         MakePdf(file & ".src", "Referto")

@@ -1,9 +1,10 @@
 Imports System.IO
 Imports System.Net.Sockets
+Imports System.Reflection
 
 ' Starts, once per test run, the servers the tests talk to on 127.0.0.1: Debian's pyftpdlib (FTP),
 ' aiosmtpd (SMTP, each message stored in a Maildir) and the stand-in services of stubs/Services.
-' Each is stopped when the test process ends.
+' Each is stopped when the test process ends. Also what both test projects share besides.
 Friend Module LocalServers
     Public Const FtpPort As Integer = 2121, SmtpPort As Integer = 2525, ServicesPort As Integer = 8090
     Public Const FtpUser As String = "referti", FtpPassword As String = "ftp-pw"
@@ -70,5 +71,45 @@ Friend Module LocalServers
         Finally
             Environment.SetEnvironmentVariable("PATH", oldPath)
         End Try
+    End Function
+
+    ' Runs action while a timer answers, in turn, the modal windows it opens, and gives back what each
+    ' said: a message box its text, an input box its prompt, any other window its type's name. An
+    ' answer is the text of the button to press, the text to type into the input box or the file
+    ' dialog's name box before OK / Open, or an Action(Of Form) (posted, so that the timer answers
+    ' the windows it opens); with no answer left the window is closed.
+    Public Function Answer(action As Action, ParamArray answers() As Object) As List(Of String)
+        Const Hidden = BindingFlags.NonPublic Or BindingFlags.Instance
+        Dim shown As New List(Of String), seen As New HashSet(Of Form)
+        Using t As New Timer With {.Interval = 100}
+            AddHandler t.Tick,
+                Sub()
+                    For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso x.Visible AndAlso seen.Add(x)).ToList()
+                        Dim msg = f.GetType().GetField("msgbox_text", Hidden)
+                        ' Mono's InputBox is a plain Form
+                        shown.Add(If(msg IsNot Nothing, CStr(msg.GetValue(f)), If(f.GetType() Is GetType(Form), f.Controls.OfType(Of Label).First().Text, f.GetType().Name)))
+                        Dim a = If(shown.Count <= answers.Length, answers(shown.Count - 1), Nothing)
+                        Dim buttons = f.Controls.OfType(Of Button)()
+                        If a Is Nothing Then
+                            f.Close()
+                        ElseIf TypeOf a Is Action(Of Form) Then
+                            f.BeginInvoke(New MethodInvoker(Sub()
+                                                                CType(a, Action(Of Form))(f)
+                                                                seen.Remove(f) ' a dialog object may be shown again
+                                                            End Sub))
+                        ElseIf buttons.Any(Function(b) b.Text = CStr(a)) Then
+                            buttons.First(Function(b) b.Text = CStr(a)).PerformClick()
+                        Else
+                            Dim owner = f.GetType().GetField("owner", Hidden)?.GetValue(f)
+                            Dim box As Control = If(owner Is Nothing, f.Controls.OfType(Of TextBox).First(), GetType(FileDialog).GetField("fileNameComboBox", Hidden).GetValue(owner))
+                            box.Text = CStr(a)
+                            buttons.First(Function(b) b.Text = "OK" OrElse b.Text = "Open").PerformClick()
+                        End If
+                    Next
+                End Sub
+            t.Start()
+            action()
+        End Using
+        Return shown
     End Function
 End Module

@@ -7,15 +7,14 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub SettingsDialogWritesWhatItShowsAndShowsItAgainAfterRestart()
-        Dim dir = NewFolder(), pick As String = Nothing
+        Dim dir = NewFolder()
         Directory.CreateDirectory(dir & "Allegati") : Directory.CreateDirectory(dir & "Archivio")
         Dim ini = WriteSettings(dir)
         Dim shown As String() = Nothing, again As String() = Nothing, archOff As Boolean, archOn As Boolean, panelSign As Boolean
         Try
             Dim frm = Start(ini, "/decweb")
             Dim seen = Answer(Sub() frm.btnSettings.PerformClick(),
-                              Sub(f)
-                                  If TypeOf f IsNot FtpUpload.FrmSettings Then PickFolder(f, pick) : Return
+                              New Action(Of Form)(Sub(f)
                                   Dim s = DirectCast(f, FtpUpload.FrmSettings)
                                   s.txtFTPServer.Text = $"ftp://127.0.0.1:{FtpPort}" : s.txtFTPUsername.Text = FtpUser : s.txtFTPPassword.Text = FtpPassword
                                   s.TxtPIN.Text = "1234" : s.txtEmailPassword.Text = "mail-pw" : s.txtSmsPassword.Text = "sms-pw" : s.txtSmsUser.Text = "lab"
@@ -23,12 +22,13 @@ Public Class SettingsTests
                                   s.txtEmail.Text = "laboratorio@example.com" : s.TxtEmailObj2.Text = "Referto di §N&C" : s.TxtSigned.Text = "_FD" : s.ChkSigned.Checked = True
                                   s.txtSMSEmail.Text = "Codice §PW" : s.txtSMSWeb.Text = "Referto §NA, codice §PW" : s.ChkSign.Checked = True
                                   panelSign = s.PanelSign.Enabled
-                                  pick = dir & "Allegati" : s.btnAllegati.PerformClick()
+                                  s.btnAllegati.PerformClick()
                                   archOff = s.btnArch.Enabled : s.ChkArch.Checked = True : archOn = s.btnArch.Enabled
-                                  pick = dir & "Archivio" : s.btnArch.PerformClick()
+                                  s.btnArch.PerformClick()
                                   shown = Values(s)
                                   s.btnOk.PerformClick()
-                              End Sub)
+                              End Sub),
+                              New Action(Of Form)(Sub(f) PickFolder(f, dir & "Allegati")), New Action(Of Form)(Sub(f) PickFolder(f, dir & "Archivio")))
             Assert.Equal({"FrmSettings", "DialogForm", "DialogForm"}, seen)
             Assert.True(panelSign And archOn And Not archOff)
             Assert.Contains("txtAllegati=" & dir & "Allegati", shown)
@@ -51,12 +51,12 @@ Public Class SettingsTests
             FtpUpload.My.MyProject.Forms.FrmSettings = Nothing
             frm = Start(ini, "/decweb")
             Dim before = File.ReadAllBytes(ini)
-            Answer(Sub() frm.btnSettings.PerformClick(), Sub(f)
+            Answer(Sub() frm.btnSettings.PerformClick(), New Action(Of Form)(Sub(f)
                                                              Dim s = DirectCast(f, FtpUpload.FrmSettings)
                                                              again = Values(s)
                                                              s.txtFTPPassword.Text = "altro"
                                                              s.btnCancel.PerformClick()
-                                                         End Sub)
+                                                         End Sub))
             Assert.Equal(shown, again)
             Assert.Equal(before, File.ReadAllBytes(ini))
         Finally
@@ -74,14 +74,14 @@ Public Class SettingsTests
         Try
             Dim frm As FtpUpload.MainForm = Nothing
             Assert.Equal({"FrmPw"}, Answer(Sub() frm = Start(WriteSettings(dir))))
-            Dim refused = Answer(Sub() jobs(frm))
+            Dim refused = Answer(Sub() jobs(frm), "OK", "OK", "OK", "OK")
             Assert.Equal(4, refused.Count)
             Assert.All(refused, Sub(m) Assert.StartsWith("Funzione non abilitata", m))
 
             CloseMainForm()
             frm = Start(WriteSettings(dir), "/decweb", "/decmail", "/decpdf")
             Assert.Equal({"Nessun file pronto per l'Upload!", "Nessun file pronto per l'invio!", "Selezionare i files da firmare ... ",
-                          "Selezionare i files da proteggere con Password ... "}, Answer(Sub() jobs(frm)))
+                          "Selezionare i files da proteggere con Password ... "}, Answer(Sub() jobs(frm), "OK", "OK", "OK", "OK"))
         Finally
             [Stop](dir)
         End Try
@@ -111,10 +111,10 @@ Public Class SettingsTests
         Dim listed As String() = Nothing
         Try
             Dim frm = Start(WriteSettings(dir), "/decpdf")
-            Answer(Sub() frm.btnFolder.PerformClick(), Sub(f)
+            Answer(Sub() frm.btnFolder.PerformClick(), New Action(Of Form)(Sub(f)
                                                           listed = f.Controls.OfType(Of ListView).Single().Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray()
                                                           f.Close()
-                                                      End Sub)
+                                                      End Sub))
             Assert.Equal({"RefertiWeb.xml", "ROSSI_MARIO_RSSMRA80A01H501U_15-03-2024_A123___3331234567.pdf"}, listed.OrderBy(Function(s) s))
         Finally
             [Stop](dir)

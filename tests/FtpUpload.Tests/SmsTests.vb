@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Reflection
 Imports System.Threading
 
 ' The SMS jobs against the providers' stand-in (stubs/Services, keys in this project's App.config).
@@ -22,7 +21,7 @@ Public Class SmsTests
             frm.TabFiles.SelectedTab = frm.Upload
             frm.LoadReadyFiles()
             Dim credit = CInt(frm.HowManySMS())
-            Dialogs(Sub() frm.CmdEmail2.PerformClick())
+            Answer(Sub() frm.CmdEmail2.PerformClick(), "Yes", "OK")
             ' only the report whose phone starts with § got an SMS, and the caption shows the credit left
             Assert.Equal($"SMS ({credit - 1})", frm.cmdSms.Text)
             Dim log = LogLines(dir)
@@ -56,7 +55,7 @@ Public Class SmsTests
             frm.TabFiles.SelectedTab = frm.Upload
             frm.LoadReadyFiles()
             Dim credit = CInt(frm.HowManySMS())
-            Dialogs(Sub() frm.btnUpload.PerformClick())
+            Answer(Sub() frm.btnUpload.PerformClick(), "Yes", "OK")
             Assert.Equal(CStr(credit - 1), frm.HowManySMS())
             Dim fields = LogLines(dir).Single().Split(";"c)
             Assert.Equal("3331234567", fields(6))
@@ -79,16 +78,16 @@ Public Class SmsTests
         Try
             Dim frm = Start(dir, 0, "cliente1")
             frm.LstPDF.Items(0).Checked = True
-            Dim texts = Dialogs(Sub() frm.cmdSms.PerformClick())
+            Dim texts = Answer(Sub() frm.cmdSms.PerformClick(), "OK")
             Assert.StartsWith("Funzione non abilitata", texts.Single())
             Assert.True(File.Exists(dir & name))
             frm.fDecMail = True
-            Dialogs(Sub() frm.cmdSms.PerformClick())
+            Answer(Sub() frm.cmdSms.PerformClick(), "Yes", "OK")
             Assert.True(File.Exists(dir & name.Replace("_333", "_§333")))
             Assert.Equal("§3334445556", frm.LstPDF.Items(0).SubItems(7).Text)
             Assert.Equal($"SMS ({frm.HowManySMS()})", frm.cmdSms.Text)
             ' "No" takes the mark away again
-            Dialogs(Sub() frm.cmdSms.PerformClick(), "No")
+            Answer(Sub() frm.cmdSms.PerformClick(), "No", "OK")
             Assert.True(File.Exists(dir & name))
         Finally
             CloseMainForm()
@@ -109,14 +108,14 @@ Public Class SmsTests
             Next
             frm.TabFiles.SelectedTab = frm.TabPage1
             frm.DataLog.Value = Now.AddDays(-1)
-            Assert.StartsWith("Nessun SMS inviato", Dialogs(Sub() frm.btnLog.PerformClick()).Single())
+            Assert.StartsWith("Nessun SMS inviato", Answer(Sub() frm.btnLog.PerformClick(), "OK").Single())
             frm.DataLog.Value = Now
             frm.btnLog.PerformClick()
             Assert.Equal({"ALBA", "ZANI"}, frm.lstSMS.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(4).Text))
             frm.cbxSelect.SelectedIndex = 6
             Assert.Equal({"ZANI", "ALBA"}, frm.lstSMS.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(4).Text))
             frm.lstSMS.Items(0).Selected = True
-            Dim status = Dialogs(Sub() frm.btnQuery.PerformClick()).Single()
+            Dim status = Answer(Sub() frm.btnQuery.PerformClick(), "OK").Single()
             Assert.Contains("Primary Status: 200 (Delivered)", status)
             Assert.Contains("""Avviso ZANI""", status)
         Finally
@@ -135,8 +134,8 @@ Public Class SmsTests
             Dim settings = FtpUpload.My.MyProject.Forms.FrmSettings
             settings.Show()
             settings.TabSettings.SelectedTab = settings.TabPage1
-            Dialogs(Sub() settings.btnSMSWeb.PerformClick(),
-                    onDialog:=Sub(f)
+            Answer(Sub() settings.btnSMSWeb.PerformClick(),
+                    New Action(Of Form)(Sub(f)
                                   Dim sms = DirectCast(f, FtpUpload.FrmSMS)
                                   sms.txtNumTel.Text = "3331112223"
                                   sms.txtPw.Text = "Pw1"
@@ -146,7 +145,7 @@ Public Class SmsTests
                                   sms.btnStatus.PerformClick()
                                   status = sms.txtStatus.Text
                                   sms.btnExit.PerformClick()
-                              End Sub)
+                              End Sub), "Yes")
             Assert.Equal("Codice A77 password Pw1", msg)
             Assert.Contains("Primary Status: 200 (Delivered)", status)
             Assert.Contains("""Codice A77 password Pw1""", status)
@@ -170,14 +169,14 @@ Public Class SmsTests
             Dim settings = FtpUpload.My.MyProject.Forms.FrmSettings
             settings.Show()
             settings.TabSettings.SelectedTab = settings.TabPage1
-            Dim texts = Dialogs(Sub()
+            Dim texts = Answer(Sub()
                                     settings.btnSMS.PerformClick()
                                     Dim until = Now.AddSeconds(20)
                                     Do Until (File.Exists(dillo) AndAlso File.ReadAllText(dillo) <> before) OrElse Now > until
                                         Application.DoEvents()
                                         Thread.Sleep(50)
                                     Loop
-                                End Sub)
+                                End Sub, "OK")
             Assert.Equal(before & texts.Single(), File.ReadAllText(dillo))
             Dim status = frm.SMSStatus(CStr(Newtonsoft.Json.Linq.JObject.Parse(texts.Single())("id")))
             Assert.Contains("""Buongiorno, questo è un """, status)
@@ -205,29 +204,5 @@ Public Class SmsTests
 
     Private Shared Function LogLines(dir As String) As String()
         Return File.ReadAllLines(Path.Combine(dir, "SMSLog", Now.Year.ToString(), $"SMSLog{Now:MM-dd}.csv"))
-    End Function
-
-    ' Runs action while a timer answers the modal windows it opens: a message box (Mono's, whose
-    ' text is in msgbox_text) gets the button `answer` (or its only one) and its text is kept; any other dialog is handed to onDialog, run
-    ' outside the tick so that the timer answers the message boxes it opens.
-    Private Shared Function Dialogs(action As Action, Optional answer As String = "Yes", Optional onDialog As Action(Of Form) = Nothing) As List(Of String)
-        Dim texts As New List(Of String), seen As New HashSet(Of Form)
-        Using t As New System.Windows.Forms.Timer With {.Interval = 100}
-            AddHandler t.Tick, Sub()
-                                   For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso x.Visible AndAlso seen.Add(x)).ToList()
-                                       Dim text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-                                       If text Is Nothing Then
-                                           f.BeginInvoke(onDialog, f)
-                                       Else
-                                           texts.Add(CStr(text.GetValue(f)))
-                                           Dim buttons = f.Controls.OfType(Of Button)()
-                                           Call If(buttons.FirstOrDefault(Function(b) b.Text = answer), buttons.First()).PerformClick()
-                                       End If
-                                   Next
-                               End Sub
-            t.Start()
-            action()
-        End Using
-        Return texts
     End Function
 End Class

@@ -45,7 +45,7 @@ Public Class UploadEmailTests
             Assert.True(frm.ChkEmail.Checked And frm.chkSc.Checked)
 
             Assert.Equal({"Confermare pubblicazione files ed invio Email/SMS di Notifica?", "Upload di 2 File(s) terminato con successo! "},
-                         Answer(Sub() frm.btnUpload.PerformClick()))
+                         Answer(Sub() frm.btnUpload.PerformClick(), "Yes", "OK"))
 
             ' CF or, for an S.C. row with chkSc, mmdd; then DataAcc, NumAcc, S.C. or "--", Cognome, Nome
             Dim stored = File.ReadAllBytes(Path.Combine(FtpRoot, $"Referti/2024/RSSMRA80A01H501U_15-03-2024_A123_--_ROSSI{u}_MARIO.enc"))
@@ -79,7 +79,7 @@ Public Class UploadEmailTests
             frm.TabFiles.SelectedTab = frm.Upload
             frm.btnAddReady.PerformClick()
 
-            Dim msgs = Answer(Sub() frm.CmdEmail2.PerformClick())
+            Dim msgs = Answer(Sub() frm.CmdEmail2.PerformClick(), "Yes", "OK", "OK")
             Assert.Equal({"Confermare l'invio delle email con Referto in allegato?", $"Referto NON PROTETTO da password per: NERI{u} ANNA", "Processo terminato."}.OrderBy(Function(s) s), msgs.OrderBy(Function(s) s))
 
             Dim mail = ReceivedMails().Single(Function(m) m.Contains($"{u}.verdi@example.com"))
@@ -110,7 +110,7 @@ Public Class UploadEmailTests
     End Function
 End Class
 
-' How the tests start MainForm and answer its windows.
+' How the tests start MainForm.
 Friend Module ProgramRun
     Private Const Hidden = BindingFlags.NonPublic Or BindingFlags.Instance
 
@@ -144,31 +144,4 @@ Friend Module ProgramRun
     Public Sub Click(ctl As Control)
         GetType(Control).GetMethod("OnClick", Hidden).Invoke(ctl, {EventArgs.Empty})
     End Sub
-
-    ' Runs a job, answering each message box with its first button (Sì / OK) and keeping its
-    ' text; any other modal window is handed to onDialog (closed when there is none).
-    Public Function Answer(job As Action, Optional onDialog As Action(Of Form) = Nothing) As List(Of String)
-        Dim seen As New List(Of String), handled As New HashSet(Of Form)
-        Using t As New Timer With {.Interval = 150}
-            AddHandler t.Tick, Sub()
-                                   For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso x.Visible AndAlso handled.Add(x)).ToList()
-                                       Dim text = f.GetType().GetField("msgbox_text", Hidden)
-                                       If text IsNot Nothing Then
-                                           seen.Add(CStr(text.GetValue(f)))
-                                           CType(f.GetType().GetField("buttons", Hidden).GetValue(f), Button())(0).PerformClick()
-                                       Else
-                                           seen.Add(f.GetType().Name)
-                                           ' posted, so that a dialog it opens is answered by the next tick
-                                           f.BeginInvoke(New MethodInvoker(Sub()
-                                                                               If onDialog Is Nothing Then f.Close() Else onDialog(f)
-                                                                               handled.Remove(f) ' a dialog object may be shown again
-                                                                           End Sub))
-                                       End If
-                                   Next
-                               End Sub
-            t.Start()
-            job()
-        End Using
-        Return seen
-    End Function
 End Module

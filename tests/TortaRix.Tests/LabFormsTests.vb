@@ -11,39 +11,6 @@ Public Class LabFormsTests
     Private Const NotEnabled As String = "Funzione non abilitata ... contattare GalreTix!"
     Private Shared ReadOnly CnsName As New Lazy(Of String)(AddressOf AddCnsCertificate)
 
-    ' Answers the modal dialogs in turn: a button's text, text for an InputBox (then OK), a file
-    ' name for the file dialog (then Open), or an Action(Of Form). Gives back each dialog's message.
-    Private Shared Function Answer(action As Action, ParamArray answers() As Object) As List(Of String)
-        Dim shown As New List(Of String), seen As New HashSet(Of Form)
-        Using t As New Timer With {.Interval = 150}
-            AddHandler t.Tick,
-                Sub()
-                    For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso x.Visible AndAlso Not seen.Contains(x)).ToList()
-                        seen.Add(f)
-                        Dim msg = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-                        shown.Add(If(msg IsNot Nothing, CStr(msg.GetValue(f)), If(f.Controls.OfType(Of TextBox).Any(), f.Controls.OfType(Of Label).First().Text, f.Text)))
-                        Dim a = If(shown.Count <= answers.Length, answers(shown.Count - 1), Nothing)
-                        Dim buttons = f.Controls.OfType(Of Button)()
-                        If a Is Nothing Then
-                            f.Close()
-                        ElseIf TypeOf a Is Action(Of Form) Then
-                            CType(a, Action(Of Form))(f)
-                        ElseIf buttons.Any(Function(b) b.Text = CStr(a)) Then
-                            buttons.First(Function(b) b.Text = CStr(a)).PerformClick()
-                        Else
-                            Dim owner = f.GetType().GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(f)
-                            Dim box As Control = If(owner Is Nothing, f.Controls.OfType(Of TextBox).First(), GetType(FileDialog).GetField("fileNameComboBox", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(owner))
-                            box.Text = CStr(a)
-                            buttons.First(Function(b) b.Text = "OK" OrElse b.Text = "Open").PerformClick()
-                        End If
-                    Next
-                End Sub
-            t.Start()
-            action()
-        End Using
-        Return shown
-    End Function
-
     ' Mono reads the user store under the first XDG_CONFIG_HOME it sees and keeps it, so every test
     ' of the process that needs the card uses one throw-away store.
     Friend Shared Function CertHome() As String
