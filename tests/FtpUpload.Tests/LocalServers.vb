@@ -1,6 +1,8 @@
 Imports System.IO
 Imports System.Net.Sockets
 Imports System.Reflection
+Imports iTextSharp.text
+Imports iTextSharp.text.pdf
 
 ' Starts, once per test run, the servers the tests talk to on 127.0.0.1: Debian's pyftpdlib (FTP),
 ' aiosmtpd (SMTP, each message stored in a Maildir) and the stand-in services of stubs/Services.
@@ -112,4 +114,15 @@ Friend Module LocalServers
         End Using
         Return shown
     End Function
+
+    ' A one-page PDF showing text.
+    Public Sub MakePdf(fileName As String, text As String)
+        Using fs As New FileStream(fileName, FileMode.Create)
+            Dim doc As New Document()
+            PdfWriter.GetInstance(doc, fs)
+            doc.Open()
+            doc.Add(New Paragraph(text))
+            doc.Close()
+        End Using
+    End Sub
 End Module

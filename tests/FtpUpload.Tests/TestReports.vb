@@ -1,6 +1,4 @@
 Imports System.IO
-Imports iTextSharp.text
-Imports iTextSharp.text.pdf
 
 ' Makes what the tests work on: a folder of reports named by the program's convention and a
 ' RefertiWeb.xml pointing MainForm at it.
@@ -10,16 +8,6 @@ Friend Module TestReports
         Directory.CreateDirectory(dir)
         Return dir
     End Function
-
-    Public Sub MakePdf(fileName As String, text As String)
-        Using fs As New FileStream(fileName, FileMode.Create)
-            Dim doc As New Document()
-            PdfWriter.GetInstance(doc, fs)
-            doc.Open()
-            doc.Add(New Paragraph(text))
-            doc.Close()
-        End Using
-    End Sub
 
     Public Function WriteSettings(dir As String, Optional extraFtp As String = "") As String
         Dim ini = dir & "RefertiWeb.xml"

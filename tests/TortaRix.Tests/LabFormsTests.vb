@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Reflection
-Imports iTextSharp.text
 Imports iTextSharp.text.pdf
 Imports TortaRix
 
@@ -39,16 +38,6 @@ Public Class LabFormsTests
         Directory.Delete(dir, True)
         Return cn
     End Function
-
-    Private Shared Sub MakePdf(fileName As String, text As String)
-        Using fs As New FileStream(fileName, FileMode.Create)
-            Dim doc As New Document()
-            PdfWriter.GetInstance(doc, fs)
-            doc.Open()
-            doc.Add(New Paragraph(text))
-            doc.Close()
-        End Using
-    End Sub
 
     ' A report folder (with Allegati/allegato.pdf) and its RefertiWeb.xml; the form, as a host
     ' creates and shows it.
