@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Reflection
 Imports System.Text
 Imports System.Text.RegularExpressions
 Imports iTextSharp.text.pdf
@@ -16,7 +15,7 @@ Public Class ElaboraRefertiTests
 
     <Fact>
     Public Sub LoadListsReportsWithTheirState()
-        Dim dir = NewFolder(), frm = Start(dir, Rossi)
+        Dim dir = NewFolder(), frm = StartOn(dir, Rossi)
         Try
             MakeProtectedPdf(dir & Verdi & ".pdf", frm.CreatePdfPassword(Verdi))
             MakePdf(dir & "Documento.pdf", "Altro")
@@ -25,26 +24,26 @@ Public Class ElaboraRefertiTests
             Assert.Equal("Documento|||||||||Documento.pdf", String.Join("|", Row(frm, "Documento").SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(s) s.Text)))
             Assert.Empty(frm.lstCollection.Items)
         Finally
-            Finish(dir)
+            [Stop](dir)
         End Try
     End Sub
 
     <Fact>
     Public Sub SelectAllAndNone()
-        Dim dir = NewFolder(), frm = Start(dir, Rossi, Verdi)
+        Dim dir = NewFolder(), frm = StartOn(dir, Rossi, Verdi)
         Try
             frm.btnChkAll.PerformClick()
             Assert.Equal(2, frm.LstPDF.CheckedItems.Count)
             frm.btnUnchkAll.PerformClick()
             Assert.Equal(0, frm.LstPDF.CheckedItems.Count)
         Finally
-            Finish(dir)
+            [Stop](dir)
         End Try
     End Sub
 
     <Fact>
     Public Sub SignChecksStampsAndSignsKeepingPasswords()
-        Dim dir = NewFolder(), frm = Start(dir, Rossi)
+        Dim dir = NewFolder(), frm = StartOn(dir, Rossi)
         Try
             Dim pw = frm.CreatePdfPassword(Verdi)
             MakeProtectedPdf(dir & Verdi & ".pdf", pw)
@@ -61,13 +60,13 @@ Public Class ElaboraRefertiTests
             Assert.True(FtpUpload.MainForm.IsPasswordProtected(dir & Verdi & "_F.pdf"))
             Assert.Contains("(Firmato da " & CertName & ")Tj", PageText(dir & Verdi & "_F.pdf", pw, 1))
         Finally
-            Finish(dir)
+            [Stop](dir)
         End Try
     End Sub
 
     <Fact>
     Public Sub SignReportsAnErrorForAWrongPassword()
-        Dim dir = NewFolder(), frm = Start(dir)
+        Dim dir = NewFolder(), frm = StartOn(dir)
         Try
             MakeProtectedPdf(dir & Verdi & ".pdf", "altra")
             frm.btnLoadPdf.PerformClick()
@@ -77,13 +76,13 @@ Public Class ElaboraRefertiTests
             Assert.Equal("Errore", Row(frm, Verdi).SubItems(8).Text)
             Assert.Equal({dir & Verdi & ".pdf"}, Directory.GetFiles(dir, "*.pdf"))
         Finally
-            Finish(dir)
+            [Stop](dir)
         End Try
     End Sub
 
     <Fact>
     Public Sub SignatureTextFollowsItsCodes()
-        Dim dir = NewFolder(), frm = Start(dir, Rossi, Verdi)
+        Dim dir = NewFolder(), frm = StartOn(dir, Rossi, Verdi)
         Try
             frm.CName = CertName
             Assert.True(frm.AddTextSign(dir & Rossi & ".pdf", "", "§FS7§PY30Referto firmato da §CN il 01/04"))
@@ -91,13 +90,13 @@ Public Class ElaboraRefertiTests
             Assert.True(frm.AddTextSign(dir & Verdi & ".pdf", "", "Firmato: "))
             Assert.Matches("10 Tf\s+1 0 0 1 5 5 Tm\s+\(Firmato: " & CertName & "\)Tj", PageText(dir & Verdi & ".pdf", "", 1))
         Finally
-            Finish(dir)
+            [Stop](dir)
         End Try
     End Sub
 
     <Fact>
     Public Sub PasswordProtectsCheckedReports()
-        Dim dir = NewFolder(), frm = Start(dir, Rossi)
+        Dim dir = NewFolder(), frm = StartOn(dir, Rossi)
         Try
             MakeProtectedPdf(dir & Verdi & ".pdf", "altra")
             frm.btnLoadPdf.PerformClick()
@@ -108,13 +107,13 @@ Public Class ElaboraRefertiTests
             Assert.Throws(Of BadPasswordException)(Function() New PdfReader(dir & Rossi & ".pdf"))
             Assert.Contains("(Referto)Tj", PageText(dir & Rossi & ".pdf", pw, 1))
         Finally
-            Finish(dir)
+            [Stop](dir)
         End Try
     End Sub
 
     <Fact>
     Public Sub ContextMenuPasswordProtectsChangesAndRemoves()
-        Dim dir = NewFolder(), frm = Start(dir, Rossi)
+        Dim dir = NewFolder(), frm = StartOn(dir, Rossi)
         Try
             Dim file = dir & Rossi & ".pdf", pw = frm.CreatePdfPassword(Rossi)
             Row(frm, Rossi).Selected = True
@@ -126,13 +125,13 @@ Public Class ElaboraRefertiTests
             MenuClick(frm, frm.ProteggiRefertoConPaswordToolStripMenuItem, "Yes", "nuova1", "", "Yes")
             Assert.False(FtpUpload.MainForm.IsPasswordProtected(file))
         Finally
-            Finish(dir)
+            [Stop](dir)
         End Try
     End Sub
 
     <Fact>
     Public Sub AttachmentsAreAppendedToTheReport()
-        Dim dir = NewFolder(), att = NewFolder(), frm = Start(dir, Rossi, Verdi & "_F")
+        Dim dir = NewFolder(), att = NewFolder(), frm = StartOn(dir, Rossi, Verdi & "_F")
         Try
             MakePdf(att & "a1.pdf", "Allegato 1")
             MakePdf(att & "a2.pdf", "Allegato 2")
@@ -150,14 +149,14 @@ Public Class ElaboraRefertiTests
             Row(frm, Verdi).Selected = True
             Assert.Equal({"Pdf protetto da Password ... non modificabile!"}, MenuClick(frm, frm.AggiungiAllegatoPDFToolStripMenuItem))
         Finally
-            Finish(dir)
+            [Stop](dir)
             Directory.Delete(att, True)
         End Try
     End Sub
 
     <Fact>
     Public Sub DuplicateCopiesScReportsForPatients()
-        Dim dir = NewFolder(), frm = Start(dir, Rossi, Bianchi)
+        Dim dir = NewFolder(), frm = StartOn(dir, Rossi, Bianchi)
         Try
             frm.btnChkAll.PerformClick()
             MenuClick(frm, frm.DuplicaMenuItem, "Yes")
@@ -165,13 +164,13 @@ Public Class ElaboraRefertiTests
             Dim copy = Row(frm, Bianchi.Replace("_SC_", "__"))
             Assert.Equal({"", "anna.b@example.com", "3339876543"}, {copy.SubItems(5).Text, copy.SubItems(6).Text, copy.SubItems(7).Text})
         Finally
-            Finish(dir)
+            [Stop](dir)
         End Try
     End Sub
 
     <Fact>
     Public Sub DeleteAndOpenWithPdfReader()
-        Dim dir = NewFolder(), frm = Start(dir, Rossi, Verdi)
+        Dim dir = NewFolder(), frm = StartOn(dir, Rossi, Verdi)
         Try
             Row(frm, Verdi).Selected = True
             Assert.Equal(dir & "/" & Verdi & ".pdf", OpenedByReader(dir, Sub() MenuClick(frm, frm.ApriConPDFReaderToolStripMenuItem)))
@@ -180,20 +179,20 @@ Public Class ElaboraRefertiTests
             Assert.False(File.Exists(dir & Verdi & ".pdf"))
             Assert.Equal({Rossi & ".pdf"}, frm.LstPDF.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(9).Text))
         Finally
-            Finish(dir)
+            [Stop](dir)
         End Try
     End Sub
 
     <Fact>
     Public Sub ViewerShowsTheReportAndItsButtonsWork()
-        Dim dir = NewFolder(), att = NewFolder(), frm = Start(dir, Rossi), pdfs = frm.txtPdfPath.Text
+        Dim dir = NewFolder(), att = NewFolder(), frm = StartOn(dir, Rossi), pdfs = frm.txtPdfPath.Text
         Try
             MakePdf(att & "a1.pdf", "Allegato 1")
             frm.PathAllegati = att
             UseCertificate(frm)
             frm.ChkView.Checked = True
             Row(frm, Rossi).Selected = True
-            DoubleClick(frm.LstPDF)
+            Click(frm.LstPDF, "OnDoubleClick")
             Dim viewer = FtpUpload.My.MyProject.Forms.FrmPdf
             Assert.True(viewer.Visible)
             Assert.Equal({pdfs & Rossi & ".pdf", pdfs & Rossi & ".pdf"}, {viewer.Text, viewer.PdfReader.src})
@@ -217,32 +216,22 @@ Public Class ElaboraRefertiTests
             frm.TabFiles.SelectedTab = frm.Upload
             frm.btnAddReady.PerformClick()
             frm.lstCollection.Items(0).Selected = True
-            DoubleClick(frm.lstCollection)
+            Click(frm.lstCollection, "OnDoubleClick")
             Assert.True(viewer.Visible And viewer.lblClipboard.Visible)
             Assert.Equal(pdfs & Rossi & "_+1_F.pdf", viewer.Text)
         Finally
-            Finish(dir)
+            [Stop](dir)
             Directory.Delete(att, True)
         End Try
     End Sub
 
     ' MainForm started with the switches on a folder holding the given reports.
-    Private Shared Function Start(dir As String, ParamArray reports As String()) As FtpUpload.MainForm
+    Private Shared Function StartOn(dir As String, ParamArray reports As String()) As FtpUpload.MainForm
         For Each r In reports
             MakePdf(dir & r & ".pdf", "Referto")
         Next
-        Dim frm = LoadMainForm(WriteSettings(dir))
-        frm.fDecPdf = True
-        frm.fDecWeb = True
-        frm.fDecMail = True
-        Return frm
+        Return Start(WriteSettings(dir), {"/decpdf", "/decweb", "/decmail"})
     End Function
-
-    Private Shared Sub Finish(dir As String)
-        If FtpUpload.My.MyProject.Forms.m_FrmPdf IsNot Nothing Then FtpUpload.My.MyProject.Forms.FrmPdf = Nothing
-        CloseMainForm()
-        Directory.Delete(dir, True)
-    End Sub
 
     Private Shared Function Row(frm As FtpUpload.MainForm, name As String) As ListViewItem
         Return frm.LstPDF.Items.Cast(Of ListViewItem).SingleOrDefault(Function(i) IO.Path.GetFileName(i.SubItems(9).Text) = name & ".pdf")
@@ -254,10 +243,6 @@ Public Class ElaboraRefertiTests
         frm.ContextMenuStrip1.Close()
         Return Answer(AddressOf item.PerformClick, answers)
     End Function
-
-    Private Shared Sub DoubleClick(c As Control)
-        GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
-    End Sub
 
     Private Shared Sub MakeProtectedPdf(file As String, pw As String)
         MakePdf(file & ".src", "Referto")

@@ -9,15 +9,14 @@ Public Class MainFormTests
         MakePdf(dir & "ROSSI_MARIO_RSSMRA80A01H501U_15-03-2024_A123__mario.rossi@example.com_§3331234567.pdf", "Referto 1")
         MakePdf(dir & "BIANCHI_ANNA_BNCNNA75B41F205X_16-03-2024_A124_SC__3339876543.pdf", "Referto 2")
         Try
-            Dim frm = LoadMainForm(WriteSettings(dir))
+            Dim frm = Start(WriteSettings(dir))
             Dim rows = frm.LstPDF.Items.Cast(Of ListViewItem).
                 Select(Function(i) String.Join("|", i.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(s) s.Text))).
                 OrderBy(Function(s) s).ToList()
             Assert.Equal({"BIANCHI|ANNA|BNCNNA75B41F205X|16-03-2024|A124|SC||3339876543||BIANCHI_ANNA_BNCNNA75B41F205X_16-03-2024_A124_SC__3339876543.pdf",
                           "ROSSI|MARIO|RSSMRA80A01H501U|15-03-2024|A123||mario.rossi@example.com|§3331234567||ROSSI_MARIO_RSSMRA80A01H501U_15-03-2024_A123__mario.rossi@example.com_§3331234567.pdf"}, rows)
         Finally
-            CloseMainForm()
-            Directory.Delete(dir, True)
+            [Stop](dir)
         End Try
     End Sub
 End Class

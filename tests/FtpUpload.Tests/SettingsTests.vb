@@ -12,7 +12,7 @@ Public Class SettingsTests
         Dim ini = WriteSettings(dir)
         Dim shown As String() = Nothing, again As String() = Nothing, archOff As Boolean, archOn As Boolean, panelSign As Boolean
         Try
-            Dim frm = Start(ini, "/decweb")
+            Dim frm = Start(ini, {"/decweb"})
             Dim seen = Answer(Sub() frm.btnSettings.PerformClick(),
                               New Action(Of Form)(Sub(f)
                                   Dim s = DirectCast(f, FtpUpload.FrmSettings)
@@ -48,8 +48,7 @@ Public Class SettingsTests
 
             ' a new start shows the same values; Cancel leaves the file as it was
             CloseMainForm()
-            FtpUpload.My.MyProject.Forms.FrmSettings = Nothing
-            frm = Start(ini, "/decweb")
+            frm = Start(ini, {"/decweb"})
             Dim before = File.ReadAllBytes(ini)
             Answer(Sub() frm.btnSettings.PerformClick(), New Action(Of Form)(Sub(f)
                                                              Dim s = DirectCast(f, FtpUpload.FrmSettings)
@@ -73,13 +72,13 @@ Public Class SettingsTests
                    End Sub
         Try
             Dim frm As FtpUpload.MainForm = Nothing
-            Assert.Equal({"FrmPw"}, Answer(Sub() frm = Start(WriteSettings(dir))))
+            Assert.Equal({"FrmPw"}, Answer(Sub() frm = Start(WriteSettings(dir), {})))
             Dim refused = Answer(Sub() jobs(frm), "OK", "OK", "OK", "OK")
             Assert.Equal(4, refused.Count)
             Assert.All(refused, Sub(m) Assert.StartsWith("Funzione non abilitata", m))
 
             CloseMainForm()
-            frm = Start(WriteSettings(dir), "/decweb", "/decmail", "/decpdf")
+            frm = Start(WriteSettings(dir), {"/decweb", "/decmail", "/decpdf"})
             Assert.Equal({"Nessun file pronto per l'Upload!", "Nessun file pronto per l'invio!", "Selezionare i files da firmare ... ",
                           "Selezionare i files da proteggere con Password ... "}, Answer(Sub() jobs(frm), "OK", "OK", "OK", "OK"))
         Finally
@@ -96,7 +95,7 @@ Public Class SettingsTests
         Next
         Dim dir = NewFolder()
         Try
-            Dim frm = Start(WriteSettings(dir), "/decweb")
+            Dim frm = Start(WriteSettings(dir), {"/decweb"})
             ' Under the test host StartupPath is the host's folder.
             Assert.Equal(IO.Path.Combine(Application.StartupPath, "FtpUpload.pdf"), OpenedByReader(dir, Sub() frm.btnHelp.PerformClick()))
         Finally
@@ -110,7 +109,7 @@ Public Class SettingsTests
         MakePdf(dir & "ROSSI_MARIO_RSSMRA80A01H501U_15-03-2024_A123___3331234567.pdf", "Referto")
         Dim listed As String() = Nothing
         Try
-            Dim frm = Start(WriteSettings(dir), "/decpdf")
+            Dim frm = Start(WriteSettings(dir), {"/decpdf"})
             Answer(Sub() frm.btnFolder.PerformClick(), New Action(Of Form)(Sub(f)
                                                           listed = f.Controls.OfType(Of ListView).Single().Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray()
                                                           f.Close()

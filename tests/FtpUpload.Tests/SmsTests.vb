@@ -16,7 +16,7 @@ Public Class SmsTests
         EnsureServices()
         Try
             Environment.CurrentDirectory = dir
-            Dim frm = Start(dir, 0, "cliente1")
+            Dim frm = StartSms(dir, 0, "cliente1")
             frm.fDecMail = True
             frm.TabFiles.SelectedTab = frm.Upload
             frm.LoadReadyFiles()
@@ -34,8 +34,7 @@ Public Class SmsTests
             Assert.Contains("""Password referto: " & frm.CreatePdfPassword(Marked) & """", status)
         Finally
             Environment.CurrentDirectory = cwd
-            CloseMainForm()
-            Directory.Delete(dir, True)
+            [Stop](dir)
         End Try
     End Sub
 
@@ -49,7 +48,7 @@ Public Class SmsTests
         Try
             Environment.CurrentDirectory = dir
             ' a username starting with "Sms" takes the first of the service's two addresses
-            Dim frm = Start(dir, 1, "SmsLab", $"<ServerName>ftp://127.0.0.1:{FtpPort}</ServerName><Username>{FtpUser}</Username>")
+            Dim frm = StartSms(dir, 1, "SmsLab", $"<ServerName>ftp://127.0.0.1:{FtpPort}</ServerName><Username>{FtpUser}</Username>")
             frm.FtpPassword = FtpPassword
             frm.fDecWeb = True
             frm.TabFiles.SelectedTab = frm.Upload
@@ -65,8 +64,7 @@ Public Class SmsTests
             Assert.Contains("""Codice 403A123 password " & frm.CreatePdfPassword(Marked) & """", status)
         Finally
             Environment.CurrentDirectory = cwd
-            CloseMainForm()
-            Directory.Delete(dir, True)
+            [Stop](dir)
         End Try
     End Sub
 
@@ -76,7 +74,7 @@ Public Class SmsTests
         MakePdf(dir & name, "Referto")
         EnsureServices()
         Try
-            Dim frm = Start(dir, 0, "cliente1")
+            Dim frm = StartSms(dir, 0, "cliente1")
             frm.LstPDF.Items(0).Checked = True
             Dim texts = Answer(Sub() frm.cmdSms.PerformClick(), "OK")
             Assert.StartsWith("Funzione non abilitata", texts.Single())
@@ -90,8 +88,7 @@ Public Class SmsTests
             Answer(Sub() frm.cmdSms.PerformClick(), "No", "OK")
             Assert.True(File.Exists(dir & name))
         Finally
-            CloseMainForm()
-            Directory.Delete(dir, True)
+            [Stop](dir)
         End Try
     End Sub
 
@@ -101,7 +98,7 @@ Public Class SmsTests
         EnsureServices()
         Try
             Environment.CurrentDirectory = dir
-            Dim frm = Start(dir, 0, "cliente1")
+            Dim frm = StartSms(dir, 0, "cliente1")
             For Each p In {({"ZANI", "3330000001"}), ({"ALBA", "3330000002"})}
                 Dim r = frm.SMSSend(p(1), "Avviso " & p(0))
                 frm.UpdateLogFile("A1", "15-03-2024", "CF", p(0), "MARIO", p(1), CStr(Newtonsoft.Json.Linq.JObject.Parse(r.order_id)("id")))
@@ -120,8 +117,7 @@ Public Class SmsTests
             Assert.Contains("""Avviso ZANI""", status)
         Finally
             Environment.CurrentDirectory = cwd
-            CloseMainForm()
-            Directory.Delete(dir, True)
+            [Stop](dir)
         End Try
     End Sub
 
@@ -130,7 +126,7 @@ Public Class SmsTests
         Dim dir = NewFolder(), msg = "", status = ""
         EnsureServices()
         Try
-            Start(dir, 0, "cliente1")
+            StartSms(dir, 0, "cliente1")
             Dim settings = FtpUpload.My.MyProject.Forms.FrmSettings
             settings.Show()
             settings.TabSettings.SelectedTab = settings.TabPage1
@@ -151,10 +147,7 @@ Public Class SmsTests
             Assert.Contains("""Codice A77 password Pw1""", status)
             Assert.Contains("""+393331112223""", status)
         Finally
-            FtpUpload.My.MyProject.Forms.FrmSettings.Close()
-            FtpUpload.My.MyProject.Forms.FrmSettings = Nothing
-            CloseMainForm()
-            Directory.Delete(dir, True)
+            [Stop](dir)
         End Try
     End Sub
 
@@ -165,7 +158,7 @@ Public Class SmsTests
         Dim before = If(File.Exists(dillo), File.ReadAllText(dillo), Nothing)
         EnsureServices()
         Try
-            Dim frm = Start(dir, 0, "cliente1")
+            Dim frm = StartSms(dir, 0, "cliente1")
             Dim settings = FtpUpload.My.MyProject.Forms.FrmSettings
             settings.Show()
             settings.TabSettings.SelectedTab = settings.TabPage1
@@ -183,21 +176,16 @@ Public Class SmsTests
             Assert.Contains("""AppNotifica""", status)
         Finally
             If before Is Nothing Then File.Delete(dillo) Else File.WriteAllText(dillo, before)
-            FtpUpload.My.MyProject.Forms.FrmSettings.Close()
-            FtpUpload.My.MyProject.Forms.FrmSettings = Nothing
-            CloseMainForm()
-            Directory.Delete(dir, True)
+            [Stop](dir)
         End Try
     End Sub
 
     ' MainForm on a folder of reports, e-mail through the local SMTP server, SMS through `service`.
-    Private Shared Function Start(dir As String, service As Integer, user As String, Optional extraFtp As String = "") As FtpUpload.MainForm
-        Dim ini = WriteSettings(dir, extraFtp)
-        File.WriteAllText(ini, File.ReadAllText(ini).Replace("</Settings>",
+    Private Shared Function StartSms(dir As String, service As Integer, user As String, Optional extraFtp As String = "") As FtpUpload.MainForm
+        Dim frm = Start(WriteSettings(dir, extraFtp,
             $"<Email><EmailEnabled>true</EmailEnabled><EmailNoPassword>true</EmailNoPassword><SmtpServer>127.0.0.1</SmtpServer><SmtpPort>{SmtpPort}</SmtpPort>" &
             "<EmailSender>lab@example.com</EmailSender><EmailObject>Referto</EmailObject><EmailBody>Gentile §N&amp;C</EmailBody><EmailObject2>Referto</EmailObject2><EmailBody2>In allegato</EmailBody2></Email>" &
-            $"<SMS><Service>{service}</Service><Sender>Lab</Sender><Username>{user}</Username><EmailMsg>Password referto: §PW</EmailMsg><WebMsg>Codice §NA password §PW</WebMsg></SMS></Settings>"))
-        Dim frm = LoadMainForm(ini)
+            $"<SMS><Service>{service}</Service><Sender>Lab</Sender><Username>{user}</Username><EmailMsg>Password referto: §PW</EmailMsg><WebMsg>Codice §NA password §PW</WebMsg></SMS>"))
         frm.smsPassword = "api-key"
         Return frm
     End Function

@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Reflection
 Imports iTextSharp.text.pdf
 
 ' Tab "Upload / Email": the processed reports, their FTP upload with the notification e-mail and
@@ -15,7 +14,7 @@ Public Class UploadEmailTests
         Protect(dir & "VERDI_LUCA_VRDLCU70C03H501Z_17-03-2024_A125___3331112223.pdf")
         MakePdf(dir & "NERI_ANNA_NRENNA80A41H501Y_18-03-2024_A126___3330000000.pdf", "da firmare")
         Try
-            Dim frm = Start(WriteSettings(dir, "<UploadSigned>true</UploadSigned>"), "/decweb")
+            Dim frm = Start(WriteSettings(dir, "<UploadSigned>true</UploadSigned>"), {"/decweb"})
             frm.TabFiles.SelectedTab = frm.Upload
             Click(frm.TabFiles)
             Assert.Equal({"ROSSI|Firmato", "VERDI|Pw "}, Rows(frm))
@@ -39,7 +38,7 @@ Public Class UploadEmailTests
         Try
             Directory.CreateDirectory(dir & "Archivio")
             Dim frm = Start(ServerSettings(dir, $"<FlagSC>true</FlagSC><DeleteFiles>true</DeleteFiles><FlagArchPdf>true</FlagArchPdf><PathArchPdf>{dir}Archivio</PathArchPdf>",
-                                          "<EmailObject>Referto di §N&amp;C</EmailObject><EmailBody>Gentile §N&amp;C, il referto è online.</EmailBody>"), "/decweb")
+                                          "<EmailObject>Referto di §N&amp;C</EmailObject><EmailBody>Gentile §N&amp;C, il referto è online.</EmailBody>"), {"/decweb"})
             frm.TabFiles.SelectedTab = frm.Upload
             frm.btnAddReady.PerformClick()
             Assert.True(frm.ChkEmail.Checked And frm.chkSc.Checked)
@@ -75,7 +74,7 @@ Public Class UploadEmailTests
         Try
             Dim frm = Start(ServerSettings(dir, "<DeleteAfterEmail>true</DeleteAfterEmail>",
                                           $"<SmtpTimeout>30000</SmtpTimeout><EmailCC>segreteria.{u}@example.com</EmailCC><EmailCCN>archivio.{u}@example.com</EmailCCN>" &
-                                          "<EmailObject2>Referto di §N&amp;C</EmailObject2><EmailBody2>In allegato il referto di §N&amp;C.</EmailBody2>"), "/decmail")
+                                          "<EmailObject2>Referto di §N&amp;C</EmailObject2><EmailBody2>In allegato il referto di §N&amp;C.</EmailBody2>"), {"/decmail"})
             frm.TabFiles.SelectedTab = frm.Upload
             frm.btnAddReady.PerformClick()
 
@@ -94,6 +93,15 @@ Public Class UploadEmailTests
         End Try
     End Sub
 
+    ' RefertiWeb.xml pointing the program at the report folder, the local FTP server (the server
+    ' name carries the port, as the program joins it into ftp:// URLs) and the local SMTP server.
+    Private Shared Function ServerSettings(dir As String, Optional ftp As String = "", Optional email As String = "") As String
+        Dim pw = FtpUpload.My.MyProject.Forms.MainForm.EncryptData(FtpPassword)
+        Return WriteSettings(dir, $"<ServerName>ftp://127.0.0.1:{FtpPort}</ServerName><Username>{FtpUser}</Username><Password>{pw}</Password>" & ftp,
+                             $"<Email><EmailEnabled>true</EmailEnabled><SmtpServer>127.0.0.1</SmtpServer><SmtpPort>{SmtpPort}</SmtpPort>" &
+                             $"<EmailSender>laboratorio@example.com</EmailSender>{email}</Email>")
+    End Function
+
     Private Shared Function Rows(frm As FtpUpload.MainForm) As String()
         Return frm.lstCollection.Items.Cast(Of ListViewItem).Select(Function(i) i.Text & "|" & i.SubItems(8).Text).OrderBy(Function(s) s).ToArray()
     End Function
@@ -109,39 +117,3 @@ Public Class UploadEmailTests
         Return Guid.NewGuid().ToString("N").Substring(0, 6).ToUpper()
     End Function
 End Class
-
-' How the tests start MainForm.
-Friend Module ProgramRun
-    Private Const Hidden = BindingFlags.NonPublic Or BindingFlags.Instance
-
-    ' RefertiWeb.xml pointing the program at the report folder, the local FTP server (the server
-    ' name carries the port, as the program joins it into ftp:// URLs) and the local SMTP server.
-    Public Function ServerSettings(dir As String, Optional ftp As String = "", Optional email As String = "") As String
-        Dim pw = FtpUpload.My.MyProject.Forms.MainForm.EncryptData(FtpPassword)
-        Dim ini = WriteSettings(dir, $"<ServerName>ftp://127.0.0.1:{FtpPort}</ServerName><Username>{FtpUser}</Username><Password>{pw}</Password>" & ftp)
-        File.WriteAllText(ini, File.ReadAllText(ini).Replace("</Settings>", $"<Email><EmailEnabled>true</EmailEnabled><SmtpServer>127.0.0.1</SmtpServer><SmtpPort>{SmtpPort}</SmtpPort>" &
-                                                           $"<EmailSender>laboratorio@example.com</EmailSender>{email}</Email></Settings>"))
-        Return ini
-    End Function
-
-    ' MainForm as the program starts it with these command-line switches.
-    Public Function Start(ini As String, ParamArray switches As String()) As FtpUpload.MainForm
-        SetSwitches(New ObjectModel.ReadOnlyCollection(Of String)(switches))
-        Return LoadMainForm(ini)
-    End Function
-
-    Public Sub [Stop](dir As String)
-        CloseMainForm()
-        SetSwitches(Nothing)
-        Directory.Delete(dir, True)
-    End Sub
-
-    Private Sub SetSwitches(args As ObjectModel.ReadOnlyCollection(Of String))
-        GetType(ApplicationServices.ConsoleApplicationBase).GetProperty("InternalCommandLine", Hidden).SetValue(FtpUpload.My.MyProject.Application, args)
-    End Sub
-
-    ' The user's click on a control without a PerformClick (the tab strip).
-    Public Sub Click(ctl As Control)
-        GetType(Control).GetMethod("OnClick", Hidden).Invoke(ctl, {EventArgs.Empty})
-    End Sub
-End Module
