@@ -10,8 +10,8 @@ Public Class ElaboraRefertiTests
     Private Const Verdi As String = "VERDI_LUCA_VRDLCU70C10F205Z_17-03-2024_B201__luca.verdi@example.com_3471112223"
     Private Const Bianchi As String = "BIANCHI_ANNA_BNCNNA75B41F205X_16-03-2024_A124_SC_anna.b@example.com_3339876543"
     Private Const CertName As String = "Firma Prova CNS"
-    ' Mono's user store stands in for the signer's card: a throw-away certificate in a store of our own.
-    Private Shared ReadOnly Store As New Lazy(Of String)(AddressOf MakeCertificate)
+    ' The signer's card.
+    Private Shared ReadOnly Store As New Lazy(Of String)(Function() AddCertificate(CertName))
 
     <Fact>
     Public Sub LoadListsReportsWithTheirState()
@@ -275,27 +275,5 @@ Public Class ElaboraRefertiTests
         frm.fDecPdf = True
         frm.flagSignText = True
         frm.signText = "§FS8Firmato da §CN"
-    End Sub
-
-    Private Shared Function MakeCertificate() As String
-        ' One folder, made anew by each run, so no run leaves more than one behind.
-        Dim dir = Path.Combine(Path.GetTempPath(), "ftpu-cns") & "/"
-        If Directory.Exists(dir) Then Directory.Delete(dir, True)
-        Directory.CreateDirectory(dir)
-        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", dir)
-        Run("openssl", $"req -x509 -newkey rsa:2048 -nodes -subj ""/CN={CertName}"" -days 2 -keyout {dir}k.pem -out {dir}c.pem")
-        Run("openssl", $"pkcs12 -export -legacy -passout pass:pw -inkey {dir}k.pem -in {dir}c.pem -out {dir}c.pfx")
-        Run("certmgr", $"-add -c -p pw My {dir}c.pfx")
-        Run("certmgr", $"-importKey -c -p pw My {dir}c.pfx")
-        Return dir
-    End Function
-
-    Private Shared Sub Run(exe As String, args As String)
-        Dim psi As New ProcessStartInfo(exe, args) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
-        Using p = Process.Start(psi)
-            p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
-            Assert.True(p.ExitCode = 0, exe & " " & args & ": " & p.StandardError.ReadToEnd())
-        End Using
     End Sub
 End Class

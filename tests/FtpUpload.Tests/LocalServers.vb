@@ -38,14 +38,18 @@ Friend Module LocalServers
         SyncLock Started
             If Started.ContainsKey(port) OrElse Listening(port) Then Return
             ' The server is stopped by a watcher once the test process is gone.
-            Dim watch = $"{exe} {args.Replace("""", "\""")} >/dev/null 2>&1 & s=$!; while kill -0 {Process.GetCurrentProcess().Id} 2>/dev/null; do sleep 1; done; kill $s"
-            Started(port) = Process.Start(New ProcessStartInfo("bash", $"-c ""{watch}""") With {.UseShellExecute = False})
+            Started(port) = AtExit($"{exe} {args.Replace("""", "\""")} >/dev/null 2>&1 & s=$!;", "kill $s")
             Dim deadline = DateTime.Now.AddSeconds(20)
             Do Until Listening(port) OrElse DateTime.Now > deadline
                 Threading.Thread.Sleep(200)
             Loop
         End SyncLock
     End Sub
+
+    ' A shell that runs the commands first, then waits for the test process to end and runs last.
+    Private Function AtExit(first As String, last As String) As Process
+        Return Process.Start(New ProcessStartInfo("bash", $"-c ""{first} while kill -0 {Process.GetCurrentProcess().Id} 2>/dev/null; do sleep 1; done; {last}""") With {.UseShellExecute = False})
+    End Function
 
     Private Function Listening(port As Integer) As Boolean
         Try
@@ -125,4 +129,34 @@ Friend Module LocalServers
             doc.Close()
         End Using
     End Sub
+
+    ' Mono's user store stands in for the signer's card: a throw-away certificate named cn, with its
+    ' key. Gives back cn.
+    Public Function AddCertificate(cn As String) As String
+        Dim dir = Path.Combine(CertHome(), Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Dim psi As New ProcessStartInfo("bash", "-c ""openssl req -x509 -newkey rsa:2048 -nodes -subj '/CN=" & cn & "' -days 2 -keyout k.pem -out c.pem" &
+            " && openssl pkcs12 -export -legacy -passout pass:pw -inkey k.pem -in c.pem -out c.pfx && certmgr -add -c -p pw My c.pfx && certmgr -importKey -c -p pw My c.pfx""") With
+            {.UseShellExecute = False, .WorkingDirectory = dir, .RedirectStandardOutput = True, .RedirectStandardError = True}
+        Using p = Process.Start(psi)
+            p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            If p.ExitCode <> 0 Then Throw New Exception(p.StandardError.ReadToEnd())
+        End Using
+        Return cn
+    End Function
+
+    ' Mono reads the user store under the first XDG_CONFIG_HOME it sees and keeps it, so every
+    ' certificate of the test process goes to one throw-away store, removed when the process ends.
+    Public Function CertHome() As String
+        Dim home = Path.Combine(Path.GetTempPath(), "test-cns-")
+        Dim cfg = Environment.GetEnvironmentVariable("XDG_CONFIG_HOME")
+        If cfg Is Nothing OrElse Not cfg.StartsWith(home) Then
+            cfg = home & Guid.NewGuid().ToString("N")
+            AtExit("", "rm -rf " & cfg)
+        End If
+        Directory.CreateDirectory(cfg)
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", cfg)
+        Return cfg
+    End Function
 End Module

@@ -8,35 +8,11 @@ Public Class LabFormsTests
     Private Const A As String = "ROSSI_MARIO_RSSMRA80A01H501U_15-03-2024_A123__mario.rossi@example.com_3331234567.pdf"
     Private Const B As String = "BIANCHI_ANNA_BNCNNA75B41F205X_16-03-2024_A124_SC__3339876543.pdf"
     Private Const NotEnabled As String = "Funzione non abilitata ... contattare GalreTix!"
-    Private Shared ReadOnly CnsName As New Lazy(Of String)(AddressOf AddCnsCertificate)
+    Private Shared ReadOnly CnsName As New Lazy(Of String)(Function() AddCertificate("Lab Firma " & Guid.NewGuid().ToString("N").Substring(0, 8)))
 
-    ' Mono reads the user store under the first XDG_CONFIG_HOME it sees and keeps it, so every test
-    ' of the process that needs the card uses one throw-away store.
+    ' TortaRixTests' card goes to the same store.
     Friend Shared Function CertHome() As String
-        Dim home = Path.Combine(Path.GetTempPath(), "trx-cns-")
-        Dim cfg = Environment.GetEnvironmentVariable("XDG_CONFIG_HOME")
-        If cfg Is Nothing OrElse Not cfg.StartsWith(home) Then cfg = home & Guid.NewGuid().ToString("N")
-        Directory.CreateDirectory(cfg)
-        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", cfg)
-        Return cfg
-    End Function
-
-    ' Mono's user store stands in for the card: a throw-away certificate with its key.
-    Private Shared Function AddCnsCertificate() As String
-        Dim cn = "Lab Firma " & Guid.NewGuid().ToString("N").Substring(0, 8)
-        CertHome()
-        Dim dir = Path.Combine(Path.GetTempPath(), "lab-cns-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(dir)
-        Dim psi As New ProcessStartInfo("bash", "-c ""openssl req -x509 -newkey rsa:2048 -nodes -subj '/CN=" & cn & "' -days 2 -keyout k.pem -out c.pem" &
-            " && openssl pkcs12 -export -legacy -passout pass:pw -inkey k.pem -in c.pem -out c.pfx && certmgr -add -c -p pw My c.pfx && certmgr -importKey -c -p pw My c.pfx""") With
-            {.UseShellExecute = False, .WorkingDirectory = dir, .RedirectStandardOutput = True, .RedirectStandardError = True}
-        Using p = Process.Start(psi)
-            p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
-            If p.ExitCode <> 0 Then Throw New Exception(p.StandardError.ReadToEnd())
-        End Using
-        Directory.Delete(dir, True)
-        Return cn
+        Return LocalServers.CertHome()
     End Function
 
     ' A report folder (with Allegati/allegato.pdf) and its RefertiWeb.xml; the form, as a host
