@@ -6,7 +6,8 @@ Imports iTextSharp.text.pdf
 
 ' Starts, once per test run, the servers the tests talk to on 127.0.0.1: Debian's pyftpdlib (FTP),
 ' aiosmtpd (SMTP, each message stored in a Maildir) and the stand-in services of stubs/Services.
-' Each is stopped when the test process ends. Also what both test projects share besides.
+' Each is stopped when the test process ends. Also what both test projects share: the reader stand-in,
+' the answers to modal windows, report PDFs and the signer's card.
 Friend Module LocalServers
     Public Const FtpPort As Integer = 2121, SmtpPort As Integer = 2525, ServicesPort As Integer = 8090
     Public Const FtpUser As String = "referti", FtpPassword As String = "ftp-pw"
