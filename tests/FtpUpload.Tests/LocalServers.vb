@@ -1,9 +1,13 @@
 Imports System.IO
 Imports System.Net.Sockets
+Imports System.Reflection
+Imports iTextSharp.text
+Imports iTextSharp.text.pdf
 
 ' Starts, once per test run, the servers the tests talk to on 127.0.0.1: Debian's pyftpdlib (FTP),
 ' aiosmtpd (SMTP, each message stored in a Maildir) and the stand-in services of stubs/Services.
-' Each is stopped when the test process ends.
+' Each is stopped when the test process ends. Also what both test projects share: the reader stand-in,
+' the answers to modal windows, report PDFs and the signer's card.
 Friend Module LocalServers
     Public Const FtpPort As Integer = 2121, SmtpPort As Integer = 2525, ServicesPort As Integer = 8090
     Public Const FtpUser As String = "referti", FtpPassword As String = "ftp-pw"
@@ -35,14 +39,18 @@ Friend Module LocalServers
         SyncLock Started
             If Started.ContainsKey(port) OrElse Listening(port) Then Return
             ' The server is stopped by a watcher once the test process is gone.
-            Dim watch = $"{exe} {args.Replace("""", "\""")} >/dev/null 2>&1 & s=$!; while kill -0 {Process.GetCurrentProcess().Id} 2>/dev/null; do sleep 1; done; kill $s"
-            Started(port) = Process.Start(New ProcessStartInfo("bash", $"-c ""{watch}""") With {.UseShellExecute = False})
+            Started(port) = AtExit($"{exe} {args.Replace("""", "\""")} >/dev/null 2>&1 & s=$!;", "kill $s")
             Dim deadline = DateTime.Now.AddSeconds(20)
             Do Until Listening(port) OrElse DateTime.Now > deadline
                 Threading.Thread.Sleep(200)
             Loop
         End SyncLock
     End Sub
+
+    ' A shell that runs the commands first, then waits for the test process to end and runs last.
+    Private Function AtExit(first As String, last As String) As Process
+        Return Process.Start(New ProcessStartInfo("bash", $"-c ""{first} while kill -0 {Process.GetCurrentProcess().Id} 2>/dev/null; do sleep 1; done; {last}""") With {.UseShellExecute = False})
+    End Function
 
     Private Function Listening(port As Integer) As Boolean
         Try
@@ -70,5 +78,86 @@ Friend Module LocalServers
         Finally
             Environment.SetEnvironmentVariable("PATH", oldPath)
         End Try
+    End Function
+
+    ' Runs action while a timer answers, in turn, the modal windows it opens, and gives back what each
+    ' said: a message box its text, an input box its prompt, any other window its type's name. An
+    ' answer is the text of the button to press, the text to type into the input box or the file
+    ' dialog's name box before OK / Open, or an Action(Of Form) (posted, so that the timer answers
+    ' the windows it opens); with no answer left the window is closed.
+    Public Function Answer(action As Action, ParamArray answers() As Object) As List(Of String)
+        Const Hidden = BindingFlags.NonPublic Or BindingFlags.Instance
+        Dim shown As New List(Of String), seen As New HashSet(Of Form)
+        Using t As New Timer With {.Interval = 100}
+            AddHandler t.Tick,
+                Sub()
+                    For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso x.Visible AndAlso seen.Add(x)).ToList()
+                        Dim msg = f.GetType().GetField("msgbox_text", Hidden)
+                        ' Mono's InputBox is a plain Form
+                        shown.Add(If(msg IsNot Nothing, CStr(msg.GetValue(f)), If(f.GetType() Is GetType(Form), f.Controls.OfType(Of Label).First().Text, f.GetType().Name)))
+                        Dim a = If(shown.Count <= answers.Length, answers(shown.Count - 1), Nothing)
+                        Dim buttons = f.Controls.OfType(Of Button)()
+                        If a Is Nothing Then
+                            f.Close()
+                        ElseIf TypeOf a Is Action(Of Form) Then
+                            f.BeginInvoke(New MethodInvoker(Sub()
+                                                                CType(a, Action(Of Form))(f)
+                                                                seen.Remove(f) ' a dialog object may be shown again
+                                                            End Sub))
+                        ElseIf buttons.Any(Function(b) b.Text = CStr(a)) Then
+                            buttons.First(Function(b) b.Text = CStr(a)).PerformClick()
+                        Else
+                            Dim owner = f.GetType().GetField("owner", Hidden)?.GetValue(f)
+                            Dim box As Control = If(owner Is Nothing, f.Controls.OfType(Of TextBox).First(), GetType(FileDialog).GetField("fileNameComboBox", Hidden).GetValue(owner))
+                            box.Text = CStr(a)
+                            buttons.First(Function(b) b.Text = "OK" OrElse b.Text = "Open").PerformClick()
+                        End If
+                    Next
+                End Sub
+            t.Start()
+            action()
+        End Using
+        Return shown
+    End Function
+
+    ' A one-page PDF showing text.
+    Public Sub MakePdf(fileName As String, text As String)
+        Using fs As New FileStream(fileName, FileMode.Create)
+            Dim doc As New Document()
+            PdfWriter.GetInstance(doc, fs)
+            doc.Open()
+            doc.Add(New Paragraph(text))
+            doc.Close()
+        End Using
+    End Sub
+
+    ' Mono's user store stands in for the signer's card: a throw-away certificate named cn, with its
+    ' key. Gives back cn.
+    Public Function AddCertificate(cn As String) As String
+        Dim dir = Path.Combine(CertHome(), Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Dim psi As New ProcessStartInfo("bash", "-c ""openssl req -x509 -newkey rsa:2048 -nodes -subj '/CN=" & cn & "' -days 2 -keyout k.pem -out c.pem" &
+            " && openssl pkcs12 -export -legacy -passout pass:pw -inkey k.pem -in c.pem -out c.pfx && certmgr -add -c -p pw My c.pfx && certmgr -importKey -c -p pw My c.pfx""") With
+            {.UseShellExecute = False, .WorkingDirectory = dir, .RedirectStandardOutput = True, .RedirectStandardError = True}
+        Using p = Process.Start(psi)
+            p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            If p.ExitCode <> 0 Then Throw New Exception(p.StandardError.ReadToEnd())
+        End Using
+        Return cn
+    End Function
+
+    ' Mono reads the user store under the first XDG_CONFIG_HOME it sees and keeps it, so every
+    ' certificate of the test process goes to one throw-away store, removed when the process ends.
+    Public Function CertHome() As String
+        Dim home = Path.Combine(Path.GetTempPath(), "test-cns-")
+        Dim cfg = Environment.GetEnvironmentVariable("XDG_CONFIG_HOME")
+        If cfg Is Nothing OrElse Not cfg.StartsWith(home) Then
+            cfg = home & Guid.NewGuid().ToString("N")
+            AtExit("", "rm -rf " & cfg)
+        End If
+        Directory.CreateDirectory(cfg)
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", cfg)
+        Return cfg
     End Function
 End Module

@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Reflection
 Imports System.Threading
 
 ' The SMS jobs against the providers' stand-in (stubs/Services, keys in this project's App.config).
@@ -17,12 +16,12 @@ Public Class SmsTests
         EnsureServices()
         Try
             Environment.CurrentDirectory = dir
-            Dim frm = Start(dir, 0, "cliente1")
+            Dim frm = StartSms(dir, 0, "cliente1")
             frm.fDecMail = True
             frm.TabFiles.SelectedTab = frm.Upload
             frm.LoadReadyFiles()
             Dim credit = CInt(frm.HowManySMS())
-            Dialogs(Sub() frm.CmdEmail2.PerformClick())
+            Answer(Sub() frm.CmdEmail2.PerformClick(), "Yes", "OK")
             ' only the report whose phone starts with § got an SMS, and the caption shows the credit left
             Assert.Equal($"SMS ({credit - 1})", frm.cmdSms.Text)
             Dim log = LogLines(dir)
@@ -35,8 +34,7 @@ Public Class SmsTests
             Assert.Contains("""Password referto: " & frm.CreatePdfPassword(Marked) & """", status)
         Finally
             Environment.CurrentDirectory = cwd
-            CloseMainForm()
-            Directory.Delete(dir, True)
+            [Stop](dir)
         End Try
     End Sub
 
@@ -50,13 +48,13 @@ Public Class SmsTests
         Try
             Environment.CurrentDirectory = dir
             ' a username starting with "Sms" takes the first of the service's two addresses
-            Dim frm = Start(dir, 1, "SmsLab", $"<ServerName>ftp://127.0.0.1:{FtpPort}</ServerName><Username>{FtpUser}</Username>")
+            Dim frm = StartSms(dir, 1, "SmsLab", $"<ServerName>ftp://127.0.0.1:{FtpPort}</ServerName><Username>{FtpUser}</Username>")
             frm.FtpPassword = FtpPassword
             frm.fDecWeb = True
             frm.TabFiles.SelectedTab = frm.Upload
             frm.LoadReadyFiles()
             Dim credit = CInt(frm.HowManySMS())
-            Dialogs(Sub() frm.btnUpload.PerformClick())
+            Answer(Sub() frm.btnUpload.PerformClick(), "Yes", "OK")
             Assert.Equal(CStr(credit - 1), frm.HowManySMS())
             Dim fields = LogLines(dir).Single().Split(";"c)
             Assert.Equal("3331234567", fields(6))
@@ -66,8 +64,7 @@ Public Class SmsTests
             Assert.Contains("""Codice 403A123 password " & frm.CreatePdfPassword(Marked) & """", status)
         Finally
             Environment.CurrentDirectory = cwd
-            CloseMainForm()
-            Directory.Delete(dir, True)
+            [Stop](dir)
         End Try
     End Sub
 
@@ -77,22 +74,21 @@ Public Class SmsTests
         MakePdf(dir & name, "Referto")
         EnsureServices()
         Try
-            Dim frm = Start(dir, 0, "cliente1")
+            Dim frm = StartSms(dir, 0, "cliente1")
             frm.LstPDF.Items(0).Checked = True
-            Dim texts = Dialogs(Sub() frm.cmdSms.PerformClick())
+            Dim texts = Answer(Sub() frm.cmdSms.PerformClick(), "OK")
             Assert.StartsWith("Funzione non abilitata", texts.Single())
             Assert.True(File.Exists(dir & name))
             frm.fDecMail = True
-            Dialogs(Sub() frm.cmdSms.PerformClick())
+            Answer(Sub() frm.cmdSms.PerformClick(), "Yes", "OK")
             Assert.True(File.Exists(dir & name.Replace("_333", "_§333")))
             Assert.Equal("§3334445556", frm.LstPDF.Items(0).SubItems(7).Text)
             Assert.Equal($"SMS ({frm.HowManySMS()})", frm.cmdSms.Text)
             ' "No" takes the mark away again
-            Dialogs(Sub() frm.cmdSms.PerformClick(), "No")
+            Answer(Sub() frm.cmdSms.PerformClick(), "No", "OK")
             Assert.True(File.Exists(dir & name))
         Finally
-            CloseMainForm()
-            Directory.Delete(dir, True)
+            [Stop](dir)
         End Try
     End Sub
 
@@ -102,27 +98,26 @@ Public Class SmsTests
         EnsureServices()
         Try
             Environment.CurrentDirectory = dir
-            Dim frm = Start(dir, 0, "cliente1")
+            Dim frm = StartSms(dir, 0, "cliente1")
             For Each p In {({"ZANI", "3330000001"}), ({"ALBA", "3330000002"})}
                 Dim r = frm.SMSSend(p(1), "Avviso " & p(0))
                 frm.UpdateLogFile("A1", "15-03-2024", "CF", p(0), "MARIO", p(1), CStr(Newtonsoft.Json.Linq.JObject.Parse(r.order_id)("id")))
             Next
             frm.TabFiles.SelectedTab = frm.TabPage1
             frm.DataLog.Value = Now.AddDays(-1)
-            Assert.StartsWith("Nessun SMS inviato", Dialogs(Sub() frm.btnLog.PerformClick()).Single())
+            Assert.StartsWith("Nessun SMS inviato", Answer(Sub() frm.btnLog.PerformClick(), "OK").Single())
             frm.DataLog.Value = Now
             frm.btnLog.PerformClick()
             Assert.Equal({"ALBA", "ZANI"}, frm.lstSMS.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(4).Text))
             frm.cbxSelect.SelectedIndex = 6
             Assert.Equal({"ZANI", "ALBA"}, frm.lstSMS.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(4).Text))
             frm.lstSMS.Items(0).Selected = True
-            Dim status = Dialogs(Sub() frm.btnQuery.PerformClick()).Single()
+            Dim status = Answer(Sub() frm.btnQuery.PerformClick(), "OK").Single()
             Assert.Contains("Primary Status: 200 (Delivered)", status)
             Assert.Contains("""Avviso ZANI""", status)
         Finally
             Environment.CurrentDirectory = cwd
-            CloseMainForm()
-            Directory.Delete(dir, True)
+            [Stop](dir)
         End Try
     End Sub
 
@@ -131,12 +126,12 @@ Public Class SmsTests
         Dim dir = NewFolder(), msg = "", status = ""
         EnsureServices()
         Try
-            Start(dir, 0, "cliente1")
+            StartSms(dir, 0, "cliente1")
             Dim settings = FtpUpload.My.MyProject.Forms.FrmSettings
             settings.Show()
             settings.TabSettings.SelectedTab = settings.TabPage1
-            Dialogs(Sub() settings.btnSMSWeb.PerformClick(),
-                    onDialog:=Sub(f)
+            Answer(Sub() settings.btnSMSWeb.PerformClick(),
+                    New Action(Of Form)(Sub(f)
                                   Dim sms = DirectCast(f, FtpUpload.FrmSMS)
                                   sms.txtNumTel.Text = "3331112223"
                                   sms.txtPw.Text = "Pw1"
@@ -146,16 +141,13 @@ Public Class SmsTests
                                   sms.btnStatus.PerformClick()
                                   status = sms.txtStatus.Text
                                   sms.btnExit.PerformClick()
-                              End Sub)
+                              End Sub), "Yes")
             Assert.Equal("Codice A77 password Pw1", msg)
             Assert.Contains("Primary Status: 200 (Delivered)", status)
             Assert.Contains("""Codice A77 password Pw1""", status)
             Assert.Contains("""+393331112223""", status)
         Finally
-            FtpUpload.My.MyProject.Forms.FrmSettings.Close()
-            FtpUpload.My.MyProject.Forms.FrmSettings = Nothing
-            CloseMainForm()
-            Directory.Delete(dir, True)
+            [Stop](dir)
         End Try
     End Sub
 
@@ -166,68 +158,39 @@ Public Class SmsTests
         Dim before = If(File.Exists(dillo), File.ReadAllText(dillo), Nothing)
         EnsureServices()
         Try
-            Dim frm = Start(dir, 0, "cliente1")
+            Dim frm = StartSms(dir, 0, "cliente1")
             Dim settings = FtpUpload.My.MyProject.Forms.FrmSettings
             settings.Show()
             settings.TabSettings.SelectedTab = settings.TabPage1
-            Dim texts = Dialogs(Sub()
+            Dim texts = Answer(Sub()
                                     settings.btnSMS.PerformClick()
                                     Dim until = Now.AddSeconds(20)
                                     Do Until (File.Exists(dillo) AndAlso File.ReadAllText(dillo) <> before) OrElse Now > until
                                         Application.DoEvents()
                                         Thread.Sleep(50)
                                     Loop
-                                End Sub)
+                                End Sub, "OK")
             Assert.Equal(before & texts.Single(), File.ReadAllText(dillo))
             Dim status = frm.SMSStatus(CStr(Newtonsoft.Json.Linq.JObject.Parse(texts.Single())("id")))
             Assert.Contains("""Buongiorno, questo è un """, status)
             Assert.Contains("""AppNotifica""", status)
         Finally
             If before Is Nothing Then File.Delete(dillo) Else File.WriteAllText(dillo, before)
-            FtpUpload.My.MyProject.Forms.FrmSettings.Close()
-            FtpUpload.My.MyProject.Forms.FrmSettings = Nothing
-            CloseMainForm()
-            Directory.Delete(dir, True)
+            [Stop](dir)
         End Try
     End Sub
 
     ' MainForm on a folder of reports, e-mail through the local SMTP server, SMS through `service`.
-    Private Shared Function Start(dir As String, service As Integer, user As String, Optional extraFtp As String = "") As FtpUpload.MainForm
-        Dim ini = WriteSettings(dir, extraFtp)
-        File.WriteAllText(ini, File.ReadAllText(ini).Replace("</Settings>",
+    Private Shared Function StartSms(dir As String, service As Integer, user As String, Optional extraFtp As String = "") As FtpUpload.MainForm
+        Dim frm = Start(WriteSettings(dir, extraFtp,
             $"<Email><EmailEnabled>true</EmailEnabled><EmailNoPassword>true</EmailNoPassword><SmtpServer>127.0.0.1</SmtpServer><SmtpPort>{SmtpPort}</SmtpPort>" &
             "<EmailSender>lab@example.com</EmailSender><EmailObject>Referto</EmailObject><EmailBody>Gentile §N&amp;C</EmailBody><EmailObject2>Referto</EmailObject2><EmailBody2>In allegato</EmailBody2></Email>" &
-            $"<SMS><Service>{service}</Service><Sender>Lab</Sender><Username>{user}</Username><EmailMsg>Password referto: §PW</EmailMsg><WebMsg>Codice §NA password §PW</WebMsg></SMS></Settings>"))
-        Dim frm = LoadMainForm(ini)
+            $"<SMS><Service>{service}</Service><Sender>Lab</Sender><Username>{user}</Username><EmailMsg>Password referto: §PW</EmailMsg><WebMsg>Codice §NA password §PW</WebMsg></SMS>"))
         frm.smsPassword = "api-key"
         Return frm
     End Function
 
     Private Shared Function LogLines(dir As String) As String()
         Return File.ReadAllLines(Path.Combine(dir, "SMSLog", Now.Year.ToString(), $"SMSLog{Now:MM-dd}.csv"))
-    End Function
-
-    ' Runs action while a timer answers the modal windows it opens: a message box (Mono's, whose
-    ' text is in msgbox_text) gets the button `answer` (or its only one) and its text is kept; any other dialog is handed to onDialog, run
-    ' outside the tick so that the timer answers the message boxes it opens.
-    Private Shared Function Dialogs(action As Action, Optional answer As String = "Yes", Optional onDialog As Action(Of Form) = Nothing) As List(Of String)
-        Dim texts As New List(Of String), seen As New HashSet(Of Form)
-        Using t As New System.Windows.Forms.Timer With {.Interval = 100}
-            AddHandler t.Tick, Sub()
-                                   For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso x.Visible AndAlso seen.Add(x)).ToList()
-                                       Dim text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-                                       If text Is Nothing Then
-                                           f.BeginInvoke(onDialog, f)
-                                       Else
-                                           texts.Add(CStr(text.GetValue(f)))
-                                           Dim buttons = f.Controls.OfType(Of Button)()
-                                           Call If(buttons.FirstOrDefault(Function(b) b.Text = answer), buttons.First()).PerformClick()
-                                       End If
-                                   Next
-                               End Sub
-            t.Start()
-            action()
-        End Using
-        Return texts
     End Function
 End Class

@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Reflection
-Imports iTextSharp.text
 Imports iTextSharp.text.pdf
 Imports TortaRix
 
@@ -9,79 +8,12 @@ Public Class LabFormsTests
     Private Const A As String = "ROSSI_MARIO_RSSMRA80A01H501U_15-03-2024_A123__mario.rossi@example.com_3331234567.pdf"
     Private Const B As String = "BIANCHI_ANNA_BNCNNA75B41F205X_16-03-2024_A124_SC__3339876543.pdf"
     Private Const NotEnabled As String = "Funzione non abilitata ... contattare GalreTix!"
-    Private Shared ReadOnly CnsName As New Lazy(Of String)(AddressOf AddCnsCertificate)
+    Private Shared ReadOnly CnsName As New Lazy(Of String)(Function() AddCertificate("Lab Firma " & Guid.NewGuid().ToString("N").Substring(0, 8)))
 
-    ' Answers the modal dialogs in turn: a button's text, text for an InputBox (then OK), a file
-    ' name for the file dialog (then Open), or an Action(Of Form). Gives back each dialog's message.
-    Private Shared Function Answer(action As Action, ParamArray answers() As Object) As List(Of String)
-        Dim shown As New List(Of String), seen As New HashSet(Of Form)
-        Using t As New Timer With {.Interval = 150}
-            AddHandler t.Tick,
-                Sub()
-                    For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso x.Visible AndAlso Not seen.Contains(x)).ToList()
-                        seen.Add(f)
-                        Dim msg = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-                        shown.Add(If(msg IsNot Nothing, CStr(msg.GetValue(f)), If(f.Controls.OfType(Of TextBox).Any(), f.Controls.OfType(Of Label).First().Text, f.Text)))
-                        Dim a = If(shown.Count <= answers.Length, answers(shown.Count - 1), Nothing)
-                        Dim buttons = f.Controls.OfType(Of Button)()
-                        If a Is Nothing Then
-                            f.Close()
-                        ElseIf TypeOf a Is Action(Of Form) Then
-                            CType(a, Action(Of Form))(f)
-                        ElseIf buttons.Any(Function(b) b.Text = CStr(a)) Then
-                            buttons.First(Function(b) b.Text = CStr(a)).PerformClick()
-                        Else
-                            Dim owner = f.GetType().GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(f)
-                            Dim box As Control = If(owner Is Nothing, f.Controls.OfType(Of TextBox).First(), GetType(FileDialog).GetField("fileNameComboBox", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(owner))
-                            box.Text = CStr(a)
-                            buttons.First(Function(b) b.Text = "OK" OrElse b.Text = "Open").PerformClick()
-                        End If
-                    Next
-                End Sub
-            t.Start()
-            action()
-        End Using
-        Return shown
-    End Function
-
-    ' Mono reads the user store under the first XDG_CONFIG_HOME it sees and keeps it, so every test
-    ' of the process that needs the card uses one throw-away store.
+    ' TortaRixTests' card goes to the same store.
     Friend Shared Function CertHome() As String
-        Dim home = Path.Combine(Path.GetTempPath(), "trx-cns-")
-        Dim cfg = Environment.GetEnvironmentVariable("XDG_CONFIG_HOME")
-        If cfg Is Nothing OrElse Not cfg.StartsWith(home) Then cfg = home & Guid.NewGuid().ToString("N")
-        Directory.CreateDirectory(cfg)
-        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", cfg)
-        Return cfg
+        Return LocalServers.CertHome()
     End Function
-
-    ' Mono's user store stands in for the card: a throw-away certificate with its key.
-    Private Shared Function AddCnsCertificate() As String
-        Dim cn = "Lab Firma " & Guid.NewGuid().ToString("N").Substring(0, 8)
-        CertHome()
-        Dim dir = Path.Combine(Path.GetTempPath(), "lab-cns-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(dir)
-        Dim psi As New ProcessStartInfo("bash", "-c ""openssl req -x509 -newkey rsa:2048 -nodes -subj '/CN=" & cn & "' -days 2 -keyout k.pem -out c.pem" &
-            " && openssl pkcs12 -export -legacy -passout pass:pw -inkey k.pem -in c.pem -out c.pfx && certmgr -add -c -p pw My c.pfx && certmgr -importKey -c -p pw My c.pfx""") With
-            {.UseShellExecute = False, .WorkingDirectory = dir, .RedirectStandardOutput = True, .RedirectStandardError = True}
-        Using p = Process.Start(psi)
-            p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
-            If p.ExitCode <> 0 Then Throw New Exception(p.StandardError.ReadToEnd())
-        End Using
-        Directory.Delete(dir, True)
-        Return cn
-    End Function
-
-    Private Shared Sub MakePdf(fileName As String, text As String)
-        Using fs As New FileStream(fileName, FileMode.Create)
-            Dim doc As New Document()
-            PdfWriter.GetInstance(doc, fs)
-            doc.Open()
-            doc.Add(New Paragraph(text))
-            doc.Close()
-        End Using
-    End Sub
 
     ' A report folder (with Allegati/allegato.pdf) and its RefertiWeb.xml; the form, as a host
     ' creates and shows it.
