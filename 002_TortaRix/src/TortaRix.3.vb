@@ -38,6 +38,8 @@ Partial Public Class TortaRix
                     Return (m_cda_FilePath)
                 Case Is = "RefertoB64"
                     Return (m_cda_RefertoB64)
+                Case Is = "XmlResponse"
+                    Return (m_FSE_XmlResponse)
                 ' Unknown names show a message and return an empty string, not Nothing.
                 Case Else
                     MessageBox.Show("Proprieta di sola scrittura")
@@ -65,6 +67,12 @@ Partial Public Class TortaRix
                         '-------------------------------------
                     Case "CertPassword"
                         m_FSE_CertPassword = value
+                    Case "TsAuthMode"
+                        m_FSE_TsAuthMode = value
+                    Case "UserName"
+                        m_FSE_UserName = value
+                    Case "Password"
+                        m_FSE_Password = value
                         '-------------------------------------
                     Case "IdentificativoUtente"
                         m_FSE_IdentificativoUtente = value
@@ -191,6 +199,7 @@ Partial Public Class TortaRix
                         m_rootAuthorityName = value
                     Case "cdaFilePath"
                         m_cda_FilePath = value
+                        m_FSE_cdaFilePath = value
 
                         '-------------------------------------
                     Case "custodian"

@@ -462,7 +462,7 @@ Partial Public Class TortaRix
                 'Creiamo la classe wcf-
                 Dim TSWcf As FSE_CancMetadati.cancellazioneMetadatiPTClient
 
-                ' Mode 1 authenticates with m_CNS_Cert over transport TLS, set both as the WCF
+                ' Mode 1 authenticates with pdfCert over transport TLS, set both as the WCF
                 ' client certificate and on the behavior. Other modes pass user name and password
                 ' to the behavior instead.
                 If Me.m_FSE_TsAuthMode = 1 Then
@@ -475,9 +475,9 @@ Partial Public Class TortaRix
 
                     TSWcf = New FSE_CancMetadati.cancellazioneMetadatiPTClient(TestBinding, TestEndPoint)
 
-                    TSWcf.ClientCredentials.ClientCertificate.Certificate = m_CNS_Cert
+                    TSWcf.ClientCredentials.ClientCertificate.Certificate = pdfCert
 
-                    SR_BasAuth = New BasicAuthenticationBehavior("", "", m_CNS_Cert)
+                    SR_BasAuth = New BasicAuthenticationBehavior("", "", pdfCert)
 
                     TSWcf.Endpoint.Behaviors.Add(SR_BasAuth)
 
@@ -589,9 +589,9 @@ Partial Public Class TortaRix
 
                     TSWcf = New FSE_RicercaDocumenti.ricercaDocumentiPTClient(TestBinding, TestEndPoint)
 
-                    TSWcf.ClientCredentials.ClientCertificate.Certificate = m_CNS_Cert
+                    TSWcf.ClientCredentials.ClientCertificate.Certificate = pdfCert
 
-                    SR_BasAuth = New BasicAuthenticationBehavior("", "", m_CNS_Cert)
+                    SR_BasAuth = New BasicAuthenticationBehavior("", "", pdfCert)
 
                     TSWcf.Endpoint.Behaviors.Add(SR_BasAuth)
 

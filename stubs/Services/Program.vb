@@ -11,6 +11,7 @@ Module Program
         Dim port = If(args.Length > 0, args(0), "8090")
         Dim listener As New HttpListener()
         listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
+        IniServices.Start()
         listener.Start()
         Console.WriteLine("Services listening on http://127.0.0.1:" & port & "/")
         Do
