@@ -5,7 +5,7 @@
 Imports System.Text
 
 Module Program
-    Private ReadOnly Handlers As Func(Of HttpListenerContext, String, Boolean)() = {}
+    Private ReadOnly Handlers As Func(Of HttpListenerContext, String, Boolean)() = {AddressOf MoliseZcs.Handle}
 
     Sub Main(args As String())
         Dim port = If(args.Length > 0, args(0), "8090")
