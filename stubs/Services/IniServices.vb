@@ -21,15 +21,19 @@ Module IniServices
         Dim cert = MakeCertificate()
         Dim listener As New TcpListener(IPAddress.Loopback, Port)
         listener.Start()
+        ' one thread per connection, so that a connection the client leaves open holds up no other
         Dim t As New Threading.Thread(Sub()
                                           Do
-                                              Using client = listener.AcceptTcpClient()
-                                                  Try
-                                                      Serve(client, cert)
-                                                  Catch ex As Exception
-                                                      Console.WriteLine("INI: " & ex.Message)
-                                                  End Try
-                                              End Using
+                                              Dim client = listener.AcceptTcpClient()
+                                              Call New Threading.Thread(Sub()
+                                                                            Using client
+                                                                                Try
+                                                                                    Serve(client, cert)
+                                                                                Catch ex As Exception
+                                                                                    Console.WriteLine("INI: " & ex.Message)
+                                                                                End Try
+                                                                            End Using
+                                                                        End Sub) With {.IsBackground = True}.Start()
                                           Loop
                                       End Sub) With {.IsBackground = True}
         t.Start()
@@ -59,7 +63,6 @@ Module IniServices
                 If line = "" Then Exit Do
                 headers(line.Substring(0, line.IndexOf(":"c))) = line.Substring(line.IndexOf(":"c) + 1).Trim()
             Loop
-            If headers.ContainsKey("Expect") Then Send(ssl, "HTTP/1.1 100 Continue" & vbCrLf & vbCrLf)
             Dim body(CInt(If(headers.ContainsKey("Content-Length"), headers("Content-Length"), "0")) - 1) As Byte
             Dim read = 0
             While read < body.Length

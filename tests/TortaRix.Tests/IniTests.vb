@@ -7,6 +7,7 @@ Imports System.Text
 Imports Ctl = TortaRix.TortaRix
 
 ' FSE_FindDoc and FSE_DeleteDoc (INI, Sistema TS) against the stand-in on https://127.0.0.1:8444.
+<Collection("TortaRix")>
 Public Class IniTests
     Private Const IniUrl As String = "https://127.0.0.1:8444/ini"
 

@@ -6,6 +6,7 @@ Imports Ctl = TortaRix.TortaRix
 
 ' Regional publication: Molise (IBIS-AG SOAP) and Calabria (ZCS REST) against the stand-in on
 ' 127.0.0.1:8090 (App.config points ZcsUrl there).
+<Collection("TortaRix")>
 Public Class RegionalTests
 
     ' The jobs answer on the form thread (Await) and through MsgBox: start() runs there, then the

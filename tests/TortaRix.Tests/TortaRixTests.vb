@@ -3,6 +3,7 @@ Imports System.Xml
 Imports System.Xml.Schema
 Imports Ctl = TortaRix.TortaRix
 
+<Collection("TortaRix")>
 Public Class TortaRixTests
 
     ' Closes the dialogs the control opens (MsgBox, MessageBox) and counts them.
