@@ -4,6 +4,8 @@
 ' a caller is let in with the Basic credentials below or with any client certificate.
 ' Mono's WCF client sends the MTOM request without the boundary in its header and drops the body
 ' namespaces: the envelope is found in the body as it is, and the answer is an MTOM multipart.
+' One request per connection, closed after the answer, and no "100 Continue": otherwise Mono's WCF
+' client now and then misses the answer and waits for its timeout.
 Imports System.Diagnostics
 Imports System.Net.Security
 Imports System.Net.Sockets
@@ -49,7 +51,9 @@ Module IniServices
                 p.WaitForExit()
             End Using
         Next
-        Return New X509Certificate2(Path.Combine(dir, "s.pfx"), "pw")
+        Dim cert As New X509Certificate2(Path.Combine(dir, "s.pfx"), "pw")
+        Directory.Delete(dir, True)
+        Return cert
     End Function
 
     Private Sub Serve(client As TcpClient, cert As X509Certificate2)
