@@ -91,7 +91,7 @@ Partial Public Class TortaRix
     ''' through message boxes, and no field is changed.
     ''' </summary>
     Public Async Function InviaReferto(datiRef As String) As Task
-        Dim apiUrl As String = "https://conv-calabria.zcscloud.com/api/calabria/fse/lis/pubblicazione"
+        Dim apiUrl As String = If(System.Configuration.ConfigurationManager.AppSettings("ZcsUrl"), "https://conv-calabria.zcscloud.com") & "/api/calabria/fse/lis/pubblicazione"
 
         ' Creare il contenuto della richiesta JSON
         Dim content As New StringContent(datiRef, Encoding.UTF8, "application/json")
@@ -132,7 +132,7 @@ Partial Public Class TortaRix
         Me.m_ZCS_TokenJwt = ""
 
         ' Configura l'endpoint per l'autenticazione
-        Dim tokenUrl As String = "https://conv-calabria.zcscloud.com/realms/conv-calabria.zcscloud.com/protocol/openid-connect/token"
+        Dim tokenUrl As String = If(System.Configuration.ConfigurationManager.AppSettings("ZcsUrl"), "https://conv-calabria.zcscloud.com") & "/realms/conv-calabria.zcscloud.com/protocol/openid-connect/token"
 
         ' Prepara i dati per la richiesta di token (usando client_id, client_secret, grant_type)
         Dim formData As New Dictionary(Of String, String)()
@@ -193,7 +193,7 @@ Partial Public Class TortaRix
         ' request is still pending.
         Me.m_ZCS_ConfigInviata = False
         ' Endpoint per l'invio della configurazione
-        Dim configServicesUrl As String = "https://conv-calabria.zcscloud.com/api/calabria/fse/configurazione/uploadConfigurazione"
+        Dim configServicesUrl As String = If(System.Configuration.ConfigurationManager.AppSettings("ZcsUrl"), "https://conv-calabria.zcscloud.com") & "/api/calabria/fse/configurazione/uploadConfigurazione"
 
         ' The relative path is resolved against the current directory. This read is outside the
         ' Try, and in an Async Sub an exception raised here goes to the UI synchronization context
@@ -361,9 +361,8 @@ Partial Public Class TortaRix
 
                         Dim prestazioni As New JArray
 
-                        ' The bound is inclusive, so indices 0 to m_EsamiCount are read. Every
-                        ' prescription gets the same exam list and the same prescriber.
-                        For p As Integer = 0 To Me.m_EsamiCount
+                        ' Every prescription gets the same exam list and the same prescriber.
+                        For p As Integer = 0 To Me.m_EsamiCount - 1
                             Dim prestazione As New JObject
                             prestazione("versioneCatalogoRegionale") = Me.m_Esami(p).sectionCodeReg
                             prestazione("codiceCatalogoRegionale") = Me.m_Esami(p).sectionCodeNaz
@@ -409,7 +408,7 @@ Partial Public Class TortaRix
                 Me.FSE_SendErrorDes = "Errore nella creazione di dati.sjon: " + ex.Message
             End Try
 
-            apiUrl = "https://conv-calabria.zcscloud.com/api/calabria/fse/lis/pubblicazione"
+            apiUrl = If(System.Configuration.ConfigurationManager.AppSettings("ZcsUrl"), "https://conv-calabria.zcscloud.com") & "/api/calabria/fse/lis/pubblicazione"
 
             ' Creare il contenuto della richiesta JSON
             Dim contentIP As New StringContent(datijsonString, Encoding.UTF8, "application/json")
@@ -462,7 +461,7 @@ Partial Public Class TortaRix
                 'Creiamo la classe wcf-
                 Dim TSWcf As FSE_CancMetadati.cancellazioneMetadatiPTClient
 
-                ' Mode 1 authenticates with m_CNS_Cert over transport TLS, set both as the WCF
+                ' Mode 1 authenticates with pdfCert over transport TLS, set both as the WCF
                 ' client certificate and on the behavior. Other modes pass user name and password
                 ' to the behavior instead.
                 If Me.m_FSE_TsAuthMode = 1 Then
@@ -475,9 +474,9 @@ Partial Public Class TortaRix
 
                     TSWcf = New FSE_CancMetadati.cancellazioneMetadatiPTClient(TestBinding, TestEndPoint)
 
-                    TSWcf.ClientCredentials.ClientCertificate.Certificate = m_CNS_Cert
+                    TSWcf.ClientCredentials.ClientCertificate.Certificate = pdfCert
 
-                    SR_BasAuth = New BasicAuthenticationBehavior("", "", m_CNS_Cert)
+                    SR_BasAuth = New BasicAuthenticationBehavior("", "", pdfCert)
 
                     TSWcf.Endpoint.Behaviors.Add(SR_BasAuth)
 
@@ -589,9 +588,9 @@ Partial Public Class TortaRix
 
                     TSWcf = New FSE_RicercaDocumenti.ricercaDocumentiPTClient(TestBinding, TestEndPoint)
 
-                    TSWcf.ClientCredentials.ClientCertificate.Certificate = m_CNS_Cert
+                    TSWcf.ClientCredentials.ClientCertificate.Certificate = pdfCert
 
-                    SR_BasAuth = New BasicAuthenticationBehavior("", "", m_CNS_Cert)
+                    SR_BasAuth = New BasicAuthenticationBehavior("", "", pdfCert)
 
                     TSWcf.Endpoint.Behaviors.Add(SR_BasAuth)
 

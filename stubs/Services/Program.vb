@@ -5,13 +5,14 @@
 Imports System.Text
 
 Module Program
-    Private ReadOnly Handlers As Func(Of HttpListenerContext, String, Boolean)() = {AddressOf SmsProviders.Handle, AddressOf X1V1.Handle, AddressOf DocumentService.Handle}
+    Private ReadOnly Handlers As Func(Of HttpListenerContext, String, Boolean)() = {AddressOf SmsProviders.Handle, AddressOf X1V1.Handle, AddressOf DocumentService.Handle, AddressOf MoliseZcs.Handle}
 
     Sub Main(args As String())
         Dim port = If(args.Length > 0, args(0), "8090")
         FseGateway.Start()
         Dim listener As New HttpListener()
         listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
+        IniServices.Start()
         listener.Start()
         Console.WriteLine("Services listening on http://127.0.0.1:" & port & "/")
         Do

@@ -10,11 +10,6 @@ Public Class LabFormsTests
     Private Const NotEnabled As String = "Funzione non abilitata ... contattare GalreTix!"
     Private Shared ReadOnly CnsName As New Lazy(Of String)(Function() AddCertificate("Lab Firma " & Guid.NewGuid().ToString("N").Substring(0, 8)))
 
-    ' TortaRixTests' card goes to the same store.
-    Friend Shared Function CertHome() As String
-        Return LocalServers.CertHome()
-    End Function
-
     ' A report folder (with Allegati/allegato.pdf) and its RefertiWeb.xml; the form, as a host
     ' creates and shows it.
     Private Shared Function NewLab(extra As String, ParamArray reports() As String) As FrmLABFtpEmail

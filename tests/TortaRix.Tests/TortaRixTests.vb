@@ -3,6 +3,7 @@ Imports System.Xml
 Imports System.Xml.Schema
 Imports Ctl = TortaRix.TortaRix
 
+<Collection("TortaRix")>
 Public Class TortaRixTests
 
     ' Closes the dialogs the control opens (MsgBox, MessageBox) and counts them.
@@ -84,7 +85,7 @@ Public Class TortaRixTests
     Private Shared m_cnsStore As String
     Friend Shared Sub EnsureCnsStore()
         If m_cnsStore IsNot Nothing Then Return
-        Dim dir = LabFormsTests.CertHome()
+        Dim dir = LocalServers.CertHome()
         Dim pfx = Path.Combine(dir, "cns.pfx")
         Run("openssl", $"req -x509 -newkey rsa:2048 -nodes -subj ""/CN=Rossi Mario CNS"" -days 2 -keyout {dir}/k.pem -out {dir}/c.pem", dir)
         Run("openssl", $"pkcs12 -export -legacy -passout pass:pw -inkey {dir}/k.pem -in {dir}/c.pem -out {pfx}", dir)
