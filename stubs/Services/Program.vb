@@ -37,6 +37,9 @@ Module Program
         ctx.Response.StatusCode = status
         ctx.Response.ContentType = contentType
         ctx.Response.ContentLength64 = bytes.Length
+        ' Mono's HttpWebRequest, given a kept-alive connection again for a WCF call, waited for an
+        ' answer that had come: each answer closes its connection.
+        ctx.Response.KeepAlive = False
         ctx.Response.OutputStream.Write(bytes, 0, bytes.Length)
         ctx.Response.Close()
     End Sub

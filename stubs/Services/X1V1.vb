@@ -22,9 +22,6 @@ Module X1V1
         Dim security = envelope.Element(env + "Header").Elements().FirstOrDefault(Function(e) e.Name.LocalName = "Security")
         Dim answer = If(service = "/x1v1/sts", Issue(env, security), Register(security, envelope.Element(env + "Body").Elements().First()))
         Dim soap12 = env.NamespaceName = "http://www.w3.org/2003/05/soap-envelope"
-        ' Mono's HttpWebRequest, given one of these connections again for a WCF call, waited for
-        ' an answer that had come: each answer closes its connection.
-        ctx.Response.KeepAlive = False
         Reply(ctx, If(answer.Name.LocalName = "Fault", 500, 200), If(soap12, "application/soap+xml; charset=utf-8", "text/xml; charset=utf-8"),
               New XElement(env + "Envelope", New XAttribute(XNamespace.Xmlns + "env", env), New XElement(env + "Body", answer)).ToString(SaveOptions.DisableFormatting))
         Return True
