@@ -86,12 +86,18 @@ Partial Public Class TortaRix
         End Using
     End Function
 
+    ' The Calabria ZCS services' address: the appSettings key "ZcsUrl" of the host's config, or
+    ' today's address when the key is absent.
+    Private Function ZcsUrl() As String
+        Return If(System.Configuration.ConfigurationManager.AppSettings("ZcsUrl"), "https://conv-calabria.zcscloud.com")
+    End Function
+
     ''' <summary>
     ''' Posts the caller's JSON unchanged with the stored bearer token. The outcome is reported only
     ''' through message boxes, and no field is changed.
     ''' </summary>
     Public Async Function InviaReferto(datiRef As String) As Task
-        Dim apiUrl As String = If(System.Configuration.ConfigurationManager.AppSettings("ZcsUrl"), "https://conv-calabria.zcscloud.com") & "/api/calabria/fse/lis/pubblicazione"
+        Dim apiUrl As String = ZcsUrl() & "/api/calabria/fse/lis/pubblicazione"
 
         ' Creare il contenuto della richiesta JSON
         Dim content As New StringContent(datiRef, Encoding.UTF8, "application/json")
@@ -132,7 +138,7 @@ Partial Public Class TortaRix
         Me.m_ZCS_TokenJwt = ""
 
         ' Configura l'endpoint per l'autenticazione
-        Dim tokenUrl As String = If(System.Configuration.ConfigurationManager.AppSettings("ZcsUrl"), "https://conv-calabria.zcscloud.com") & "/realms/conv-calabria.zcscloud.com/protocol/openid-connect/token"
+        Dim tokenUrl As String = ZcsUrl() & "/realms/conv-calabria.zcscloud.com/protocol/openid-connect/token"
 
         ' Prepara i dati per la richiesta di token (usando client_id, client_secret, grant_type)
         Dim formData As New Dictionary(Of String, String)()
@@ -193,7 +199,7 @@ Partial Public Class TortaRix
         ' request is still pending.
         Me.m_ZCS_ConfigInviata = False
         ' Endpoint per l'invio della configurazione
-        Dim configServicesUrl As String = If(System.Configuration.ConfigurationManager.AppSettings("ZcsUrl"), "https://conv-calabria.zcscloud.com") & "/api/calabria/fse/configurazione/uploadConfigurazione"
+        Dim configServicesUrl As String = ZcsUrl() & "/api/calabria/fse/configurazione/uploadConfigurazione"
 
         ' The relative path is resolved against the current directory. This read is outside the
         ' Try, and in an Async Sub an exception raised here goes to the UI synchronization context
@@ -408,7 +414,7 @@ Partial Public Class TortaRix
                 Me.FSE_SendErrorDes = "Errore nella creazione di dati.sjon: " + ex.Message
             End Try
 
-            apiUrl = If(System.Configuration.ConfigurationManager.AppSettings("ZcsUrl"), "https://conv-calabria.zcscloud.com") & "/api/calabria/fse/lis/pubblicazione"
+            apiUrl = ZcsUrl() & "/api/calabria/fse/lis/pubblicazione"
 
             ' Creare il contenuto della richiesta JSON
             Dim contentIP As New StringContent(datijsonString, Encoding.UTF8, "application/json")
