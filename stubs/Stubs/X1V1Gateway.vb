@@ -1,4 +1,4 @@
-' Stand-in for Dedalus' X1V1 gateway client library (Eu.Dedalus.X1V1Gateway): the types TortaRix
+' Stand-in for the X1V1 gateway client library (Eu.Dedalus.X1V1Gateway): the types TortaRix
 ' and FrmFSE create and fill, with the members they call. RequestSecurityToken sends a WS-Trust
 ' token request (user name and password) to SecurityEndpoint; ProvideAndRegisterDocumentSet sends an
 ' XDS.b provide-and-register request (the set's ebRIM metadata, the token and the document bytes) to
