@@ -94,7 +94,7 @@ Public Class FrmSMS
                     wc.Headers.Add("CustomerCode", User)
                     wc.Headers.Add("ApiKey", Password)
                     wc.Headers.Set(HttpRequestHeader.ContentType, "application/x-www-form-urlencoded")
-                    txt = wc.DownloadString(MainForm.SmsUrl("DilloApiUrl", "https://api.dillo.cloud/api/") & "sendaction/sms/" & txtId.Text)
+                    txt = wc.DownloadString(MainForm.DilloUrl() & "sendaction/sms/" & txtId.Text)
                     txtStatus.Text = ParseJson(txt)
                 Catch ex As WebException
                     Dim statusCode As HttpStatusCode = DirectCast(ex.Response, HttpWebResponse).StatusCode

@@ -516,7 +516,7 @@ Public Class FrmSettings
                 Client.Headers.Add("ApiKey", txtSmsPassword.Text)
                 Client.Headers.Set(HttpRequestHeader.ContentType, "application/json")
                 'Sending the Get Request
-                jsonResponse = Client.DownloadString(MainForm.SmsUrl("DilloApiUrl", "https://api.dillo.cloud/api/") & "customercredit")
+                jsonResponse = Client.DownloadString(MainForm.DilloUrl() & "customercredit")
 
                 ' Replace removes every ".0" in the whole response text, so a credit of 125.0
                 ' shows as 125.

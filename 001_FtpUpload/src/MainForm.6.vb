@@ -275,7 +275,7 @@ Partial Public Class MainForm
                     client.Headers.Add("CustomerCode", smsUsername)
                     client.Headers.Add("ApiKey", smsPassword)
                     client.Headers.Set(HttpRequestHeader.ContentType, "application/json")
-                    response = client.UploadString(SmsUrl("DilloApiUrl", "https://api.dillo.cloud/api/") & "sendaction", "POST", requestJson)
+                    response = client.UploadString(DilloUrl() & "sendaction", "POST", requestJson)
                     Dim resParseJs As New SMSSent With {
                         .result = "OK",
                         .order_id = response
@@ -314,6 +314,11 @@ Partial Public Class MainForm
     ' A provider's API address: the appSettings key of the program's .config, else today's URL.
     Friend Shared Function SmsUrl(key As String, url As String) As String
         Return If(System.Configuration.ConfigurationManager.AppSettings(key), url)
+    End Function
+
+    ' The address of service 0's API (appSettings key DilloApiUrl).
+    Friend Shared Function DilloUrl() As String
+        Return SmsUrl("DilloApiUrl", "https://api.dillo.cloud/api/")
     End Function
     Private Shared Function sendSMS(ByVal auth As String(), ByVal sndSMS As SendSMS) As SMSSent
         Using webClient = New WebClient()
@@ -370,7 +375,7 @@ Partial Public Class MainForm
                     client.Headers.Add("CustomerCode", smsUsername)
                     client.Headers.Add("ApiKey", smsPassword)
                     client.Headers.Set(HttpRequestHeader.ContentType, "application/json")
-                    response = client.DownloadString(SmsUrl("DilloApiUrl", "https://api.dillo.cloud/api/") & "customercredit")
+                    response = client.DownloadString(DilloUrl() & "customercredit")
                     Return response.Replace(".0", "")
                 Catch wexc As WebException
                     Dim statusCode As HttpStatusCode = (CType(wexc.Response, HttpWebResponse)).StatusCode
@@ -438,7 +443,7 @@ Partial Public Class MainForm
                     client.Headers.Add("CustomerCode", smsUsername)
                     client.Headers.Add("ApiKey", smsPassword)
                     client.Headers.Set(HttpRequestHeader.ContentType, "application/x-www-form-urlencoded")
-                    response = client.DownloadString(SmsUrl("DilloApiUrl", "https://api.dillo.cloud/api/") & "sendaction/sms/" & smsId)
+                    response = client.DownloadString(DilloUrl() & "sendaction/sms/" & smsId)
                     Dim logOrderJS As String = ParseJson(response)
                     Return logOrderJS
                 Catch wexc As WebException
