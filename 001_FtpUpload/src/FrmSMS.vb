@@ -22,8 +22,8 @@ Public Class FrmSMS
     End Sub
 
     Private Sub btnExit_Click(sender As Object, e As EventArgs) Handles btnExit.Click
-        ' Hiding keeps this instance and its fields alive for the next showing.
-        Me.Hide()
+        ' Closing the dialog keeps this instance and its fields alive for the next showing.
+        Me.Close()
     End Sub
 
     Private Sub FrmSMS_Activated(sender As Object, e As EventArgs) Handles Me.Activated

@@ -13,9 +13,9 @@ Public Class FrmSettings
 
 
     Private Sub btnCancel_Click(sender As Object, e As EventArgs) Handles btnCancel.Click
-        ' Hide keeps the form and its controls alive. Nothing typed before Cancel is copied to
-        ' MainForm or saved.
-        Me.Hide()
+        ' Close ends the dialog and keeps the form and its controls alive. Nothing typed before
+        ' Cancel is copied to MainForm or saved.
+        Me.Close()
     End Sub
 
     Private Sub btnOk_Click(sender As Object, e As EventArgs) Handles btnOk.Click

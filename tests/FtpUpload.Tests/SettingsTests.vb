@@ -58,6 +58,9 @@ Public Class SettingsTests
                                                          End Sub))
             Assert.Equal(shown, again)
             Assert.Equal(before, File.ReadAllBytes(ini))
+            ' after Cancel the main window answers and the dialog opens again
+            Assert.True(frm.Enabled)
+            Assert.Equal({"FrmSettings"}, Answer(Sub() frm.btnSettings.PerformClick()))
         Finally
             [Stop](dir)
         End Try

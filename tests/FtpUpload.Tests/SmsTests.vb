@@ -143,6 +143,9 @@ Public Class SmsTests
                                   sms.btnExit.PerformClick()
                               End Sub), "Yes")
             Assert.Equal("Codice A77 password Pw1", msg)
+            ' after Esci the settings dialog answers and the test dialog opens again
+            Assert.True(settings.Enabled)
+            Assert.Equal({"FrmSMS"}, Answer(Sub() settings.btnSMSWeb.PerformClick()))
             Assert.Contains("Primary Status: 200 (Delivered)", status)
             Assert.Contains("""Codice A77 password Pw1""", status)
             Assert.Contains("""+393331112223""", status)
