@@ -244,8 +244,10 @@ Partial Public Class MainForm
                 reader.SelectPages(pages)
                 pdfDoc.AddPages(reader)
                 reader.Close()
+                inputStream.Close()
             Next
             pdfDoc.Close()
+            outStream.Close()
             Return True
         Catch
             MsgBox("Si è verificato un errore durante l'elaborazione .... assicurarsi che i file .pdf non siano aperti da altre applicazioni e siano privi di password!")
