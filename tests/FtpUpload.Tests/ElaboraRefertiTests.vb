@@ -55,10 +55,10 @@ Public Class ElaboraRefertiTests
             Assert.Equal("Elaborazione completata! ... proseguire con l'Upload/Email?", Answer(AddressOf frm.CmdSign.PerformClick, "Yes").Last())
             Assert.Equal({"Firmato", "Firmato"}, frm.LstPDF.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(8).Text))
             Assert.False(File.Exists(dir & Rossi & ".pdf") Or File.Exists(dir & Verdi & ".pdf"))
-            AssertSigned(dir & Rossi & "_F.pdf", "")
-            AssertSigned(dir & Verdi & "_F.pdf", pw)
-            Assert.True(FtpUpload.MainForm.IsPasswordProtected(dir & Verdi & "_F.pdf"))
-            Assert.Contains("(Firmato da " & CertName & ")Tj", PageText(dir & Verdi & "_F.pdf", pw, 1))
+            AssertSigned(dir & Rossi & "-signed.pdf", "")
+            AssertSigned(dir & Verdi & "-signed.pdf", pw)
+            Assert.True(FtpUpload.MainForm.IsPasswordProtected(dir & Verdi & "-signed.pdf"))
+            Assert.Contains("(Firmato da " & CertName & ")Tj", PageText(dir & Verdi & "-signed.pdf", pw, 1))
         Finally
             [Stop](dir)
         End Try
@@ -131,7 +131,7 @@ Public Class ElaboraRefertiTests
 
     <Fact>
     Public Sub AttachmentsAreAppendedToTheReport()
-        Dim dir = NewFolder(), att = NewFolder(), frm = StartOn(dir, Rossi, Verdi & "_F")
+        Dim dir = NewFolder(), att = NewFolder(), frm = StartOn(dir, Rossi, Verdi & "-signed")
         Try
             MakePdf(att & "a1.pdf", "Allegato 1")
             MakePdf(att & "a2.pdf", "Allegato 2")
@@ -141,8 +141,11 @@ Public Class ElaboraRefertiTests
             Dim result = dir & Rossi & "_+2.pdf"
             Assert.False(File.Exists(dir & Rossi & ".pdf"))
             Assert.Equal({"(Referto)", "(Allegato 1)", "(Allegato 2)"}, {1, 2, 3}.Select(Function(p) Regex.Match(PageText(result, "", p), "\(.*\)").Value))
-            Assert.NotNull(Row(frm, Rossi & "_+2"))
-            Row(frm, Verdi & "_F").Selected = True
+            ' the files are closed: the new report takes an attachment again
+            Row(frm, Rossi & "_+2").Selected = True
+            MenuClick(frm, frm.AggiungiAllegatoPDFToolStripMenuItem, $"""{att}a1.pdf""", "Yes")
+            Assert.Equal(4, New PdfReader(dir & Rossi & "_+3.pdf").NumberOfPages)
+            Row(frm, Verdi & "-signed").Selected = True
             Assert.Equal({"Il referto risulta firmato digitalmente ... !!"}, MenuClick(frm, frm.AggiungiAllegatoPDFToolStripMenuItem))
             MakeProtectedPdf(dir & Verdi & ".pdf", "x")
             frm.btnLoadPdf.PerformClick()
@@ -206,19 +209,19 @@ Public Class ElaboraRefertiTests
             Dim pw = frm.CreatePdfPassword(Rossi & "_+1")
             Assert.True(FtpUpload.MainForm.IsPasswordProtected(attached))
             Answer(AddressOf viewer.btnSign.PerformClick, "Yes", "OK")
-            Assert.Equal(pdfs & Rossi & "_+1_F.pdf", viewer.Text)
+            Assert.Equal(pdfs & Rossi & "_+1-signed.pdf", viewer.Text)
             AssertSigned(viewer.Text, pw)
             Assert.Equal({"(Referto)", "(Allegato 1)"}, {1, 2}.Select(Function(p) Regex.Match(PageText(viewer.Text, pw, p), "\((R|A).*?\)").Value))
             viewer.btnEsc.PerformClick()
             Assert.False(viewer.Visible)
-            Assert.Equal("Pw / Firmato", Row(frm, Rossi & "_+1_F").SubItems(8).Text)
+            Assert.Equal("Pw / Firmato", Row(frm, Rossi & "_+1-signed").SubItems(8).Text)
 
             frm.TabFiles.SelectedTab = frm.Upload
             frm.btnAddReady.PerformClick()
             frm.lstCollection.Items(0).Selected = True
             Click(frm.lstCollection, "OnDoubleClick")
             Assert.True(viewer.Visible And viewer.lblClipboard.Visible)
-            Assert.Equal(pdfs & Rossi & "_+1_F.pdf", viewer.Text)
+            Assert.Equal(pdfs & Rossi & "_+1-signed.pdf", viewer.Text)
         Finally
             [Stop](dir)
             Directory.Delete(att, True)

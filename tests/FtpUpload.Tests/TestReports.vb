@@ -13,7 +13,7 @@ Friend Module TestReports
     Public Function WriteSettings(dir As String, Optional extraFtp As String = "", Optional sections As String = "") As String
         Dim ini = dir & "RefertiWeb.xml"
         File.WriteAllText(ini, "<Settings><Ftp><ServerName>127.0.0.1</ServerName><PdfPath>" & dir & "</PdfPath>" &
-                          "<SignedString>_F</SignedString><UploadSigned>false</UploadSigned>" & extraFtp & "</Ftp>" & sections & "</Settings>")
+                          "<SignedString>-signed</SignedString><UploadSigned>false</UploadSigned>" & extraFtp & "</Ftp>" & sections & "</Settings>")
         Return ini
     End Function
 

@@ -9,7 +9,7 @@ Public Class UploadEmailTests
     <Fact>
     Public Sub TabAndButtonListOnlySignedOrProtectedReportsWhenUploadSigned()
         Dim dir = NewFolder()
-        MakePdf(dir & "ROSSI_MARIO_RSSMRA80A01H501U_15-03-2024_A123___3331234567_F.pdf", "firmato")
+        MakePdf(dir & "ROSSI_MARIO_RSSMRA80A01H501U_15-03-2024_A123___3331234567-signed.pdf", "firmato")
         MakePdf(dir & "VERDI_LUCA_VRDLCU70C03H501Z_17-03-2024_A125___3331112223.pdf", "protetto")
         Protect(dir & "VERDI_LUCA_VRDLCU70C03H501Z_17-03-2024_A125___3331112223.pdf")
         MakePdf(dir & "NERI_ANNA_NRENNA80A41H501Y_18-03-2024_A126___3330000000.pdf", "da firmare")
@@ -18,7 +18,7 @@ Public Class UploadEmailTests
             frm.TabFiles.SelectedTab = frm.Upload
             Click(frm.TabFiles)
             Assert.Equal({"ROSSI|Firmato", "VERDI|Pw "}, Rows(frm))
-            MakePdf(dir & "BIANCHI_ANNA_BNCNNA75B41F205X_16-03-2024_A124___3339876543_F.pdf", "firmato")
+            MakePdf(dir & "BIANCHI_ANNA_BNCNNA75B41F205X_16-03-2024_A124___3339876543-signed.pdf", "firmato")
             frm.btnAddReady.PerformClick()
             Assert.Equal({"BIANCHI|Firmato", "ROSSI|Firmato", "VERDI|Pw "}, Rows(frm))
         Finally
