@@ -7,11 +7,11 @@ Public Class FrmLABFtpEmailSettings
 
 
     ''' <summary>
-    ''' Hide keeps this instance alive. Load does not run again when it is shown again, so edits
-    ''' left before Cancel stay in the controls.
+    ''' Close ends the dialog and keeps this instance alive. Load does not run again when it is
+    ''' shown again, so edits left before Cancel stay in the controls.
     ''' </summary>
     Private Sub btnCancel_Click(sender As Object, e As EventArgs) Handles btnCancel.Click
-        Me.Hide()
+        Me.Close()
     End Sub
 
     ''' <summary>

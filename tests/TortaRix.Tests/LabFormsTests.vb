@@ -198,6 +198,10 @@ Public Class LabFormsTests
             Assert.NotEqual("nuova-pw", xml.<Ftp>.<Password>.Value)
             Assert.Equal("nuova-pw", frm.FtpPassword)
             Assert.Equal(CnsName.Value, frm.CName)
+            ' after Cancel the form answers and the dialog opens again
+            Answer(Sub() frm.btnSettings.PerformClick(), New Action(Of Form)(Sub(f) CType(f, FrmLABFtpEmailSettings).btnCancel.PerformClick()))
+            Assert.True(frm.Enabled)
+            Assert.Equal({"FrmLABFtpEmailSettings"}, Answer(Sub() frm.btnSettings.PerformClick()))
         Finally
             Done(frm)
         End Try
