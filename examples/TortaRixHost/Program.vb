@@ -35,15 +35,20 @@ Module Program
                 If docUrl IsNot Nothing Then
                     Dim client As New TortaRix.FSE_Telbelia.DocumentClient(New ServiceModel.BasicHttpBinding(), New ServiceModel.EndpointAddress(docUrl))
                     client.Endpoint.Behaviors.Add(New TortaRix.SecurityBehavior With {.CertCN = ctl.CName, .PinCNS = ctl.PIN, .datiAss = New TortaRix.DatiAssertion With {.addAssertions = True, .action = "C"}})
-                    Dim uri = client.addDocument(New TortaRix.FSE_Telbelia.document With {.document1 = Text.Encoding.UTF8.GetBytes("REF-0001"), .documentName = "REF-0001.pdf"},
-                                                 New TortaRix.FSE_Telbelia.repositoryDocumentURI With {.documentID = "REF-0001", .localNode = "080101", .regionalNode = "080"}, "PAI-0001")
-                    Dim docs = client.queryDocument(New TortaRix.FSE_Telbelia.adHocQuery With {.patientId = New TortaRix.FSE_Telbelia.patientIdentifier With {.extension = "PAI-0001"}})
-                    lines.Add("addDocument = " & uri.documentID & ", queryDocument(PAI-0001) = " & docs.Length & " documenti")
+                    ' the service refuses a request the card could not sign: its fault is shown
+                    Try
+                        Dim uri = client.addDocument(New TortaRix.FSE_Telbelia.document With {.document1 = Text.Encoding.UTF8.GetBytes("REF-0001"), .documentName = "REF-0001.pdf"},
+                                                     New TortaRix.FSE_Telbelia.repositoryDocumentURI With {.documentID = "REF-0001", .localNode = "080101", .regionalNode = "080"}, "PAI-0001")
+                        Dim docs = client.queryDocument(New TortaRix.FSE_Telbelia.adHocQuery With {.patientId = New TortaRix.FSE_Telbelia.patientIdentifier With {.extension = "PAI-0001"}})
+                        lines.Add("addDocument = " & uri.documentID & ", queryDocument(PAI-0001) = " & docs.Length & " documenti")
+                    Catch ex As ServiceModel.FaultException
+                        lines.Add("Servizio documenti: " & ex.Message)
+                    End Try
                 End If
                 txt.Text = String.Join(vbCrLf, lines)
                 Console.WriteLine(txt.Text)
                 If args.Contains("--fse") Then ctl.FSE_ShowTest()
-                If args.Contains("--lab") Then Call New TortaRix.FrmLABFtpEmail With {.fDecWeb = True, .fDecMail = True, .fDecPdf = True}.Show()
+                If args.Contains("--lab") Then Call New TortaRix.FrmLABFtpEmail With {.fGosanital = True, .fDecWeb = True, .fDecMail = True, .fDecPdf = True}.Show()
                 If args.Contains("--close") Then frm.Close()
             End Sub
 
