@@ -250,8 +250,10 @@ Partial Public Class TortaRix
     Public Async Sub ZCS_InvioFSECalabria()
         Dim apiUrl As String
 
-            ' Cleared first so that any failed publication leaves no stale id behind.
+            ' Cleared first so that any failed publication leaves no stale id or error behind.
             FSE_DocumentUniqueId = ""
+            FSE_SendError = False
+            FSE_SendErrorDes = ""
 
             Dim zcsPubblishIndexRequest As New JObject
 

@@ -126,12 +126,17 @@ Public Class RegionalTests
         EnsureServices()
         Dim ctl As New Ctl With {.ZCS_TokenJwt = "scaduto"}
         Dim report = NewReport()
-        For Each f In {"StrutturaUtente=S1", "IdReferto=43", "PatientBirthDate=02/03/1980", "DataValidazioneDocumento=20240102030405", "DateTime=20240102030405", "cdaFilePath=" & report}
+        For Each f In {"StrutturaUtente=S1", "IdReferto=43", "PatientId=RSSMRA80A01H501U", "PatientBirthDate=02/03/1980", "DataValidazioneDocumento=20240102030405", "DateTime=20240102030405", "cdaFilePath=" & report}
             ctl.FSE_FieldValue(f.Split("="c)(0)) = f.Substring(f.IndexOf("="c) + 1)
         Next
         Pump(AddressOf ctl.ZCS_InvioFSECalabria, Function() ctl.FSE_SendError)
         Assert.StartsWith("Errore server (Unauthorized)", ctl.FSE_SendErrorDes)
         Assert.Equal("", ctl.FSE_DocumentUniqueId)
+        ' with a valid token the same control publishes, and the old error is gone
+        ctl.ZCS_TokenJwt = TokenControl().ZCS_TokenJwt
+        Pump(AddressOf ctl.ZCS_InvioFSECalabria, Function() ctl.FSE_DocumentUniqueId <> "")
+        Assert.False(ctl.FSE_SendError, ctl.FSE_SendErrorDes)
+        Assert.Equal("", ctl.FSE_SendErrorDes)
         File.Delete(report)
     End Sub
 
