@@ -395,6 +395,7 @@ Partial Public Class TortaRix
                 FSE_TraceId = obj_jsonResponse.traceID
                 FSE_SpanId = obj_jsonResponse.spanId
                 FSE_WorkFlowId = obj_jsonResponse.workflowInstanceId
+                FSE_Warnig = obj_jsonResponse.warning
 
                 sr.Close()
                 responseStream.Close()

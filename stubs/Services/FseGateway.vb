@@ -1,13 +1,17 @@
 ' Stands in for the national FSE 2.0 gateway: document validation (multipart POST .../validation)
 ' and the status of a workflow (GET .../status/{workflowInstanceId}), over HTTPS with a client
 ' certificate on 127.0.0.1:8443. Its server certificate is made at start with openssl and left in
-' <temp>/fse-gateway/server.cer, for the callers to trust.
+' <temp>/fse-gateway/server.cer, for the callers to trust. A document to validate is a PDF that
+' carries its CDA (a ClinicalDocument in urn:hl7-org:v3) as an attached file; a CDA without
+' legalAuthenticator is accepted with a warning.
 Imports System.Diagnostics
 Imports System.Net.Security
 Imports System.Net.Sockets
 Imports System.Security.Authentication
 Imports System.Security.Cryptography.X509Certificates
 Imports System.Text
+Imports System.Xml.Linq
+Imports iTextSharp.text.pdf
 Imports Newtonsoft.Json.Linq
 
 Module FseGateway
@@ -15,6 +19,7 @@ Module FseGateway
     ' What each workflow id's last request was.
     Private ReadOnly LastRequest As New Dictionary(Of String, JObject)
     Private ReadOnly Latin1 As Encoding = Encoding.GetEncoding(28591)
+    Private ReadOnly Hl7 As XNamespace = "urn:hl7-org:v3"
 
     Public Sub Start()
         Dim listener As New TcpListener(IPAddress.Loopback, Port)
@@ -101,10 +106,12 @@ Module FseGateway
             Catch ex As Exception
                 Return Problem(status, 400, "/msg/invalid-format", "requestBody mancante o non valido", ex.Message)
             End Try
-            If Not parts.ContainsKey("file") OrElse Not parts("file").StartsWith("%PDF") Then
-                Return Problem(status, 400, "/msg/invalid-format", "File PDF mancante o non valido", "La parte 'file' non contiene un PDF")
+            Dim cda = If(parts.ContainsKey("file") AndAlso parts("file").StartsWith("%PDF"), AttachedCda(Latin1.GetBytes(parts("file"))), Nothing)
+            If cda Is Nothing Then
+                Return Problem(status, 400, "/msg/invalid-format", "File PDF mancante o non valido", "La parte 'file' non contiene un PDF con il CDA allegato")
             End If
             Dim answer As New JObject From {{"traceID", NewId()}, {"spanID", NewId()}, {"workflowInstanceId", Guid.NewGuid().ToString("N") & "^^^^urn:ihe:iti:xdw:2013:workflowInstanceId"}}
+            If cda.Element(Hl7 + "legalAuthenticator") Is Nothing Then answer("warning") = "CDA senza legalAuthenticator"
             SyncLock LastRequest
                 LastRequest(answer("workflowInstanceId").ToString()) = New JObject From {{"workflowInstanceId", answer("workflowInstanceId")}, {"eventType", requestBody("activity")},
                     {"eventDate", DateTime.UtcNow.ToString("o")}, {"eventStatus", "SUCCESS"}, {"healthDataFormat", requestBody("healthDataFormat")}, {"mode", requestBody("mode")}}
@@ -121,6 +128,25 @@ Module FseGateway
         End If
 
         Return Problem(status, 404, "/msg/not-found", "Risorsa non trovata", requestLine(0) & " " & path)
+    End Function
+
+    ' The ClinicalDocument the PDF carries as an attached file (its EmbeddedFiles), or Nothing.
+    Private Function AttachedCda(pdf As Byte()) As XElement
+        Dim reader As PdfReader
+        Try
+            reader = New PdfReader(pdf)
+        Catch ex As Exception
+            Return Nothing
+        End Try
+        For Each spec In PdfNameTree.ReadTree(reader.Catalog.GetAsDict(PdfName.Names)?.GetAsDict(PdfName.Embeddedfiles)).Values
+            Dim stream = CType(PdfReader.GetPdfObject(CType(PdfReader.GetPdfObject(spec), PdfDictionary).GetAsDict(PdfName.Ef).Get(PdfName.F)), PRStream)
+            Try
+                Dim xml = XDocument.Load(New MemoryStream(PdfReader.GetStreamBytes(stream))).Root
+                If xml.Name = Hl7 + "ClinicalDocument" Then Return xml
+            Catch ex As Xml.XmlException
+            End Try
+        Next
+        Return Nothing
     End Function
 
     Private Function Problem(ByRef status As Integer, code As Integer, type As String, title As String, detail As String) As JObject

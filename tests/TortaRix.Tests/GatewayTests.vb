@@ -9,14 +9,26 @@ Imports Ctl = TortaRix.TortaRix
 Public Class GatewayTests
     Private Const Gateway As String = "https://127.0.0.1:8443/v1/"
     Private Shared ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "trx-fse-" & Guid.NewGuid().ToString("N"))
+    ' The report with a CDA the gateway takes without a warning.
+    Private Shared Signed As String
 
     Shared Sub New()
         Directory.CreateDirectory(Dir)
         Openssl($"req -x509 -newkey rsa:2048 -nodes -subj /CN=Laboratorio -days 2 -keyout {Dir}/k.pem -out {Dir}/c.pem")
         Openssl($"pkcs12 -export -legacy -passout pass:p12-pw -inkey {Dir}/k.pem -in {Dir}/c.pem -out {Dir}/client.p12")
         File.WriteAllBytes(Path.Combine(Dir, "referto.pdf"), MakePdf())
+        Signed = WithCda("<ClinicalDocument xmlns=""urn:hl7-org:v3""><legalAuthenticator/></ClinicalDocument>")
         EnsureServices()
     End Sub
+
+    ' The report PDF with the CDA attached by FSE_AttachFile, as the host sends it for validation.
+    Private Shared Function WithCda(cda As String) As String
+        PutToolOnPath()
+        Dim name = Path.Combine(Dir, Guid.NewGuid().ToString("N"))
+        File.WriteAllText(name & ".xml", cda)
+        Assert.Equal("", New Ctl().FSE_AttachFile(Path.Combine(Dir, "referto.pdf"), name & ".xml", name & ".pdf"))
+        Return name & ".pdf"
+    End Function
 
     Private Shared Sub Openssl(args As String)
         Using p = Process.Start(New ProcessStartInfo("openssl", args) With {.UseShellExecute = False, .RedirectStandardError = True})
@@ -44,8 +56,8 @@ Public Class GatewayTests
             .jwtBearer = "eyJhbGciOiJSUzI1NiJ9.bearer", .jwtSignature = "eyJhbGciOiJSUzI1NiJ9.signature", .p12FilePath = Path.Combine(Dir, "client.p12"), .p12Password = "p12-pw"}
     End Function
 
-    Private Shared Function Validate() As Ctl
-        Dim ctl = NewControl(Gateway & "documents/validation")
+    Private Shared Function Validate(Optional pdf As String = Nothing) As Ctl
+        Dim ctl = NewControl(Gateway & "documents/validation", pdf:=If(pdf, Signed))
         ctl.FSE_RichiestaHttp()
         Return ctl
     End Function
@@ -57,6 +69,7 @@ Public Class GatewayTests
         Assert.Equal(16, ctl.FSE_TraceId.Length)
         Assert.Equal(16, ctl.FSE_SpanId.Length)
         Assert.EndsWith("^^^^urn:ihe:iti:xdw:2013:workflowInstanceId", ctl.FSE_WorkFlowId)
+        Assert.Null(ctl.FSE_Warnig)
         Dim log = File.ReadAllText(Path.Combine(CurDir(), "FSE_RichiestaHttp.txt"))
         Assert.Contains("Authorization: ***", log)
         Assert.Contains("name=""requestBody""", log)
@@ -91,6 +104,18 @@ Public Class GatewayTests
         Assert.Contains("400", ctl.FSE_SendErrorDes)
         Assert.Contains("Status: 400" & vbNewLine & "Title: File PDF mancante o non valido", ctl.FSE_Problem)
         Assert.Equal(16, ctl.FSE_TraceId.Length)
+    End Sub
+
+    <Fact>
+    Public Sub ValidationWantsTheCdaAttachedAndHandsOnTheWarning()
+        Dim ctl = Validate(WithCda("<ClinicalDocument xmlns=""urn:hl7-org:v3""/>"))
+        Assert.False(ctl.FSE_SendError, ctl.FSE_SendErrorDes)
+        Assert.Equal("CDA senza legalAuthenticator", ctl.FSE_Warnig)
+        For Each pdf In {"referto.pdf", WithCda("<ClinicalDocument/>")}
+            ctl = Validate(pdf)
+            Assert.True(ctl.FSE_SendError)
+            Assert.Contains("Detail: La parte 'file' non contiene un PDF con il CDA allegato", ctl.FSE_Problem)
+        Next
     End Sub
 
     <Fact>
