@@ -4,6 +4,20 @@ Imports TortaRix.FSE_Telbelia
 ' The caller's part, as a host does it: the client on a binding and address, SecurityBehavior added,
 ' then the operation; the stand-in service checks the signature each request carries.
 Public Class SoapSecurityTests
+    Implements IDisposable
+
+    ' Mono's Windows Forms put their SynchronizationContext on a thread that creates a form (the
+    ' header's certificate list does), and Mono's HttpWebRequest now and then posts a step of the
+    ' request to it; the synchronous WCF call blocks that thread, so the step never ran and the call
+    ' ended after a minute in a TimeoutException. The caller keeps its own context while a test runs.
+    Public Sub New()
+        WindowsFormsSynchronizationContext.AutoInstall = False
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        WindowsFormsSynchronizationContext.AutoInstall = True
+    End Sub
+
     Private Shared ReadOnly ServiceUrl As String = $"http://127.0.0.1:{ServicesPort}/fse/IDocumentService"
 
     Private Shared Function NewClient(certCN As String) As DocumentClient
