@@ -142,12 +142,15 @@ Friend Module LocalServers
     End Sub
 
     ' Mono's user store stands in for the signer's card: a throw-away certificate named cn, with its
-    ' key. Gives back cn.
+    ' key. Gives back cn. The key is signer-key.pem beside the tests: Mono 6.8 drops from its store the
+    ' key of a certificate when a part of the RSA key begins with a zero byte (about one newly made
+    ' key in forty), and the signer's certificate was then now and then "without private key".
     Public Function AddCertificate(cn As String) As String
         Dim dir = Path.Combine(CertHome(), Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
-        Dim psi As New ProcessStartInfo("bash", "-c ""openssl req -x509 -newkey rsa:2048 -nodes -subj '/CN=" & cn & "' -days 2 -keyout k.pem -out c.pem" &
-            " && openssl pkcs12 -export -legacy -passout pass:pw -inkey k.pem -in c.pem -out c.pfx && certmgr -add -c -p pw My c.pfx && certmgr -importKey -c -p pw My c.pfx""") With
+        Dim key = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "signer-key.pem")
+        Dim psi As New ProcessStartInfo("bash", "-c ""openssl req -x509 -key " & key & " -subj '/CN=" & cn & "' -days 2 -out c.pem" &
+            " && openssl pkcs12 -export -legacy -passout pass:pw -inkey " & key & " -in c.pem -out c.pfx && certmgr -add -c -p pw My c.pfx && certmgr -importKey -c -p pw My c.pfx""") With
             {.UseShellExecute = False, .WorkingDirectory = dir, .RedirectStandardOutput = True, .RedirectStandardError = True}
         Using p = Process.Start(psi)
             p.StandardOutput.ReadToEnd()

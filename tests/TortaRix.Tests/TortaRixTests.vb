@@ -84,24 +84,7 @@ Public Class TortaRixTests
     ' store of our own, made once per run (Mono keeps the store's folder once it has read it).
     Private Shared m_cnsStore As String
     Friend Shared Sub EnsureCnsStore()
-        If m_cnsStore IsNot Nothing Then Return
-        Dim dir = LocalServers.CertHome()
-        Dim pfx = Path.Combine(dir, "cns.pfx")
-        Run("openssl", $"req -x509 -newkey rsa:2048 -nodes -subj ""/CN=Rossi Mario CNS"" -days 2 -keyout {dir}/k.pem -out {dir}/c.pem", dir)
-        Run("openssl", $"pkcs12 -export -legacy -passout pass:pw -inkey {dir}/k.pem -in {dir}/c.pem -out {pfx}", dir)
-        Run("certmgr", $"-add -c -p pw My {pfx}", dir)
-        Run("certmgr", $"-importKey -c -p pw My {pfx}", dir)
-        m_cnsStore = dir
-    End Sub
-
-    Private Shared Sub Run(exe As String, args As String, dir As String)
-        Dim psi As New ProcessStartInfo(exe, args) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
-        psi.EnvironmentVariables("XDG_CONFIG_HOME") = dir
-        Using p = Process.Start(psi)
-            p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
-            Assert.True(p.ExitCode = 0, exe & " " & args & ": " & p.StandardError.ReadToEnd())
-        End Using
+        If m_cnsStore Is Nothing Then m_cnsStore = AddCertificate("Rossi Mario CNS")
     End Sub
 
     <Fact>
