@@ -38,23 +38,13 @@ Friend Module LocalServers
     Private Sub Start(port As Integer, exe As String, args As String)
         SyncLock Started
             If Started.ContainsKey(port) OrElse Listening(port) Then Return
-            ' The server is stopped as the test process ends, so that the test process run next never
-            ' finds it still listening and then loses it; a watcher stops it if the process is killed.
-            If Started.Count = 0 Then AddHandler AppDomain.CurrentDomain.ProcessExit, AddressOf StopServers
-            Started(port) = Process.Start(New ProcessStartInfo("bash", $"-c ""exec {exe} {args.Replace("""", "\""")} >/dev/null 2>&1""") With {.UseShellExecute = False})
-            AtExit("", "kill " & Started(port).Id)
+            ' The server is stopped by a watcher once the test process is gone.
+            Started(port) = AtExit($"{exe} {args.Replace("""", "\""")} >/dev/null 2>&1 & s=$!;", "kill $s")
             Dim deadline = DateTime.Now.AddSeconds(20)
             Do Until Listening(port) OrElse DateTime.Now > deadline
                 Threading.Thread.Sleep(200)
             Loop
         End SyncLock
-    End Sub
-
-    Private Sub StopServers(sender As Object, e As EventArgs)
-        For Each server In Started.Values.Where(Function(p) Not p.HasExited)
-            server.Kill()
-            server.WaitForExit()
-        Next
     End Sub
 
     ' A shell that runs the commands first, then waits for the test process to end and runs last.
