@@ -145,13 +145,8 @@ Public Class GatewayTests
 
     <Fact>
     Public Sub AttachFileWritesThePdfCarryingTheCda()
-        PutToolOnPath()
         Dim cda = "<ClinicalDocument xmlns=""urn:hl7-org:v3""><id root=""2.16.840.1.113883.2.9"" extension=""R1""/></ClinicalDocument>"
-        File.WriteAllText(Path.Combine(Dir, "cda.xml"), cda)
-        Dim output = Path.Combine(Dir, "referto-cda.pdf")
-        Assert.Equal("", New Ctl().FSE_AttachFile(Path.Combine(Dir, "referto.pdf"), Path.Combine(Dir, "cda.xml"), output))
-
-        Dim reader As New PdfReader(output)
+        Dim reader As New PdfReader(WithCda(cda))
         Dim spec = reader.Catalog.GetAsDict(PdfName.Names).GetAsDict(PdfName.Embeddedfiles).GetAsArray(PdfName.Names).GetAsDict(1)
         Dim embedded = CType(PdfReader.GetPdfObject(spec.GetAsDict(PdfName.Ef).Get(PdfName.F)), PRStream)
         Assert.Equal(cda, Text.Encoding.UTF8.GetString(PdfReader.GetStreamBytes(embedded)))
