@@ -33,6 +33,8 @@ Public Class FrmPdf
 
         strPdw = MainForm.CreatePdfPassword(System.IO.Path.GetFileName(Me.Text))
         strPdw = InputBox("Digitare l'attuale Password di protezione", , strPdw)
+        ' Cancel (an empty answer) stops the signing.
+        If strPdw = "" Then Cursor.Current = Cursors.Default : Exit Sub
 
         ' The text stamp goes on before the signature, since changing the file afterwards would
         ' invalidate it.

@@ -97,12 +97,15 @@ Public Class FrmSMS
                     txt = wc.DownloadString(MainForm.DilloUrl() & "sendaction/sms/" & txtId.Text)
                     txtStatus.Text = ParseJson(txt)
                 Catch ex As WebException
-                    Dim statusCode As HttpStatusCode = DirectCast(ex.Response, HttpWebResponse).StatusCode
-                    Dim responseText As String
-                    ' The body of the server's error reply is shown to the user.
-                    Using reader = New StreamReader(ex.Response.GetResponseStream())
-                        responseText = reader.ReadToEnd()
-                    End Using
+                    Dim statusCode As HttpStatusCode? = DirectCast(ex.Response, HttpWebResponse)?.StatusCode
+                    Dim responseText As String = ex.Message
+                    ' The body of the server's error reply is shown to the user; with no reply (no
+                    ' network, a timeout), the error itself.
+                    If ex.Response IsNot Nothing Then
+                        Using reader = New StreamReader(ex.Response.GetResponseStream())
+                            responseText = reader.ReadToEnd()
+                        End Using
+                    End If
                     MsgBox("Errore SMS Query: " & responseText)
                 End Try
             End Using

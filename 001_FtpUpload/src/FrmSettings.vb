@@ -47,9 +47,8 @@ Public Class FrmSettings
             .smtpServerName = txtSmtp.Text
             .smtpPort = txtPort.Text
             .smtpSSL = chkSSL.Checked
-            ' CLng throws on an empty or non-numeric timeout. The fields assigned above are
-            ' already in MainForm by then, but nothing is written to RefertiWeb.xml.
-            .smtpTimeout = CLng(txtTimeout.Text)
+            ' An empty or non-numeric timeout is kept as 0, which MainForm reads as its default.
+            .smtpTimeout = CLng(Val(txtTimeout.Text))
             .emailSender = txtEmail.Text
             .emailSenderName = txtEmailName.Text
             .emailUsername = TxtUsername.Text
@@ -482,6 +481,7 @@ Public Class FrmSettings
         writer.Write(result.Content.ToString)
         writer.WriteLine(DateTime.Now)
         writer.WriteLine(CStr(result.Id))
+        writer.Close()
     End Sub
 
     Private Async Sub btnTestStatus_Click(sender As Object, e As EventArgs) Handles btnTestStatus.Click
@@ -495,6 +495,7 @@ Public Class FrmSettings
         writer.Write(result.Content.ToString)
         writer.WriteLine(DateTime.Now)
         writer.WriteLine(CStr(result.Id))
+        writer.Close()
     End Sub
 
     Private Sub btnCredit_Click(sender As Object, e As EventArgs) Handles btnCredit.Click
@@ -518,17 +519,23 @@ Public Class FrmSettings
                 'Sending the Get Request
                 jsonResponse = Client.DownloadString(MainForm.DilloUrl() & "customercredit")
 
-                ' Replace removes every ".0" in the whole response text, so a credit of 125.0
-                ' shows as 125.
-                MsgBox(jsonResponse.Replace(".0", ""))
+                ' A whole credit drops its ".0", so 125.0 shows as 125.
+                MsgBox(If(jsonResponse.EndsWith(".0"), jsonResponse.Substring(0, jsonResponse.Length - 2), jsonResponse))
             Catch odEx As WebException
                 Dim jsonError As String
 
                 Dim odResponse As HttpWebResponse = CType(odEx.Response, HttpWebResponse)
-                Dim statusCode As HttpStatusCode = odResponse.StatusCode
+                Dim statusCode As HttpStatusCode? = odResponse?.StatusCode
 
-                ' The service's error body is read from the failed response and shown as it is.
-                jsonError = New StreamReader(odEx.Response.GetResponseStream()).ReadToEnd()
+                ' The service's error body is read from the failed response and shown as it is;
+                ' with no reply (no network, a timeout), the error itself.
+                jsonError = odEx.Message
+                If odResponse IsNot Nothing Then
+                    Using reader As New StreamReader(odResponse.GetResponseStream())
+                        jsonError = reader.ReadToEnd()
+                    End Using
+                    odResponse.Close()
+                End If
 
 
                 MsgBox("Errore SMS Query: " & jsonError)

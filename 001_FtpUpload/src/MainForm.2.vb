@@ -45,7 +45,7 @@ Partial Public Class MainForm
                 For Each strFileName In .FileNames
                     If My.Computer.FileSystem.FileExists(strFileName) Then
                         lstItem = New ListViewItem(IO.Path.GetFileName(strFileName))
-                        lstItem.SubItems.Add("/Referti/" & Mid(lstItem.Text, lstItem.Text.IndexOf("_") + 8, 4) & "/") ' Aggiungiamo Directory  sotto-sotto cartella
+                        lstItem.SubItems.Add(txtFTPServer.Text & "/Referti/" & Mid(lstItem.Text, lstItem.Text.IndexOf("_") + 8, 4) & "/" & lstItem.Text) ' Aggiungiamo Directory  sotto-sotto cartella
                         lstItem.SubItems.Add("")
                         lstItem.SubItems.Add(strFileName)
                         lstCollection.Items.Add(lstItem) ' Aggiungiamo l'ItemListView alla ListView
@@ -57,7 +57,7 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub btnAction_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAction.Click
-        bWorker.RunWorkerAsync()
+        If Not bWorker.IsBusy Then bWorker.RunWorkerAsync()
     End Sub
 
     Private Shared Function CertificateHandler(ByVal sender As Object, ByVal certificate As System.Security.Cryptography.X509Certificates.X509Certificate, ByVal chain As System.Security.Cryptography.X509Certificates.X509Chain, ByVal SSLerror As System.Net.Security.SslPolicyErrors) As Boolean
@@ -65,8 +65,10 @@ Partial Public Class MainForm
     End Function
 
     Private Sub bWorker_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles bWorker.DoWork
-        ' Upload the files in a thread
-        For Each lstItems As ListViewItem In lstCollection.Items
+        ' Upload the files in a thread; the list is read, and each status written, on the form's thread
+        Dim items = CType(Invoke(New Func(Of ListViewItem())(Function() lstCollection.Items.Cast(Of ListViewItem).ToArray())), ListViewItem())
+        For Each lstItems As ListViewItem In items
+            Dim status As String
             Try
                 Dim ftp As Net.FtpWebRequest = DirectCast(Net.FtpWebRequest.Create(New Uri(lstItems.SubItems(1).Text)), Net.FtpWebRequest)
                 ' Set our credentials and options
@@ -95,17 +97,18 @@ Partial Public Class MainForm
                         If fileSize > 0 Then
                             ' Make our 'percent' int and report that back to the background worker.
                             Dim percent As Integer = CInt((CDbl(ttlRead) / CDbl(fileSize) * 100))
-                            bWorker.ReportProgress(percent, lstItems.Index + 1)
+                            bWorker.ReportProgress(percent, Array.IndexOf(items, lstItems) + 1)
                         End If
                     End If
                 End While
                 ' Close/dispose our uploadstream and fileReader
                 uploadStream.Close()
                 UploadFileReader.Close()
-                lstItems.SubItems(2).Text = "File caricato!"
+                status = "File caricato!"
             Catch ex As Exception
-                lstItems.SubItems(2).Text = "Errore " & CStr(Err.Number) & " - " & Err.Description
+                status = "Errore " & CStr(Err.Number) & " - " & Err.Description
             End Try
+            Invoke(New MethodInvoker(Sub() lstItems.SubItems(2).Text = status))
         Next
     End Sub
 
@@ -404,7 +407,7 @@ Partial Public Class MainForm
                         End If
                         If b.Length > 0 And strFileName.Contains("@") Then
                             Dim bii = 7
-                            While Not b.Contains("@")
+                            While Not b.Contains("@") And bii < Split(strFileName, "_").Length
                                 b = b & "_" & sidnome
                                 bii = bii + 1
                                 sidnome = StringItemNum(strFileName, bii)
@@ -489,14 +492,14 @@ Partial Public Class MainForm
                         Dim sidnome = StringItemNum(strFileName, 7)
                         If b.Length > 0 And strFileName.Contains("@") Then
                             Dim bii = 7
-                            While Not b.Contains("@")
+                            While Not b.Contains("@") And bii < Split(strFileName, "_").Length
                                 b = b & "_" & sidnome
                                 bii = bii + 1
                                 sidnome = StringItemNum(strFileName, bii)
                             End While
                         End If
                         TempItem.SubItems.Add(b)
-                        TempItem.SubItems.Add(sidnome.Replace(SignedString & ".pdf", ""))
+                        TempItem.SubItems.Add(sidnome.Replace(SignedString, ""))
                         Dim AdjustedItem As String = IIf(IsPasswordProtected(strFullFileName), "Pw ", "")
                         AdjustedItem = AdjustedItem & IIf(strFullFileName.Contains(SignedString), IIf(AdjustedItem = "", "Firmato", "/ Firmato"), "")
                         TempItem.SubItems.Add(AdjustedItem)

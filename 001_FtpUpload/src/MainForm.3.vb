@@ -35,6 +35,9 @@ Partial Public Class MainForm
         For Each myItem In lstCollection.Items
 
             If IsValidEmailFormat(myItem.SubItems(6).Text) Or Not flagNoUpload Then
+                ' Each report starts with no SMS sent and none failed.
+                smsSent = False
+                smsSentFlagtoNotDelete = False
 
                 Dim mittente As String
                 mittente = txtPdfPath.Text & myItem.SubItems(9).Text
@@ -160,6 +163,7 @@ Partial Public Class MainForm
                                     secretTxtSms = myItem.SubItems(3).Text.Substring(9, 1) + myItem.SubItems(3).Text.Substring(3, 2) + myItem.SubItems(4).Text
                                     ris = SMSSend(telNum, smsWeb.Replace("§PW", smsPassword).Replace("§NA", secretTxtSms))
                                     If Not "OK".Equals(ris.result) Then
+                                        smsSent = True
                                         smsSentFlagtoNotDelete = True
                                         MsgBox("Errore SMS: " & ris.result)
                                         GoTo SkipSMS
@@ -173,7 +177,10 @@ Partial Public Class MainForm
                                         UpdateLogFile(myItem.SubItems(4).Text, myItem.SubItems(3).Text, myItem.SubItems(2).Text, myItem.SubItems(0).Text, myItem.SubItems(1).Text, telNum, LastId)
                                     End If
 
-                                Catch
+                                Catch ex As Exception
+                                    smsSent = True
+                                    smsSentFlagtoNotDelete = True
+                                    MsgBox("Errore SMS: " & ex.Message)
                                 End Try
                             End If
 
@@ -355,7 +362,7 @@ SkipSMS:
                     sigCheck = SignPDFWithSC(PDFin, password, decCert, CName)
                     If sigCheck And File.Exists(PDFin & SignedString & ".pdf") Then
                         myItem.SubItems(8).Text = "Firmato"
-                        myItem.SubItems(9).Text = txtPdfPath.Text & Path.GetFileNameWithoutExtension(myItem.SubItems(9).Text) & SignedString & ".pdf"
+                        myItem.SubItems(9).Text = Path.GetFileNameWithoutExtension(myItem.SubItems(9).Text) & SignedString & ".pdf"
                         Application.DoEvents()
                     Else
                         myItem.SubItems(8).Text = "Errore"
@@ -467,7 +474,7 @@ SkipSMS:
             TestoFinale = TestoFinale.Replace("§PY" & Trim(Str(yPos)), "")
         End If
 
-        TestoFinale = IIf(textSign.Contains("§CN"), TestoFinale.Replace("§CN", CName), textSign & CName)
+        TestoFinale = IIf(textSign.Contains("§CN"), TestoFinale.Replace("§CN", CName), TestoFinale & CName)
 
         Dim encPdfFilePassw As Byte()
 

@@ -381,7 +381,7 @@ L0:
 
                         If (fCheck And item.Checked) Or fCheck = False Then
                             If IsValidEmailFormat(item.SubItems(6).Text) Then
-                                Dim flagError As Boolean
+                                Dim flagError As Boolean = False
                                 Dim pathPdf As String = txtPdfPath.Text & item.SubItems(9).Text
                                 ' Every patient's report is attached under the same fixed name.
                                 ' The copy is overwritten per item and removed once the item is
@@ -435,16 +435,16 @@ L0:
                                                         flagError = True
                                                         MsgBox("Errore SMS: " & rSms.result)
                                                         ' GoTo leaves the Try to reach the cleanup label
-                                                        ' directly, so a failed SMS writes no log record and
-                                                        ' leaves flagPuSent as it was.
+                                                        ' directly, so a failed SMS writes no log record,
+                                                        ' leaves flagPuSent as it was and keeps the report.
                                                         GoTo Nosms
                                                     End If
                                                     flagPuSent = True
                                                     flagError = False
 
                                                     ' The gateway's order_id is itself JSON and only its
-                                                    ' "id" is logged. A parse failure falls into the
-                                                    ' empty Catch after flagPuSent is already True.
+                                                    ' "id" is logged. A parse failure is reported as an
+                                                    ' SMS error, and the report is kept.
                                                     Dim orderId As JObject = JObject.Parse(rSms.order_id)
                                                     Dim SmsId As String = orderId("id").ToString
 
@@ -453,23 +453,23 @@ L0:
                                                                   item.SubItems(1).Text, NumTel, SmsId)
 
 
-                                                Catch
+                                                Catch ex As Exception
+                                                    flagError = True
+                                                    MsgBox("Errore SMS: " & ex.Message)
                                                 End Try
                                             End If
                                         End If
 Nosms:
-                                        ' Cleanup runs unless flagPuSent is set and flagError
-                                        ' marks a failed SMS. flagPuSent stays True for the rest
-                                        ' of the batch once any SMS succeeds, so an SMS failure
-                                        ' before the first success still leads to deletion.
-                                        If Not flagPuSent Or (flagPuSent And Not flagError) Then
+                                        ' Cleanup runs unless flagError marks this report's SMS
+                                        ' as failed.
+                                        If Not flagError Then
                                             Dim flagDelete As Boolean = False
                                             ' Keeps retrying until both deletions succeed or the
                                             ' user picks Cancel, since a file open in a viewer
                                             ' cannot be removed.
                                             Do While Not flagDelete
                                                 Try
-                                                    Kill(patReferto)
+                                                    If IO.File.Exists(patReferto) Then Kill(patReferto)
                                                     If DeleteAfterEmail Then Kill(pathPdf)
                                                     flagDelete = True
                                                 Catch

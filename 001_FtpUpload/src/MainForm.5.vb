@@ -343,7 +343,7 @@ Partial Public Class MainForm
                     Exit Function
                 End If
             End If
-            PasswordAssign(InputPdf, oldPsw, pdfPassword)
+            If Not PasswordAssign(InputPdf, oldPsw, pdfPassword) Then Exit Function
             If pdfPassword = "" Then
                 PasswordMng = True
                 Exit Function
@@ -356,9 +356,9 @@ Partial Public Class MainForm
     End Function
 
     Public Function PasswordAssign(inputPdf As String, oldPassword As String, pdfPassword As String) As Boolean
+        Dim rs As FileStream = Nothing, newFile As FileStream = Nothing
 
         Try
-            Dim rs As FileStream
             Dim nome As String
             Dim inputFileName As String
 
@@ -367,8 +367,8 @@ Partial Public Class MainForm
             rs = New FileStream(inputPdf, FileMode.Open, _
                                             FileAccess.Read, FileShare.Read)
 
-            nome = Path.GetFileNameWithoutExtension(inputPdf) & ".tmp"
-            Dim newFile As New FileStream(nome, FileMode.Create, _
+            nome = Path.GetDirectoryName(inputPdf) & "\" & Path.GetFileNameWithoutExtension(inputPdf) & ".tmp"
+            newFile = New FileStream(nome, FileMode.Create, _
                                           FileAccess.Write)
             Dim oldPwd As Byte() = System.Text.Encoding.ASCII.GetBytes(oldPassword)
 
@@ -393,6 +393,8 @@ Partial Public Class MainForm
 
             Return True
         Catch er As Exception
+            If rs IsNot Nothing Then rs.Close()
+            If newFile IsNot Nothing Then newFile.Close()
             MsgBox("Errore inaspettato ... verificare correttezza password ...")
             Return False
         End Try

@@ -262,11 +262,8 @@ Partial Public Class MainForm
         Else
             Dim numTel1 As String = IIf(numTel.Substring(0, 3) <> "+39", "+39" & numTel, numTel)
             ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12 Or SecurityProtocolType.Tls11 Or SecurityProtocolType.Tls
-            Dim requestJson As String = "{
-  ""SendActionType"": ""Sms"",
-  ""MessagePayload"": ""{\""SmsSender\"":\""MITTENTE\"",\""Message\"": \""MESSAGGIO\"",\""TelephoneNumber\"":\""NUMERO\""}""
-}"
-            requestJson = requestJson.Replace("MITTENTE", smsSender).Replace("MESSAGGIO", smsMsg).Replace("NUMERO", numTel1)
+            Dim payload As New JObject(New JProperty("SmsSender", smsSender), New JProperty("Message", smsMsg), New JProperty("TelephoneNumber", numTel1))
+            Dim requestJson As String = New JObject(New JProperty("SendActionType", "Sms"), New JProperty("MessagePayload", payload.ToString(Formatting.None))).ToString()
 
             Using client As WebClient = New WebClient()
                 Dim response As String
@@ -282,8 +279,9 @@ Partial Public Class MainForm
                     }
                     Return resParseJs
                 Catch ex As WebException
-                    Dim statusCode As HttpStatusCode = (CType(ex.Response, HttpWebResponse)).StatusCode
-                    Dim serverResponse As String = New StreamReader(ex.Response.GetResponseStream()).ReadToEnd()
+                    ' With no reply (no network, a timeout) there is no status and no body.
+                    Dim statusCode As HttpStatusCode? = (CType(ex.Response, HttpWebResponse))?.StatusCode
+                    Dim serverResponse As String = If(ex.Response Is Nothing, ex.Message, New StreamReader(ex.Response.GetResponseStream()).ReadToEnd())
                     Dim resParseJs As New SMSSent With {
                         .result = "Error",
                         .order_id = ""
@@ -302,7 +300,7 @@ Partial Public Class MainForm
         Using webClient = New WebClient()
             Dim result As String
             Try
-                result = webClient.DownloadString(BASEURL & "login?username=" + username & "&password=" & password)
+                result = webClient.DownloadString(BASEURL & "login?username=" + Uri.EscapeDataString(username) & "&password=" & Uri.EscapeDataString(password))
                 session = result.Split(";")
             Catch we As WebException
                 MsgBox("Errore su autenticazione SMS")
@@ -355,8 +353,8 @@ Partial Public Class MainForm
                         qty = qty.Substring(0, qty.IndexOf("}"))
                         Return qty
                     Catch wexc As WebException
-                        Dim statusCode As HttpStatusCode = (CType(wexc.Response, HttpWebResponse)).StatusCode
-                        Dim errorMsg As String = New StreamReader(wexc.Response.GetResponseStream()).ReadToEnd()
+                        Dim statusCode As HttpStatusCode? = (CType(wexc.Response, HttpWebResponse))?.StatusCode
+                        Dim errorMsg As String = If(wexc.Response Is Nothing, wexc.Message, New StreamReader(wexc.Response.GetResponseStream()).ReadToEnd())
                         MsgBox("Errore SMS Query: " & errorMsg)
                     End Try
                 End Using
@@ -376,10 +374,10 @@ Partial Public Class MainForm
                     client.Headers.Add("ApiKey", smsPassword)
                     client.Headers.Set(HttpRequestHeader.ContentType, "application/json")
                     response = client.DownloadString(DilloUrl() & "customercredit")
-                    Return response.Replace(".0", "")
+                    Return If(response.EndsWith(".0"), response.Substring(0, response.Length - 2), response)
                 Catch wexc As WebException
-                    Dim statusCode As HttpStatusCode = (CType(wexc.Response, HttpWebResponse)).StatusCode
-                    Dim errorMsg As String = New StreamReader(wexc.Response.GetResponseStream()).ReadToEnd()
+                    Dim statusCode As HttpStatusCode? = (CType(wexc.Response, HttpWebResponse))?.StatusCode
+                    Dim errorMsg As String = If(wexc.Response Is Nothing, wexc.Message, New StreamReader(wexc.Response.GetResponseStream()).ReadToEnd())
                     MsgBox("Errore SMS Query: " & errorMsg)
                 End Try
             End Using
@@ -447,8 +445,8 @@ Partial Public Class MainForm
                     Dim logOrderJS As String = ParseJson(response)
                     Return logOrderJS
                 Catch wexc As WebException
-                    Dim statusCode As HttpStatusCode = (CType(wexc.Response, HttpWebResponse)).StatusCode
-                    Dim errorMsg As String = New StreamReader(wexc.Response.GetResponseStream()).ReadToEnd()
+                    Dim statusCode As HttpStatusCode? = (CType(wexc.Response, HttpWebResponse))?.StatusCode
+                    Dim errorMsg As String = If(wexc.Response Is Nothing, wexc.Message, New StreamReader(wexc.Response.GetResponseStream()).ReadToEnd())
                     Return "Errore: " & errorMsg
                 End Try
             End Using

@@ -87,8 +87,8 @@ Public Class ElaboraRefertiTests
             frm.CName = CertName
             Assert.True(frm.AddTextSign(dir & Rossi & ".pdf", "", "§FS7§PY30Referto firmato da §CN il 01/04"))
             Assert.Matches("7 Tf\s+1 0 0 1 5 30 Tm\s+\(Referto firmato da " & CertName & " il 01/04\)Tj", PageText(dir & Rossi & ".pdf", "", 1))
-            Assert.True(frm.AddTextSign(dir & Verdi & ".pdf", "", "Firmato: "))
-            Assert.Matches("10 Tf\s+1 0 0 1 5 5 Tm\s+\(Firmato: " & CertName & "\)Tj", PageText(dir & Verdi & ".pdf", "", 1))
+            Assert.True(frm.AddTextSign(dir & Verdi & ".pdf", "", "§FS8Firmato: "))
+            Assert.Matches("8 Tf\s+1 0 0 1 5 5 Tm\s+\(Firmato: " & CertName & "\)Tj", PageText(dir & Verdi & ".pdf", "", 1))
         Finally
             [Stop](dir)
         End Try
@@ -121,6 +121,9 @@ Public Class ElaboraRefertiTests
             Assert.Contains("(Referto)Tj", PageText(file, pw, 1))
             Assert.True(FtpUpload.MainForm.IsPasswordProtected(file))
             MenuClick(frm, frm.ProteggiRefertoConPaswordToolStripMenuItem, "Yes", "OK", "nuova1", "OK")
+            Assert.Contains("(Referto)Tj", PageText(file, "nuova1", 1))
+            ' a wrong current password changes nothing, and the file is free for the next try
+            Assert.Equal("Errore inaspettato ... verificare correttezza password ...", MenuClick(frm, frm.ProteggiRefertoConPaswordToolStripMenuItem, "Yes", "sbagliata", "nuova2", "OK").Last())
             Assert.Contains("(Referto)Tj", PageText(file, "nuova1", 1))
             MenuClick(frm, frm.ProteggiRefertoConPaswordToolStripMenuItem, "Yes", "nuova1", "", "Yes")
             Assert.False(FtpUpload.MainForm.IsPasswordProtected(file))

@@ -61,6 +61,12 @@ Public Class SettingsTests
             ' after Cancel the main window answers and the dialog opens again
             Assert.True(frm.Enabled)
             Assert.Equal({"FrmSettings"}, Answer(Sub() frm.btnSettings.PerformClick()))
+            ' an empty timeout is saved as 0, which the program reads as its default
+            Dim settings = FtpUpload.My.MyProject.Forms.FrmSettings
+            settings.Show()
+            settings.txtTimeout.Text = ""
+            settings.btnOk.PerformClick()
+            Assert.Equal("0", XElement.Load(ini).Element("Email").Element("SmtpTimeout").Value)
         Finally
             [Stop](dir)
         End Try

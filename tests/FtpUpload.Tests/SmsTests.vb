@@ -1,5 +1,7 @@
 Imports System.IO
+Imports System.Net
 Imports System.Threading
+Imports FtpUpload
 
 ' The SMS jobs against the providers' stand-in (stubs/Services, keys in this project's App.config).
 <Collection("MainForm")>
@@ -48,7 +50,7 @@ Public Class SmsTests
         Try
             Environment.CurrentDirectory = dir
             ' a username starting with "Sms" takes the first of the service's two addresses
-            Dim frm = StartSms(dir, 1, "SmsLab", $"<ServerName>ftp://127.0.0.1:{FtpPort}</ServerName><Username>{FtpUser}</Username>")
+            Dim frm = StartSms(dir, 1, "SmsLab+1&amp;2", $"<ServerName>ftp://127.0.0.1:{FtpPort}</ServerName><Username>{FtpUser}</Username>")
             frm.FtpPassword = FtpPassword
             frm.fDecWeb = True
             frm.TabFiles.SelectedTab = frm.Upload
@@ -60,6 +62,8 @@ Public Class SmsTests
             Assert.Equal("3331234567", fields(6))
             Dim status = frm.SMSStatus(fields(7))
             Assert.Contains("""/adminsms/API/v1.0/REST/sms""", status)
+            ' the login carried the whole username
+            Assert.Contains("""user"": ""SmsLab+1&2""", status)
             ' §NA: the year's last digit, the month, the acceptance number
             Assert.Contains("""Codice 403A123 password " & frm.CreatePdfPassword(Marked) & """", status)
         Finally
@@ -157,7 +161,7 @@ Public Class SmsTests
     <Fact>
     Public Sub CreditButtonSendsThroughTheLibraryAndKeepsTheAnswer()
         ' beside the program: under the test run, the test host's folder, left as it was found
-        Dim dir = NewFolder(), dillo = Path.Combine(Application.StartupPath, "dillo.txt")
+        Dim dir = NewFolder(), dillo = Path.Combine(Application.StartupPath, "dillo.txt"), cwd = Environment.CurrentDirectory
         Dim before = If(File.Exists(dillo), File.ReadAllText(dillo), Nothing)
         EnsureServices()
         Try
@@ -177,11 +181,102 @@ Public Class SmsTests
             Dim status = frm.SMSStatus(CStr(Newtonsoft.Json.Linq.JObject.Parse(texts.Single())("id")))
             Assert.Contains("""Buongiorno, questo è un """, status)
             Assert.Contains("""AppNotifica""", status)
+
+            ' the two test buttons of the settings form (hidden) keep their answers too: the send
+            ' one beside the program, the status one in the current folder
+            Dim sent = File.ReadAllText(dillo)
+            settings.txtSmsUser.Text = "cliente1"
+            settings.txtSmsPassword.Text = "api-key"
+            Click(settings.btnTest)
+            WaitFor(Function() File.ReadAllText(dillo) <> sent)
+            Dim id = File.ReadAllLines(dillo).Last()
+            Assert.Contains("""Messaggio di prova""", frm.SMSStatus(id))
+            Environment.CurrentDirectory = dir
+            settings.txtId.Text = id
+            Click(settings.btnTestStatus)
+            WaitFor(Function() File.Exists(dir & "dillo.txt") AndAlso File.ReadAllText(dir & "dillo.txt").EndsWith(id & Environment.NewLine))
         Finally
+            Environment.CurrentDirectory = cwd
             If before Is Nothing Then File.Delete(dillo) Else File.WriteAllText(dillo, before)
             [Stop](dir)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub WithNoReplyFromTheProviderTheJobsTellTheErrorAndKeepTheReport()
+        Dim dir = NewFolder(), cwd = Environment.CurrentDirectory
+        MakePdf(dir & Marked, "Referto 1")
+        EnsureFtp()
+        EnsureSmtp()
+        Directory.CreateDirectory(Path.Combine(FtpRoot, "Referti"))
+        Try
+            Environment.CurrentDirectory = dir
+            Dim frm = StartSms(dir, 0, "cliente1", $"<ServerName>ftp://127.0.0.1:{FtpPort}</ServerName><Username>{FtpUser}</Username><DeleteFiles>true</DeleteFiles>")
+            frm.FtpPassword = FtpPassword
+            frm.fDecWeb = True
+            frm.fDecMail = True
+            frm.TabFiles.SelectedTab = frm.Upload
+            frm.LoadReadyFiles()
+            Dim settings = FtpUpload.My.MyProject.Forms.FrmSettings
+            settings.Show()
+            settings.TabSettings.SelectedTab = settings.TabPage1
+            Offline(Sub()
+                        ' the report whose SMS failed stays for another try, after the upload and after the e-mail
+                        Assert.Contains("Errore SMS: Error", Answer(Sub() frm.btnUpload.PerformClick(), "Yes", "OK", "OK"))
+                        Assert.True(File.Exists(dir & Marked))
+                        Assert.Contains("Errore SMS: Error", Answer(Sub() frm.CmdEmail2.PerformClick(), "Yes", "OK", "OK"))
+                        Assert.True(File.Exists(dir & Marked))
+                        Assert.Empty(Directory.GetDirectories(dir, "SMSLog"))
+                        ' credit and status tell the error
+                        Assert.StartsWith("Errore SMS Query: ", Answer(Sub() frm.HowManySMS(), "OK").Single())
+                        Assert.StartsWith("Errore: ", frm.SMSStatus("1"))
+                        Assert.StartsWith("Errore SMS Query: ", Answer(Sub() Click(settings.btnCredit), "OK").Single())
+                        Assert.Equal({"FrmSMS", "Errore SMS Query: "}, Answer(Sub() settings.btnSMSWeb.PerformClick(),
+                            New Action(Of Form)(Sub(f)
+                                                    Dim sms = DirectCast(f, FtpUpload.FrmSMS)
+                                                    sms.txtId.Text = "1"
+                                                    sms.btnStatus.PerformClick()
+                                                    sms.btnExit.PerformClick()
+                                                End Sub), "OK").Select(Function(t) t.Substring(0, Math.Min(t.Length, 18))))
+                    End Sub)
+        Finally
+            Environment.CurrentDirectory = cwd
+            [Stop](dir)
+        End Try
+    End Sub
+
+    ' Lets the form's thread run until done() holds, for 20 seconds at most.
+    Private Shared Sub WaitFor(done As Func(Of Boolean))
+        Dim until = Now.AddSeconds(20)
+        Do Until done() OrElse Now > until
+            Application.DoEvents()
+            Thread.Sleep(50)
+        Loop
+        Assert.True(done())
+    End Sub
+
+    ' While action runs, requests to the stand-in of service 0 go to a closed port: no reply, as
+    ' with no network. (WebRequest.RegisterPrefix is the framework's hook for it; a prefix stays
+    ' registered for the process.)
+    Private Shared Sub Offline(action As Action)
+        WebRequest.RegisterPrefix(MainForm.DilloUrl(), ClosedPort.Instance)
+        ClosedPort.Instance.Closed = True
+        Try
+            action()
+        Finally
+            ClosedPort.Instance.Closed = False
+        End Try
+    End Sub
+
+    Private Class ClosedPort
+        Implements IWebRequestCreate
+        Public Shared ReadOnly Instance As New ClosedPort()
+        Public Closed As Boolean
+
+        Public Function Create(uri As Uri) As WebRequest Implements IWebRequestCreate.Create
+            Return WebRequest.CreateHttp(If(Closed, New UriBuilder(uri) With {.Port = 9}.Uri, uri))
+        End Function
+    End Class
 
     ' MainForm on a folder of reports, e-mail through the local SMTP server, SMS through `service`.
     Private Shared Function StartSms(dir As String, service As Integer, user As String, Optional extraFtp As String = "") As FtpUpload.MainForm

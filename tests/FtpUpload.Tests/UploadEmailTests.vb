@@ -19,8 +19,9 @@ Public Class UploadEmailTests
             Click(frm.TabFiles)
             Assert.Equal({"ROSSI|Firmato", "VERDI|Pw "}, Rows(frm))
             MakePdf(dir & "BIANCHI_ANNA_BNCNNA75B41F205X_16-03-2024_A124___3339876543-signed.pdf", "firmato")
+            MakePdf(dir & "NERI_ANNA_NRENNA80A41H501Y_18-03-2024_A126_anna@example.com_3330000000-signed.pdf", "firmato")
             frm.btnAddReady.PerformClick()
-            Assert.Equal({"BIANCHI|Firmato", "ROSSI|Firmato", "VERDI|Pw "}, Rows(frm))
+            Assert.Equal({"BIANCHI|Firmato", "NERI|Firmato", "ROSSI|Firmato", "VERDI|Pw "}, Rows(frm))
         Finally
             [Stop](dir)
         End Try
@@ -90,6 +91,34 @@ Public Class UploadEmailTests
             Assert.Equal({neri}, Directory.GetFiles(dir, "*.pdf"))
         Finally
             [Stop](dir)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ActionButtonUploadsTheFilesChosenFromAnotherFolder()
+        Dim dir = NewFolder(), other = NewFolder()
+        Dim name = $"RSSMRA80A01H501U_15-03-2024_A{Unique()}_--_ROSSI_MARIO.enc"
+        File.WriteAllBytes(other & name, {1, 2, 3, 4, 5})
+        EnsureFtp()
+        Directory.CreateDirectory(Path.Combine(FtpRoot, "Referti/2024"))
+        Dim completed = False
+        Try
+            Dim frm = Start(ServerSettings(dir), {"/decweb"})
+            Answer(Sub() Click(frm.btnAddFile), other & name)
+            AddHandler frm.bWorker.RunWorkerCompleted, Sub() completed = True
+            Assert.Equal({"Finish!"}, Answer(Sub()
+                                                  Click(frm.btnAction)
+                                                  Do Until completed
+                                                      Application.DoEvents()
+                                                      Threading.Thread.Sleep(20)
+                                                  Loop
+                                              End Sub, "OK"))
+            Assert.Equal("File caricato!", frm.lstCollection.Items(0).SubItems(2).Text)
+            Assert.Equal({1, 2, 3, 4, 5}, File.ReadAllBytes(Path.Combine(FtpRoot, "Referti/2024", name)))
+        Finally
+            [Stop](dir)
+            Directory.Delete(other, True)
+            File.Delete(Path.Combine(FtpRoot, "Referti/2024", name))
         End Try
     End Sub
 
