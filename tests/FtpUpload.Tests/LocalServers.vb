@@ -120,6 +120,20 @@ Friend Module LocalServers
         Return shown
     End Function
 
+    ' Runs start, which starts worker, and lets the form's thread run until the worker's completion
+    ' handlers are done; gives back what the windows said (the first answered with OK).
+    Public Function UntilCompleted(worker As ComponentModel.BackgroundWorker, start As Action) As List(Of String)
+        Dim completed = False
+        AddHandler worker.RunWorkerCompleted, Sub() completed = True
+        Return Answer(Sub()
+                          start()
+                          Do Until completed
+                              Application.DoEvents()
+                              Threading.Thread.Sleep(20)
+                          Loop
+                      End Sub, "OK")
+    End Function
+
     ' A one-page PDF showing text.
     Public Sub MakePdf(fileName As String, text As String)
         Using fs As New FileStream(fileName, FileMode.Create)

@@ -231,13 +231,15 @@ Public Class SmsTests
                         Assert.StartsWith("Errore SMS Query: ", Answer(Sub() frm.HowManySMS(), "OK").Single())
                         Assert.StartsWith("Errore: ", frm.SMSStatus("1"))
                         Assert.StartsWith("Errore SMS Query: ", Answer(Sub() Click(settings.btnCredit), "OK").Single())
+                        Dim thrown As Exception = Nothing
                         Assert.Equal({"FrmSMS", "Errore SMS Query: "}, Answer(Sub() settings.btnSMSWeb.PerformClick(),
                             New Action(Of Form)(Sub(f)
                                                     Dim sms = DirectCast(f, FtpUpload.FrmSMS)
                                                     sms.txtId.Text = "1"
-                                                    sms.btnStatus.PerformClick()
+                                                    thrown = Record.Exception(Sub() sms.btnStatus.PerformClick())
                                                     sms.btnExit.PerformClick()
                                                 End Sub), "OK").Select(Function(t) t.Substring(0, Math.Min(t.Length, 18))))
+                        Assert.Null(thrown)
                     End Sub)
         Finally
             Environment.CurrentDirectory = cwd

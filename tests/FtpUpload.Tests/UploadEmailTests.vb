@@ -101,18 +101,10 @@ Public Class UploadEmailTests
         File.WriteAllBytes(other & name, {1, 2, 3, 4, 5})
         EnsureFtp()
         Directory.CreateDirectory(Path.Combine(FtpRoot, "Referti/2024"))
-        Dim completed = False
         Try
             Dim frm = Start(ServerSettings(dir), {"/decweb"})
             Answer(Sub() Click(frm.btnAddFile), other & name)
-            AddHandler frm.bWorker.RunWorkerCompleted, Sub() completed = True
-            Assert.Equal({"Finish!"}, Answer(Sub()
-                                                  Click(frm.btnAction)
-                                                  Do Until completed
-                                                      Application.DoEvents()
-                                                      Threading.Thread.Sleep(20)
-                                                  Loop
-                                              End Sub, "OK"))
+            Assert.Equal({"Finish!"}, UntilCompleted(frm.bWorker, Sub() Click(frm.btnAction)))
             Assert.Equal("File caricato!", frm.lstCollection.Items(0).SubItems(2).Text)
             Assert.Equal({1, 2, 3, 4, 5}, File.ReadAllBytes(Path.Combine(FtpRoot, "Referti/2024", name)))
         Finally
