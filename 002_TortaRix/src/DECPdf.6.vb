@@ -80,7 +80,7 @@ Partial Public Class TortaRix
                                             <observation moodCode="EVN" classCode="OBS">
                                                 <code code="18919-1" codeSystem="2.16.840.1.113883.6.1" codeSystemName="LOINC" displayName="Eritromicina"/>
                                                 <statusCode code="completed"/>
-                                                <value xsi:type="ST"><%= " R " %></value>
+                                                <value xsi:type="ST"><%= "R" %></value>
                                                 <interpretationCode code="R" codeSystem="2.16.840.1.113883.5.83" codeSystemName="ObservationInterpretation" displayName="R"/>
                                             </observation>
                                         </component>

@@ -92,7 +92,7 @@ Partial Public Class TortaRix
                                                                       <!-- OBS n. x -->
                                                                       <observation classCode="OBS" moodCode="EVN">
                                                                           <code code="EF11" codeSystem="2.16.840.1.113883.2.9.2.50120.6.1" codeSystemName="Laboratorio" codeSystemVersion="1.0" displayName=<%= es.observationCodeDisplay %>>
-                                                                              <translation code=<%= es.observationCode %> codeSystem="2.16.840.1.113883.6.1" codeSystemName="LOINC" codeSystemVersion="2.19"/>
+                                                                              <translation code=<%= es.observationCodeLoinc %> codeSystem="2.16.840.1.113883.6.1" codeSystemName="LOINC" codeSystemVersion="2.19"/>
                                                                           </code>
                                                                           <statusCode code="completed"/>
                                                                           <effectiveTime value=<%= es.observationEffectiveTime %>/>

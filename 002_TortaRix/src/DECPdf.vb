@@ -62,7 +62,7 @@ Partial Public Class TortaRix
 
         End If
 
-        frmW.Hide()
+        frmW.Close()
         Return True
 
     End Function
@@ -134,7 +134,7 @@ Partial Public Class TortaRix
         ' "n1" is the target of the "#n1" reference in the nested act. Both must change together.
         xContent.Add(New XAttribute(XName.[Get]("ID", ""), "n1"))
         xText.Add(xContent)
-        xText.Add("Consegnare l'eventuale richiesta del test di avidità al laboratorio di provenienza senza ripetere il prelievo.")
+        xContent.Add("Consegnare l'eventuale richiesta del test di avidità al laboratorio di provenienza senza ripetere il prelievo.")
         xSection.Add(xText)
 
         Dim xEntry As New XElement(XName.[Get]("entry", ""))
@@ -265,7 +265,7 @@ Partial Public Class TortaRix
         value.Add(New XAttribute(XName.[Get]("code", ""), "xxxxxx"))
         value.Add(New XAttribute(XName.[Get]("codeSystem", ""), "OID  sistema di codifica"))
         value.Add(New XAttribute(XName.[Get]("codeSystemName", ""), "sistema di codifica "))
-        value.Add(New XAttribute(XName.[Get]("codeSystemVersion", ""), "Staphylococcus aureus"))
+        value.Add(New XAttribute(XName.[Get]("displayName", ""), "Staphylococcus aureus"))
         observation.Add(value)
 
         Dim specimen1 As New XElement(XName.[Get]("specimen", ""))

@@ -105,6 +105,10 @@ Partial Class FrmLABFtpEmail
         Me.btnAction.UseVisualStyleBackColor = True
         Me.btnAction.Visible = False
         '
+        'bWorker
+        '
+        Me.bWorker.WorkerReportsProgress = True
+        '
         'CmdUpload2
         '
         Me.CmdUpload2.Location = New System.Drawing.Point(726, 457)

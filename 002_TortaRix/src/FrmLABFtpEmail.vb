@@ -67,7 +67,7 @@ Public Class FrmLABFtpEmail
                 For Each File As String In .FileNames
                     If My.Computer.FileSystem.FileExists(File) Then
                         lvi = New ListViewItem(IO.Path.GetFileName(File))
-                        lvi.SubItems.Add("/Referti/" & Mid(lvi.Text, lvi.Text.IndexOf("_") + 8, 4) & "/")
+                        lvi.SubItems.Add(Me.txtFTPServer.Text & "/Referti/" & Mid(lvi.Text, lvi.Text.IndexOf("_") + 8, 4) & "/" & lvi.Text)
                         lvi.SubItems.Add("")
                         lvi.SubItems.Add(File)
                         lstCollection.Items.Add(lvi)
@@ -79,13 +79,16 @@ Public Class FrmLABFtpEmail
         End With
     End Sub
     Private Sub btnAction_Click(sender As Object, e As EventArgs) Handles btnAction.Click
-        bWorker.RunWorkerAsync()
+        If Not bWorker.IsBusy Then bWorker.RunWorkerAsync()
     End Sub
     Private Shared Function CertificateHandler(sender As Object, certificate As System.Security.Cryptography.X509Certificates.X509Certificate, chain As System.Security.Cryptography.X509Certificates.X509Chain, SSLerror As System.Net.Security.SslPolicyErrors) As Boolean
         Return SSLerror = System.Net.Security.SslPolicyErrors.None
     End Function
     Private Sub bWorker_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles bWorker.DoWork
-        For Each lvi As ListViewItem In lstCollection.Items
+        ' The list is read, and each status written, on the form's thread.
+        Dim items = CType(Invoke(New Func(Of ListViewItem())(Function() lstCollection.Items.Cast(Of ListViewItem).ToArray())), ListViewItem())
+        For Each lvi As ListViewItem In items
+            Dim status As String
             Try
                 Dim FtpRequest As System.Net.FtpWebRequest = CType(System.Net.FtpWebRequest.Create(New Uri(CStr(lvi.SubItems(1).Text))), System.Net.FtpWebRequest)
                 FtpRequest.Credentials = New Net.NetworkCredential(FtpUsername, FtpPassword)
@@ -111,7 +114,7 @@ Public Class FrmLABFtpEmail
                         TotalRead += Read
                         If totalLength > 0 Then
                             Dim percentage As Integer = CInt(TotalRead / totalLength * 100)
-                            bWorker.ReportProgress(percentage, lvi.Index + 1)
+                            bWorker.ReportProgress(percentage, Array.IndexOf(items, lvi) + 1)
                         End If
 
                     End If
@@ -119,10 +122,11 @@ Public Class FrmLABFtpEmail
 
                 DataStream.Close()
                 FileStream.Close()
-                lvi.SubItems(2).Text = "File caricato!"
+                status = "File caricato!"
             Catch ex As Exception
-                lvi.SubItems(2).Text = "Errore " & Err.Number & " - " & Err.Description
+                status = "Errore " & Err.Number & " - " & Err.Description
             End Try
+            Invoke(New MethodInvoker(Sub() lvi.SubItems(2).Text = status))
         Next
     End Sub
     Private Sub bWorker_ProgressChanged(sender As Object, e As System.ComponentModel.ProgressChangedEventArgs) Handles bWorker.ProgressChanged
@@ -313,7 +317,7 @@ Public Class FrmLABFtpEmail
                         Dim Appo2 As String = StringItemNum(FileName, 7)
                         If Appo1.Length > 0 And FileName.Contains("@") Then
                             Dim i As Integer = 7
-                            While Not Appo1.Contains("@")
+                            While Not Appo1.Contains("@") And i < Split(FileName, "_").Length
                                 Appo1 += "_" & Appo2
                                 i += 1
                                 Appo2 = StringItemNum(FileName, i)
@@ -373,7 +377,7 @@ Public Class FrmLABFtpEmail
                         Dim Appo2 As String = StringItemNum(FileName, 7)
                         If Appo1.Length > 0 And FileName.Contains("@") Then
                             Dim i As Integer = 7
-                            While Not Appo1.Contains("@")
+                            While Not Appo1.Contains("@") And i < Split(FileName, "_").Length
                                 Appo1 += "_" & Appo2
                                 i += 1
                                 Appo2 = StringItemNum(FileName, i)
@@ -427,7 +431,7 @@ Public Class FrmLABFtpEmail
                     codRep = Mid(lvi.SubItems(3).Text, 1, 2) & Mid(lvi.SubItems(3).Text, 4, 2) & Mid(lvi.SubItems(3).Text, 7, 4)
                     Dim TempEncPath As String = Mid(TargetPdfPath, 1, TargetPdfPath.Length - 4) & ".enc"
                     ' Encrypt File
-                    If Not EncryptFile(TargetPdfPath, TempEncPath, keyEnc, codRep) Then Exit For
+                    If Not EncryptFile(TargetPdfPath, TempEncPath, keyEnc, codRep) Then e += 1 : Exit For
                     ipTarg = Me.txtFTPServer.Text & "/Referti/" & Mid(lvi.SubItems(3).Text, 7, 4) & "/" & CF & "_" & lvi.SubItems(3).Text & "_" & lvi.SubItems(4).Text & IIf(lvi.SubItems(5).Text <> "", "_" & lvi.SubItems(5).Text, "_--") & "_" & lvi.SubItems(0).Text & "_" & lvi.SubItems(1).Text & ".enc"
 
                     TargetPdfPath = TempEncPath
@@ -507,6 +511,8 @@ Public Class FrmLABFtpEmail
             Dim Appo = MsgBox("Upload di " & y & " File(s) terminato con successo! " & IIf(DeleteFiles, "... procedere con la cancellazione dei files dalla cartella di transito?", ""), IIf(DeleteFiles, MsgBoxStyle.YesNo, MsgBoxStyle.OkOnly))
             If Appo = 6 Then
                 For Each lvi As ListViewItem In lstCollection.Items
+                    ' Only the reports uploaded above; the skipped ones stay.
+                    If lvi.SubItems(8).Text <> "File caricato!" Then Continue For
                     Dim TargetPdfPath = Me.txtPdfPath.Text & lvi.SubItems(9).Text
                     Dim TargetEncPath = Mid(TargetPdfPath, 1, TargetPdfPath.Length - 4) & ".enc"
                     Try
@@ -595,7 +601,7 @@ Public Class FrmLABFtpEmail
                     Dim r = SignPDFWithSC(InputFile, p, cnsCert, CName)
                     If r And IO.File.Exists(InputFile & Me.SignedString & ".pdf") Then
                         item.SubItems(8).Text = "Firmato"
-                        item.SubItems(9).Text = Me.txtPdfPath.Text & System.IO.Path.GetFileNameWithoutExtension(item.SubItems(9).Text) & Me.SignedString & ".pdf"
+                        item.SubItems(9).Text = System.IO.Path.GetFileNameWithoutExtension(item.SubItems(9).Text) & Me.SignedString & ".pdf"
                         Application.DoEvents()
                     Else
                         item.SubItems(8).Text = "Errore"
@@ -696,7 +702,7 @@ Public Class FrmLABFtpEmail
             textToApply = textToApply.Replace("§FS7", "")
         End If
 
-        textToApply = IIf(textSign.Contains("§CN"), textToApply.Replace("§CN", Me.CName), textSign & Me.CName)
+        textToApply = IIf(textSign.Contains("§CN"), textToApply.Replace("§CN", Me.CName), textToApply & Me.CName)
 
         OrgFile = nomeFile
         data = System.Text.ASCIIEncoding.ASCII.GetBytes(Password)
@@ -1260,8 +1266,10 @@ Err_Array2File:
                 ' add to output
                 outputDoc.AddPages(inputDoc)
                 inputDoc.Close()
+                FileStream.Close()
             Next
             outputDoc.Close()
+            outputStream.Close()
             Return True
         Catch
             MsgBox("Si è verificato un errore durante l'elaborazione .... assicurarsi che i file .pdf non siano aperti da altre applicazioni e siano privi di password!")

@@ -201,10 +201,15 @@ Public Class FrmLABFtpEmailSettings
 
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
         Dim doc As New XmlDocument
-        doc.Load("c:\Temp\xmlresponse0.xml")
+        Try
+            doc.Load("c:\Temp\xmlresponse0.xml")
+        Catch ex As Exception
+            MsgBox(ex.Message)
+            Return
+        End Try
 
         For Each el As XmlNode In doc.GetElementsByTagName("SANITA:incarico")
-            For Each n As XmlElement In el
+            For Each n As XmlNode In el
                 Select Case n.Name
                     Case "SANITA:codAmministrazione"
 

@@ -41,6 +41,8 @@ Public Class FrmPDF
             ' The pre-set password is offered as default; the same value is used for the text
             ' stamp and the signature.
             PWstr = InputBox("Digitare l'attuale Password di protezione", , PWstr)
+            ' Cancel (an empty answer) stops the signing.
+            If PWstr = "" Then System.Windows.Forms.Cursor.Current = Cursors.Default : Exit Sub
         End If
 
         'Preparazione e determinazione path e nome del file  da firmare

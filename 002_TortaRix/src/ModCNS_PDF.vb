@@ -58,8 +58,10 @@ Module ModCNS_PDF
                 reader.SelectPages(pages)
                 doc.AddPages(reader)
                 reader.Close()
+                Files.Close()
             Next
             doc.Close()
+            stream.Close()
             Return True
         Catch ex As Exception
             MsgBox("Si è verificato un errore durante l'elaborazione .... assicurarsi che i file .pdf non siano aperti da altre applicazioni e siano privi di password!")
@@ -131,14 +133,15 @@ Module ModCNS_PDF
     End Function
 
     Public Function m_PDF_PasswordAssign(inputPdf As String, ByVal oldPassword As String, ByVal pdfPassword As String) As Boolean
+        Dim inputStream As FileStream = Nothing, outputStream As FileStream = Nothing
         Try
             Dim rootName = Path.GetFileNameWithoutExtension(inputPdf)
 
             ' Open the existing PDF without requiring a password
-            Dim inputStream As New FileStream(inputPdf, FileMode.Open, FileAccess.Read, FileShare.Read)
-            Dim outputPdf As String = Path.GetFileNameWithoutExtension(inputPdf) & ".tmp"
+            inputStream = New FileStream(inputPdf, FileMode.Open, FileAccess.Read, FileShare.Read)
+            Dim outputPdf As String = Path.GetDirectoryName(inputPdf) & "\" & Path.GetFileNameWithoutExtension(inputPdf) & ".tmp"
 
-            Dim outputStream As New FileStream(outputPdf, FileMode.Create, FileAccess.Write)
+            outputStream = New FileStream(outputPdf, FileMode.Create, FileAccess.Write)
 
 
             ' Current password of the document
@@ -161,6 +164,8 @@ Module ModCNS_PDF
             File.Delete(m_PDF_DefaultPath & "temp.pdf")
             Return True
         Catch ex As Exception
+            If inputStream IsNot Nothing Then inputStream.Close()
+            If outputStream IsNot Nothing Then outputStream.Close()
             MsgBox("Errore inaspettato ... verificare correttezza password ...")
             Return False
         End Try
@@ -203,7 +208,7 @@ Module ModCNS_PDF
                     Return True
                 End If
             End If
-            m_PDF_PasswordAssign(InputPdf, OldPassword, m_PDF_Password)
+            If Not m_PDF_PasswordAssign(InputPdf, OldPassword, m_PDF_Password) Then Return False
             If m_PDF_Password = "" Then
                 Return True
             Else
@@ -366,11 +371,11 @@ Module ModCNS_PDF
 
 
 
-    Public Function GetCertificate(ByVal CertName As String, ByVal CertPin As String, ByVal CertError As String) As X509Certificate2
+    Public Function GetCertificate(ByVal CertName As String, ByVal CertPin As String, ByRef CertError As String) As X509Certificate2
         Dim Cert As New X509Certificate2
 
         Cursor.Current = Cursors.WaitCursor
-        Cert = FindCertificateBySubject(m_CNS_CName)
+        Cert = FindCertificateBySubject(CertName)
         If Cert Is Nothing Then
             CertError = "Certificato non trovato !!"
             Return Nothing
@@ -526,6 +531,8 @@ Module ModCNS_PDF
             Dim reference As New Reference()
             reference.DigestMethod = "http://www.w3.org/2001/04/xmlenc#sha256"
             reference.Uri = ""
+            ' The signature goes inside the document it signs, so it is left out of the digest.
+            reference.AddTransform(New XmlDsigEnvelopedSignatureTransform())
 
             signedXml.AddReference(reference)
             signedXml.SigningKey = rsaPrv

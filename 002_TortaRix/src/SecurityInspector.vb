@@ -22,11 +22,12 @@ Public Class SecurityInspector
         If datiAss.addAssertions Then
             ' Refreshed per call, so each request carries a new UTC timestamp (milliseconds,
             ' literal Z) and a new digest.
-            datiAss.appCreated = DateTime.UtcNow.ToString("yyyy-MM-ddTHH:mm:ss.fffZ")
-            Dim shA1Provider As New SHA1CryptoServiceProvider()
-            ' Base64 SHA-1 of the UTF-8 bytes of nonce, timestamp and secret. The receiver must
-            ' join them in this same order.
-            datiAss.appDigest = Convert.ToBase64String(shA1Provider.ComputeHash(System.Text.Encoding.UTF8.GetBytes(datiAss.appNonce + datiAss.appCreated + "YOUR_APP_SECRET")))
+            datiAss.appCreated = DateTime.UtcNow.ToString("yyyy-MM-ddTHH:mm:ss.fffZ", Globalization.CultureInfo.InvariantCulture)
+            Using shA1Provider As New SHA1CryptoServiceProvider()
+                ' Base64 SHA-1 of the UTF-8 bytes of nonce, timestamp and secret. The receiver must
+                ' join them in this same order.
+                datiAss.appDigest = Convert.ToBase64String(shA1Provider.ComputeHash(System.Text.Encoding.UTF8.GetBytes(datiAss.appNonce + datiAss.appCreated + "YOUR_APP_SECRET")))
+            End Using
             security.datiAss = datiAss
         End If
         request.Headers.RemoveAll("Action", "http://schemas.microsoft.com/ws/2005/05/addressing/none")

@@ -73,8 +73,8 @@ Public Class SoapSecurityHeader
         ' The timestamp is fixed when the header is constructed, not when it is sent. The header
         ' must be written within five minutes of New. For example, created at 10:00:00.000Z, it
         ' expires at 10:05:00.000Z. The literal Z is only correct because UtcNow is used.
-        _createDate = DateTime.UtcNow.ToString("yyyy-MM-ddTHH:mm:ss.fffZ")
-        _expireDate = DateTime.UtcNow.AddMinutes(5).ToString("yyyy-MM-ddTHH:mm:ss.fffZ")
+        _createDate = DateTime.UtcNow.ToString("yyyy-MM-ddTHH:mm:ss.fffZ", Globalization.CultureInfo.InvariantCulture)
+        _expireDate = DateTime.UtcNow.AddMinutes(5).ToString("yyyy-MM-ddTHH:mm:ss.fffZ", Globalization.CultureInfo.InvariantCulture)
         ' The reference URI in SignXmlDoc and the Timestamp's wsu:Id in soapHeader both use this
         ' value.
         tsID = "timestamp"
@@ -98,12 +98,12 @@ Public Class SoapSecurityHeader
     End Property
 
     ''' <summary>
-    ''' The element actually written is wsse:Security from OnWriteStartHeader. This value is what
-    ''' WCF reports as the header's namespace.
+    ''' The namespace of the element actually written, wsse:Security from OnWriteStartHeader; WCF
+    ''' reports it as the header's namespace.
     ''' </summary>
     Public Overrides ReadOnly Property [Namespace]() As String
         Get
-            Return NAMESPACEURI_WSSECURITY_WSU
+            Return NAMESPACEURI_WSSECURITY_WSSE
         End Get
     End Property
 
@@ -160,8 +160,8 @@ Public Class SoapSecurityHeader
             ' Conditions run from one hour before to two hours after the write, a three-hour
             ' window. For example, a write at 10:00:00.000Z gives 09:00:00.000Z to 12:00:00.000Z.
             ' Both must be set before fseIdAssertion below reads them.
-            datiAss.notBefore = DateTime.UtcNow.AddHours(-1).ToString("yyyy-MM-ddTHH:mm:ss.fffZ")
-            datiAss.NotOnOrAfter = DateTime.UtcNow.AddHours(2).ToString("yyyy-MM-ddTHH:mm:ss.fffZ")
+            datiAss.notBefore = DateTime.UtcNow.AddHours(-1).ToString("yyyy-MM-ddTHH:mm:ss.fffZ", Globalization.CultureInfo.InvariantCulture)
+            datiAss.NotOnOrAfter = DateTime.UtcNow.AddHours(2).ToString("yyyy-MM-ddTHH:mm:ss.fffZ", Globalization.CultureInfo.InvariantCulture)
 
             WriteMyHeader(fseAction(actionURL), writer)
             WriteMyHeader(fseReplyTo(), writer)
@@ -511,7 +511,7 @@ Public Class SoapSecurityHeader
         With e
             Dim x2 = New XElement(XName.Get("Subject", "urn:oasis:names:tc:SAML:2.0:assertion"))
             With x2
-                Dim x3 = New XElement(XName.Get("nameID", "urn:oasis:names:tc:SAML:2.0:assertion"))
+                Dim x3 = New XElement(XName.Get("NameID", "urn:oasis:names:tc:SAML:2.0:assertion"))
                 x3.Add(_CertCn)
                 .Add(x3)
             End With
@@ -562,7 +562,7 @@ Public Class SoapSecurityHeader
         With e
             Dim x2 = New XElement(XName.Get("Subject", "urn:oasis:names:tc:SAML:2.0:assertion"))
             With x2
-                Dim x3 = New XElement(XName.Get("nameID", "urn:oasis:names:tc:SAML:2.0:assertion"))
+                Dim x3 = New XElement(XName.Get("NameID", "urn:oasis:names:tc:SAML:2.0:assertion"))
                 x3.Add(_CertCn)
                 .Add(x3)
             End With
@@ -611,7 +611,7 @@ Public Class SoapSecurityHeader
         With e
             Dim x2 = New XElement(XName.Get("Subject", "urn:oasis:names:tc:SAML:2.0:assertion"))
             With x2
-                Dim x3 = New XElement(XName.Get("nameID", "urn:oasis:names:tc:SAML:2.0:assertion"))
+                Dim x3 = New XElement(XName.Get("NameID", "urn:oasis:names:tc:SAML:2.0:assertion"))
                 ' A Nothing field leaves its NameID or AttributeValue element empty, because Add
                 ' ignores Nothing.
                 x3.Add(datiAss.opCodiceFiscale)
@@ -830,6 +830,7 @@ Public Class SoapSecurityHeader
                 attr.Add(New XAttribute(XName.Get("NameFormat"), "urn:oasis:names:tc:SAML:2.0:attrname-format:uri"))
                 With attr
                     Dim val = New XElement(XName.Get("AttributeValue", "urn:oasis:names:tc:SAML:2.0:assertion"))
+                    val.Add(New XAttribute(XName.Get("xs", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema"))
                     val.Add(New XAttribute(XName.Get("type", "http://www.w3.org/2001/XMLSchema-instance"), "xs:string"))
                     val.Add("11502-2")
                     .Add(val)

@@ -86,8 +86,8 @@ Partial Public Class TortaRix
 
                 Dim sig = New FrmSign(m_usbDevice)
 
-                ' Returns True once the dialog closes without an exception, even when it was
-                ' not OK; both images then keep their earlier values.
+                ' Returns True only for a confirmed capture; otherwise both images keep their
+                ' earlier values.
                 Dim l_iResult = sig.ShowDialog()
                 If l_iResult = DialogResult.OK Then
                     m_wacom_bmpSign = CType(sig.GetSigImage(), Drawing.Bitmap)
@@ -95,7 +95,8 @@ Partial Public Class TortaRix
                     ' same capture.
                     m_wacom_ImgSign = ConvertImage.FromSystemDrawingImage(m_wacom_bmpSign)
                 End If
-                bresult = True
+                sig.Dispose()
+                bresult = (l_iResult = DialogResult.OK)
             Catch excp As Exception
                 MsgBox("Exception: " & excp.Message)
                 bresult = False

@@ -34,8 +34,8 @@ Partial Public Class TortaRix
         ' The assertion window runs from one hour before to two hours after the build time, in
         ' UTC. For example, building at 10:00:00Z gives NotBefore 09:00:00.000Z and NotOnOrAfter
         ' 12:00:00.000Z, so a receiver whose clock is up to an hour behind still accepts it.
-        Dim FromTime As String = DateTime.UtcNow.AddHours(-1).ToString("yyyy-MM-ddTHH:mm:ss.fffZ")
-        Dim ToTime As String = DateTime.UtcNow.AddHours(2).ToString("yyyy-MM-ddTHH:mm:ss.fffZ")
+        Dim FromTime As String = DateTime.UtcNow.AddHours(-1).ToString("yyyy-MM-ddTHH:mm:ss.fffZ", Globalization.CultureInfo.InvariantCulture)
+        Dim ToTime As String = DateTime.UtcNow.AddHours(2).ToString("yyyy-MM-ddTHH:mm:ss.fffZ", Globalization.CultureInfo.InvariantCulture)
 
         ' In VB a Nothing string compares equal to "", so both an empty path and Nothing skip the
         ' read. sDocumentToRegister then stays Nothing and the registerDocumentSet element is

@@ -56,7 +56,7 @@ Partial Public Class TortaRix
                             <effectiveTime value=<%= secId(0).observationEffectiveTime %>/>
                             <value xsi:type="CE" code=<%= secId(0).BatterioIdentificatoLoinc %> codeSystem="2.16.840.1.113883.2.9.99"
                                    codeSystemName="sistema di codifica "
-                                   codeSystemVersion=<%= secId(0).BatterioIdentificato %>/>
+                                   displayName=<%= secId(0).BatterioIdentificato %>/>
                             <specimen typeCode="SPC">
                                 <specimenRole classCode="SPEC">
                                     <specimenPlayingEntity>

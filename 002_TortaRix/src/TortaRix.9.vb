@@ -308,9 +308,8 @@ Partial Public Class TortaRix
 
             'lettura file base64 File
             Dim base64FileString As String = System.Convert.ToBase64String(System.IO.File.ReadAllBytes(Me.m_FSE_cdaFilePath))
-            Dim fileContent() As Byte = System.Text.Encoding.UTF8.GetBytes(base64FileString)
 
-            datiReferto("refertoPdf") = System.Convert.ToBase64String((fileContent))
+            datiReferto("refertoPdf") = base64FileString
 
             Dim medicoRefertante As New JObject
             medicoRefertante("codiceFiscale") = Me.m_cda_Author.Id
@@ -406,11 +405,13 @@ Partial Public Class TortaRix
             Dim datijsonString As String = zcsPubblishIndexRequest.ToString(Newtonsoft.Json.Formatting.None)
 
             ' The relative path resolves against the current directory. A write failure only
-            ' records the error, and the publication request below is still sent.
+            ' records the error, and the publication request below is still sent. The copy kept
+            ' there hides the user's password, as the request log of FSE_RichiestaHttp hides its keys.
             Dim jsonFilePath As String = "dati.json"
+            datiUtente("password") = "***"
 
             Try
-                File.WriteAllText(jsonFilePath, datijsonString)
+                File.WriteAllText(jsonFilePath, zcsPubblishIndexRequest.ToString(Newtonsoft.Json.Formatting.None))
             Catch ex As Exception
                 Me.FSE_SendError = True
                 Me.FSE_SendErrorDes = "Errore nella creazione di dati.sjon: " + ex.Message
@@ -439,8 +440,9 @@ Partial Public Class TortaRix
                     Me.FSE_SendErrorDes = $"Errore server ({response.StatusCode}): {errorContent}"
                 End If
             Catch ex As System.Exception
-                ' Connection failures are only shown in a message box and do not set
-                ' FSE_SendError.
+                ' Connection failures are shown in a message box and set FSE_SendError.
+                Me.FSE_SendError = True
+                Me.FSE_SendErrorDes = $"Errore di connessione: {ex.Message}"
                 MsgBox($"Errore di connessione: {ex.Message}")
             End Try
 

@@ -275,6 +275,9 @@ Partial Public Class TortaRix
             psi.RedirectStandardOutput = True
             p.StartInfo = psi
             p.Start()
+            ' The tool's output is read as it comes, so a full pipe never stops it.
+            p.StandardError.ReadToEndAsync()
+            p.StandardOutput.ReadToEnd()
             p.WaitForExit()
         End Using
 
@@ -580,6 +583,8 @@ Partial Public Class TortaRix
             fsOutput.Close()
             EncryptFile = True
         Catch ex As Exception
+            If fsInput IsNot Nothing Then fsInput.Close()
+            If fsOutput IsNot Nothing Then fsOutput.Close()
             MessageBox.Show(ex.Message)
             EncryptFile = False
         End Try

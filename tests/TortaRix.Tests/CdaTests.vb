@@ -82,6 +82,17 @@ Public Class CdaTests
     End Sub
 
     <Fact>
+    Public Sub ExampleBuildersLinkTheNoteAndNameTheOrganism()
+        Dim ctl As New Ctl()
+        ' the note's text is the content the act's reference #n1 points to
+        Dim body = CType(ctl.cda_esempioNoteReferto(), XElement)
+        Assert.Equal("#n1", body.Descendants("reference").Single().Attribute("value").Value)
+        Assert.StartsWith("Consegnare l'eventuale richiesta", body.Descendants("content").Single(Function(c) c.Attribute("ID").Value = "n1").Value)
+        Dim organism = CType(ctl.cda_esempioOrganizerCluster(), XElement).Descendants("observation").Single(Function(o) o.Element("code").Attribute("code").Value = "622-1").Element("value")
+        Assert.Equal({"Staphylococcus aureus", Nothing}, {organism.Attribute("displayName")?.Value, organism.Attribute("codeSystemVersion")?.Value})
+    End Sub
+
+    <Fact>
     Public Sub CdaNotWrittenTellsWhy()
         Dim ctl As New Ctl()
         ctl.EsamiCount = 1
@@ -106,7 +117,11 @@ Public Class CdaTests
         Dim sec2 = CType(ctl.cda2_Section(esami), XElement)
         Assert.Equal("2.16.840.1.113883.18.227", sec2.Element(H + "section").Element(H + "entry").Descendants(H + "specimen").First().Descendants(H + "id").First().Attribute("root").Value)
         Assert.Equal({"E1", "E2", "E3"}, sec2.Descendants(H + "observation").Select(Function(o) o.Element(H + "code").Attribute("code").Value))
-        Assert.Equal("Escherichia coli", CType(ctl.cda2_Cluster(esami), XElement).Descendants(H + "specimenPlayingEntity").First().Element(H + "code").Attribute("displayName").Value)
+        Dim cluster = CType(ctl.cda2_Cluster(esami), XElement)
+        Assert.Equal("Escherichia coli", cluster.Descendants(H + "specimenPlayingEntity").First().Element(H + "code").Attribute("displayName").Value)
+        ' the identified organism is the coded value's display name
+        Dim organism = cluster.Descendants(H + "observation").Single(Function(o) o.Element(H + "code")?.Attribute("code")?.Value = "622-1").Element(H + "value")
+        Assert.Equal({"Escherichia coli", Nothing}, {organism.Attribute("displayName")?.Value, organism.Attribute("codeSystemVersion")?.Value})
         Assert.Equal("carica alta", CType(ctl.cda2_ClusterNote(esami), XElement).Descendants(H + "code").Single().Attribute("displayName").Value)
     End Sub
 

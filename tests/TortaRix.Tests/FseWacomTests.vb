@@ -55,11 +55,13 @@ Public Class FseWacomTests
             Assert.True(img.GetPixel(159, 99).R < 128)
             Assert.Equal(Color.White.ToArgb(), img.GetPixel(300, 10).ToArgb())
 
-            ' a stroke then Annulla: the earlier image stays
+            ' a stroke then Annulla: no signature, and the earlier image stays
+            Dim signed = True
             Assert.Equal(0, Sign(ctl, Sub(frm)
                                           pad.Pen(1, 9000, 100) : pad.Pen(1, 100, 5900)
                                           frm.CancelButton.PerformClick()
-                                      End Sub))
+                                      End Sub, signed))
+            Assert.False(signed)
             Assert.Same(img, ctl.WACOM_BmpSign())
             Assert.Equal(Color.White.ToArgb(), img.GetPixel(300, 10).ToArgb())
         Finally
@@ -67,8 +69,9 @@ Public Class FseWacomTests
         End Try
     End Sub
 
-    ' Runs WACOM_Sign, hands its FrmSign to onPad and closes the other dialogs, which it counts.
-    Private Shared Function Sign(ctl As Ctl, onPad As Action(Of Form)) As Integer
+    ' Runs WACOM_Sign, hands its FrmSign to onPad and closes the other dialogs, which it counts;
+    ' signed gets what WACOM_Sign answered.
+    Private Shared Function Sign(ctl As Ctl, onPad As Action(Of Form), Optional ByRef signed As Boolean = False) As Integer
         Dim others = 0
         Using t As New Timer With {.Interval = 200}
             AddHandler t.Tick, Sub()
@@ -77,7 +80,7 @@ Public Class FseWacomTests
                                    Next
                                End Sub
             t.Start()
-            ctl.WACOM_Sign()
+            signed = ctl.WACOM_Sign()
         End Using
         Return others
     End Function

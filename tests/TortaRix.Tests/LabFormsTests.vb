@@ -62,7 +62,12 @@ Public Class LabFormsTests
 
     Private Shared Sub DoubleClick(lst As ListView, name As String)
         Pick(lst, name)
-        GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lst, {EventArgs.Empty})
+        Click(lst, "OnDoubleClick")
+    End Sub
+
+    ' The user's click on a control, also on one the form keeps hidden.
+    Private Shared Sub Click(ctl As Control, Optional onEvent As String = "OnClick")
+        GetType(Control).GetMethod(onEvent, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(ctl, {EventArgs.Empty})
     End Sub
 
     <Fact>
@@ -178,6 +183,57 @@ Public Class LabFormsTests
     End Sub
 
     <Fact>
+    Public Sub LabFormDeletesOnlyTheReportsItUploaded()
+        EnsureFtp()
+        Dim signed = "VERDI_LUCA_VRDLCU70C03H501Z_17-03-2024_A125__luca@example.com_3331112223_F.pdf"
+        Dim frm = NewLab("<Ftp><UploadSigned>true</UploadSigned><DeleteFiles>true</DeleteFiles></Ftp>", signed, B)
+        Dim dir = frm.PdfPath
+        Try
+            frm.fGosanital = True
+            frm.fDecWeb = True
+            ' an unsigned report is listed once protected, and not uploaded
+            frm.PasswordAssign(dir & B, "", frm.CreatePdfPassword(B))
+            frm.TabFiles.SelectedTab = frm.Upload
+            frm.btnAddReady.PerformClick()
+            Assert.Equal(2, frm.lstCollection.Items.Count)
+            Directory.CreateDirectory(Path.Combine(FtpRoot, "Referti/2024"))
+            Dim shown = Answer(Sub() frm.btnUpload.PerformClick(), "Yes", "Yes", "OK")
+            Assert.StartsWith("Upload di 1 File(s) terminato con successo! ... procedere con la cancellazione", shown(1))
+            Assert.True(File.Exists(Path.Combine(FtpRoot, "Referti/2024/VRDLCU70C03H501Z_17-03-2024_A125_--_VERDI_LUCA.enc")))
+            Assert.Equal({dir & B}, Directory.GetFiles(dir, "*.pdf"))
+
+            ' a report that cannot be encrypted (its acceptance number makes a key of the wrong size) is an error
+            Dim odd = "NERI_ANNA_NRENNA80A41H501Y_18-03-2024_A1260__anna@example.com_3330000000_F.pdf"
+            MakePdf(dir & odd, odd)
+            frm.btnAddReady.PerformClick()
+            shown = Answer(Sub() frm.btnUpload.PerformClick(), "Yes", "OK")
+            Assert.StartsWith("Upload di 1 File(s) terminato con errori!", shown.Last())
+            Assert.True(File.Exists(dir & odd))
+        Finally
+            Done(frm)
+            File.Delete(Path.Combine(FtpRoot, "Referti/2024/VRDLCU70C03H501Z_17-03-2024_A125_--_VERDI_LUCA.enc"))
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub LabFormActionButtonUploadsTheFilesChosenFromAnotherFolder()
+        EnsureFtp()
+        Dim frm = NewLab("")
+        Dim name = $"RSSMRA80A01H501U_15-03-2024_L{Guid.NewGuid().ToString("N").Substring(0, 6)}_--_ROSSI_MARIO.enc"
+        File.WriteAllBytes(frm.PdfPath & name, {1, 2, 3})
+        Directory.CreateDirectory(Path.Combine(FtpRoot, "Referti/2024"))
+        Try
+            Answer(Sub() Click(frm.btnAddFile), frm.PdfPath & name)
+            Assert.Equal({"Finish!"}, UntilCompleted(frm.bWorker, Sub() Click(frm.btnAction)))
+            Assert.Equal("File caricato!", frm.lstCollection.Items(0).SubItems(2).Text)
+            Assert.Equal({1, 2, 3}, File.ReadAllBytes(Path.Combine(FtpRoot, "Referti/2024", name)))
+        Finally
+            Done(frm)
+            File.Delete(Path.Combine(FtpRoot, "Referti/2024", name))
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SettingsDialogSavesWhereTheFormReadsThem()
         Dim frm = NewLab("")
         Try
@@ -218,7 +274,9 @@ Public Class LabFormsTests
             Dim pw = frm.CreatePdfPassword(A.Replace(".pdf", ""))
             Answer(Sub() pdf.btnPw.PerformClick(), "OK", "OK")
             Assert.True(IsProtected(dir & A))
-            Dim shown = Answer(Sub() pdf.btnSign.PerformClick(), "Yes", "OK")
+            ' a wrong current password changes nothing
+            Assert.Equal("Errore inaspettato ... verificare correttezza password ...", Answer(Sub() pdf.btnPw.PerformClick(), "Yes", "sbagliata", "nuova", "OK").Last())
+            Dim shown = Answer(Sub() pdf.btnSign.PerformClick(), "Yes", pw)
             Assert.Equal({"Conferma apposizione firma digitale?", "Digitare l'attuale Password di protezione"}, shown)
             Dim signed = dir & A.Replace(".pdf", "_F.pdf")
             Assert.True(File.Exists(pdf.Text) AndAlso File.Exists(signed) AndAlso IsProtected(signed))
@@ -231,6 +289,9 @@ Public Class LabFormsTests
             Answer(Sub() pdf.btnAllega.PerformClick(), frm.PathAllegati & "allegato.pdf", "Yes", "OK")
             Assert.EndsWith(B.Replace(".pdf", "_+1.pdf"), pdf.Text)
             Assert.Equal(2, New PdfReader(dir & B.Replace(".pdf", "_+1.pdf")).NumberOfPages)
+            ' the files are closed: the new report takes an attachment again
+            Answer(Sub() pdf.btnAllega.PerformClick(), frm.PathAllegati & "allegato.pdf", "Yes", "OK")
+            Assert.Equal(3, New PdfReader(dir & B.Replace(".pdf", "_+2.pdf")).NumberOfPages)
             pdf.btnEsc.PerformClick()
             Assert.False(pdf.Visible)
         Finally

@@ -102,7 +102,7 @@ Public Class RegionalTests
         Dim report = NewReport()
         For Each f In {"StrutturaUtente=S1", "IdReferto=42", "PatientId=RSSMRA80A01H501U", "PatientBirthDate=02/03/1980",
                        "DataValidazioneDocumento=20240102030405", "DateTime=20240102030405", "cdaFilePath=" & report,
-                       "inFulfillmentOf=RIC1", "ZCS_dataPrescrizione=2024-01-01"}
+                       "inFulfillmentOf=RIC1", "ZCS_dataPrescrizione=2024-01-01", "UserName=lab-user", "Password=lab-segreta"}
             ctl.FSE_FieldValue(f.Split("="c)(0)) = f.Substring(f.IndexOf("="c) + 1)
         Next
         ' The prescription lists each exam the host entered.
@@ -118,6 +118,10 @@ Public Class RegionalTests
         Assert.Contains("""dataNascita"":""1980-03-02""", dati)
         Assert.Contains("""dataFirma"":""2024-01-02T03:04:05+01:00""", dati)
         Assert.Equal({"Esame 0", "Esame 1"}, JObject.Parse(dati).SelectTokens("$..prestazioni[*].descrizione").Select(Function(t) CStr(t)))
+        ' the report once in base64; the copy on disk hides the user's password
+        Assert.Equal(Convert.ToBase64String(File.ReadAllBytes(report)), CStr(JObject.Parse(dati).SelectToken("datiReferto.refertoPdf")))
+        Assert.Equal("lab-user", CStr(JObject.Parse(dati).SelectToken("datiUtente.username")))
+        Assert.DoesNotContain("lab-segreta", dati)
         File.Delete(report)
     End Sub
 

@@ -44,6 +44,13 @@ Public Class SoapSecurityTests
             For Each id In {"identity-assertion", "authorization-assertion", "applicative-assertion", "wsse:BinarySecurityToken", "SignatureValue"}
                 Assert.Contains(id, sent)
             Next
+            ' each assertion's subject is a SAML NameID, and each xs:string type has its prefix declared
+            Dim saml As XNamespace = "urn:oasis:names:tc:SAML:2.0:assertion", xsi As XNamespace = "http://www.w3.org/2001/XMLSchema-instance"
+            Dim msg = XDocument.Parse(sent)
+            Assert.Equal({"NameID", "NameID", "NameID"}, msg.Descendants(saml + "Subject").Select(Function(s) s.Elements().Single().Name.LocalName))
+            Dim typed = msg.Descendants().Where(Function(e) CStr(e.Attribute(xsi + "type")) = "xs:string").ToList()
+            Assert.NotEmpty(typed)
+            Assert.All(typed, Sub(e) Assert.Equal("http://www.w3.org/2001/XMLSchema", e.GetNamespaceOfPrefix("xs")?.NamespaceName))
         End Using
     End Sub
 
