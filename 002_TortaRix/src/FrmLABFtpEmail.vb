@@ -1350,7 +1350,7 @@ Err_Array2File:
                 Dim appo As Boolean = IIf(MsgBox("Annullare la protezione?", MsgBoxStyle.YesNo) = MsgBoxResult.No, True, False)
                 If appo Then Return True
             End If
-            PasswordAssign(InputPdf, oldPassword, Me.pdfPassword)
+            If Not PasswordAssign(InputPdf, oldPassword, Me.pdfPassword) Then Return False
             If Me.pdfPassword = "" Then Return True
             MsgBox("Il documento è ora protetto dalla Password: " & Me.pdfPassword)
             Return False
@@ -1361,12 +1361,13 @@ Err_Array2File:
     End Function
 
     Public Function PasswordAssign(ByVal inputPdf As String, ByVal oldPassword As String, ByVal pdfPassword As String) As Boolean
+        Dim fs As IO.FileStream = Nothing, fsTemp As IO.FileStream = Nothing
         Try
             Dim TargPdf As String = System.IO.Path.GetFileNameWithoutExtension(inputPdf)
 
-            Dim fs As New IO.FileStream(inputPdf, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
-            Dim TPwd As String = System.IO.Path.GetFileNameWithoutExtension(inputPdf) & ".tmp"
-            Dim fsTemp As New IO.FileStream(TPwd, IO.FileMode.Create, IO.FileAccess.Write)
+            fs = New IO.FileStream(inputPdf, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
+            Dim TPwd As String = System.IO.Path.GetDirectoryName(inputPdf) & "\" & System.IO.Path.GetFileNameWithoutExtension(inputPdf) & ".tmp"
+            fsTemp = New IO.FileStream(TPwd, IO.FileMode.Create, IO.FileAccess.Write)
 
             Dim pwd As Byte() = System.Text.ASCIIEncoding.ASCII.GetBytes(oldPassword)
             Dim PdfDoc2 As New iTextSharp.text.pdf.PdfReader(fs, pwd)
@@ -1383,6 +1384,8 @@ Err_Array2File:
 
             Return True
         Catch ex As Exception
+            If fs IsNot Nothing Then fs.Close()
+            If fsTemp IsNot Nothing Then fsTemp.Close()
             MsgBox("Errore inaspettato ... verificare correttezza password ...")
             Return False
         End Try

@@ -112,6 +112,9 @@ Public Class LabFormsTests
             Dim shown = Answer(Sub() frm.ProteggiRefertoConPaswordToolStripMenuItem.PerformClick(), "OK", "OK")
             Assert.Equal("Il documento è ora protetto dalla Password: " & frm.CreatePdfPassword(A.Replace(".pdf", "")), shown(1))
             Assert.True(IsProtected(dir & A))
+            ' a wrong current password changes nothing
+            Assert.Equal("Errore inaspettato ... verificare correttezza password ...", Answer(Sub() frm.ProteggiRefertoConPaswordToolStripMenuItem.PerformClick(), "Yes", "sbagliata", "nuova", "OK").Last())
+            Assert.Equal(1, New PdfReader(dir & A, Text.Encoding.ASCII.GetBytes(frm.CreatePdfPassword(A.Replace(".pdf", "")))).NumberOfPages)
             Assert.Equal({"Pdf protetto da Password ... non modificabile!"}, Answer(Sub() frm.AggiungiAllegatoPDFToolStripMenuItem.PerformClick(), "OK"))
 
             Pick(frm.LstPDF, B)
