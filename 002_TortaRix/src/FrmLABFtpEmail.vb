@@ -1065,7 +1065,7 @@ Err_Array2File:
                                     Dim deleted As Boolean = False
                                     Do While deleted = False
                                         Try
-                                            Kill(ReferPdf)
+                                            If IO.File.Exists(ReferPdf) Then Kill(ReferPdf)
                                             Kill(TargPdf)
                                             deleted = True
                                         Catch ex As Exception
