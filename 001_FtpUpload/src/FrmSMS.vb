@@ -98,14 +98,9 @@ Public Class FrmSMS
                     txtStatus.Text = ParseJson(txt)
                 Catch ex As WebException
                     Dim statusCode As HttpStatusCode? = DirectCast(ex.Response, HttpWebResponse)?.StatusCode
-                    Dim responseText As String = ex.Message
                     ' The body of the server's error reply is shown to the user; with no reply (no
                     ' network, a timeout), the error itself.
-                    If ex.Response IsNot Nothing Then
-                        Using reader = New StreamReader(ex.Response.GetResponseStream())
-                            responseText = reader.ReadToEnd()
-                        End Using
-                    End If
+                    Dim responseText As String = MainForm.ReplyText(ex)
                     MsgBox("Errore SMS Query: " & responseText)
                 End Try
             End Using

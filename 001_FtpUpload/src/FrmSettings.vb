@@ -529,13 +529,7 @@ Public Class FrmSettings
 
                 ' The service's error body is read from the failed response and shown as it is;
                 ' with no reply (no network, a timeout), the error itself.
-                jsonError = odEx.Message
-                If odResponse IsNot Nothing Then
-                    Using reader As New StreamReader(odResponse.GetResponseStream())
-                        jsonError = reader.ReadToEnd()
-                    End Using
-                    odResponse.Close()
-                End If
+                jsonError = MainForm.ReplyText(odEx)
 
 
                 MsgBox("Errore SMS Query: " & jsonError)

@@ -279,9 +279,9 @@ Partial Public Class MainForm
                     }
                     Return resParseJs
                 Catch ex As WebException
-                    ' With no reply (no network, a timeout) there is no status and no body.
+                    ' With no reply (no network, a timeout) there is no status.
                     Dim statusCode As HttpStatusCode? = (CType(ex.Response, HttpWebResponse))?.StatusCode
-                    Dim serverResponse As String = If(ex.Response Is Nothing, ex.Message, New StreamReader(ex.Response.GetResponseStream()).ReadToEnd())
+                    Dim serverResponse As String = ReplyText(ex)
                     Dim resParseJs As New SMSSent With {
                         .result = "Error",
                         .order_id = ""
@@ -312,6 +312,14 @@ Partial Public Class MainForm
     ' A provider's API address: the appSettings key of the program's .config, else today's URL.
     Friend Shared Function SmsUrl(key As String, url As String) As String
         Return If(System.Configuration.ConfigurationManager.AppSettings(key), url)
+    End Function
+
+    ' The body of a provider's error reply; with no reply (no network, a timeout), the error itself.
+    Friend Shared Function ReplyText(ex As WebException) As String
+        If ex.Response Is Nothing Then Return ex.Message
+        Using response = ex.Response, reader As New StreamReader(response.GetResponseStream())
+            Return reader.ReadToEnd()
+        End Using
     End Function
 
     ' The address of service 0's API (appSettings key DilloApiUrl).
@@ -354,7 +362,7 @@ Partial Public Class MainForm
                         Return qty
                     Catch wexc As WebException
                         Dim statusCode As HttpStatusCode? = (CType(wexc.Response, HttpWebResponse))?.StatusCode
-                        Dim errorMsg As String = If(wexc.Response Is Nothing, wexc.Message, New StreamReader(wexc.Response.GetResponseStream()).ReadToEnd())
+                        Dim errorMsg As String = ReplyText(wexc)
                         MsgBox("Errore SMS Query: " & errorMsg)
                     End Try
                 End Using
@@ -377,7 +385,7 @@ Partial Public Class MainForm
                     Return If(response.EndsWith(".0"), response.Substring(0, response.Length - 2), response)
                 Catch wexc As WebException
                     Dim statusCode As HttpStatusCode? = (CType(wexc.Response, HttpWebResponse))?.StatusCode
-                    Dim errorMsg As String = If(wexc.Response Is Nothing, wexc.Message, New StreamReader(wexc.Response.GetResponseStream()).ReadToEnd())
+                    Dim errorMsg As String = ReplyText(wexc)
                     MsgBox("Errore SMS Query: " & errorMsg)
                 End Try
             End Using
@@ -446,7 +454,7 @@ Partial Public Class MainForm
                     Return logOrderJS
                 Catch wexc As WebException
                     Dim statusCode As HttpStatusCode? = (CType(wexc.Response, HttpWebResponse))?.StatusCode
-                    Dim errorMsg As String = If(wexc.Response Is Nothing, wexc.Message, New StreamReader(wexc.Response.GetResponseStream()).ReadToEnd())
+                    Dim errorMsg As String = ReplyText(wexc)
                     Return "Errore: " & errorMsg
                 End Try
             End Using

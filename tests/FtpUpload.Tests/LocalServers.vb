@@ -7,7 +7,7 @@ Imports iTextSharp.text.pdf
 ' Starts, once per test run, the servers the tests talk to on 127.0.0.1: Debian's pyftpdlib (FTP),
 ' aiosmtpd (SMTP, each message stored in a Maildir) and the stand-in services of stubs/Services.
 ' Each is stopped when the test process ends. Also what both test projects share: the reader stand-in,
-' the answers to modal windows, report PDFs and the signer's card.
+' the answers to modal windows, clicks and waits on the form's thread, report PDFs and the signer's card.
 Friend Module LocalServers
     Public Const FtpPort As Integer = 2121, SmtpPort As Integer = 2525, ServicesPort As Integer = 8090
     Public Const FtpUser As String = "referti", FtpPassword As String = "ftp-pw"
@@ -120,6 +120,22 @@ Friend Module LocalServers
         Return shown
     End Function
 
+    ' The user's click (or double click: "OnDoubleClick") on a control without a PerformClick, also
+    ' on one the form keeps hidden.
+    Public Sub Click(ctl As Control, Optional onEvent As String = "OnClick")
+        GetType(Control).GetMethod(onEvent, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(ctl, {EventArgs.Empty})
+    End Sub
+
+    ' Lets the form's thread run until done() holds, for 20 seconds at most.
+    Public Sub WaitFor(done As Func(Of Boolean))
+        Dim until = Now.AddSeconds(20)
+        Do Until done() OrElse Now > until
+            Application.DoEvents()
+            Threading.Thread.Sleep(50)
+        Loop
+        Assert.True(done())
+    End Sub
+
     ' Runs start, which starts worker, and lets the form's thread run until the worker's completion
     ' handlers are done; gives back what the windows said (the first answered with OK).
     Public Function UntilCompleted(worker As ComponentModel.BackgroundWorker, start As Action) As List(Of String)
@@ -127,10 +143,7 @@ Friend Module LocalServers
         AddHandler worker.RunWorkerCompleted, Sub() completed = True
         Return Answer(Sub()
                           start()
-                          Do Until completed
-                              Application.DoEvents()
-                              Threading.Thread.Sleep(20)
-                          Loop
+                          WaitFor(Function() completed)
                       End Sub, "OK")
     End Function
 

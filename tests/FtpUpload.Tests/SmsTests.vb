@@ -171,11 +171,7 @@ Public Class SmsTests
             settings.TabSettings.SelectedTab = settings.TabPage1
             Dim texts = Answer(Sub()
                                     settings.btnSMS.PerformClick()
-                                    Dim until = Now.AddSeconds(20)
-                                    Do Until (File.Exists(dillo) AndAlso File.ReadAllText(dillo) <> before) OrElse Now > until
-                                        Application.DoEvents()
-                                        Thread.Sleep(50)
-                                    Loop
+                                    WaitFor(Function() File.Exists(dillo) AndAlso File.ReadAllText(dillo) <> before)
                                 End Sub, "OK")
             Assert.Equal(before & texts.Single(), File.ReadAllText(dillo))
             Dim status = frm.SMSStatus(CStr(Newtonsoft.Json.Linq.JObject.Parse(texts.Single())("id")))
@@ -245,16 +241,6 @@ Public Class SmsTests
             Environment.CurrentDirectory = cwd
             [Stop](dir)
         End Try
-    End Sub
-
-    ' Lets the form's thread run until done() holds, for 20 seconds at most.
-    Private Shared Sub WaitFor(done As Func(Of Boolean))
-        Dim until = Now.AddSeconds(20)
-        Do Until done() OrElse Now > until
-            Application.DoEvents()
-            Thread.Sleep(50)
-        Loop
-        Assert.True(done())
     End Sub
 
     ' While action runs, requests to the stand-in of service 0 go to a closed port: no reply, as

@@ -42,9 +42,4 @@ Friend Module TestReports
         CloseMainForm()
         Directory.Delete(dir, True)
     End Sub
-
-    ' The user's click (or double click: "OnDoubleClick") on a control without a PerformClick.
-    Public Sub Click(ctl As Control, Optional onEvent As String = "OnClick")
-        GetType(Control).GetMethod(onEvent, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(ctl, {EventArgs.Empty})
-    End Sub
 End Module

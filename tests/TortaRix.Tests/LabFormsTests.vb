@@ -65,10 +65,6 @@ Public Class LabFormsTests
         Click(lst, "OnDoubleClick")
     End Sub
 
-    ' The user's click on a control, also on one the form keeps hidden.
-    Private Shared Sub Click(ctl As Control, Optional onEvent As String = "OnClick")
-        GetType(Control).GetMethod(onEvent, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(ctl, {EventArgs.Empty})
-    End Sub
 
     <Fact>
     Public Sub LabFormProtectsAndSignsTheCheckedReports()
