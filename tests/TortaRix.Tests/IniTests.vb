@@ -9,7 +9,19 @@ Imports Ctl = TortaRix.TortaRix
 ' FSE_FindDoc and FSE_DeleteDoc (INI, Sistema TS) against the stand-in on https://127.0.0.1:8444.
 <Collection("TortaRix")>
 Public Class IniTests
+    Implements IDisposable
     Private Const IniUrl As String = "https://127.0.0.1:8444/ini"
+
+    ' Mono's WinForms put their SynchronizationContext on a thread that creates a control, and Mono's
+    ' synchronous WCF call now and then waits on it for a minute (seen here once in about twenty
+    ' runs; the cause is told in SoapSecurityTests). The caller keeps its own context while a test runs.
+    Public Sub New()
+        WindowsFormsSynchronizationContext.AutoInstall = False
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        WindowsFormsSynchronizationContext.AutoInstall = True
+    End Sub
 
     ' The control accepts only a server certificate without errors: Mono's TLS settings take the
     ' stand-in's own certificate as a trust anchor.
