@@ -1005,6 +1005,7 @@ Err_Array2File:
         PDF_FlagSignText = flagSignText
         m_PDF_SignText = signText
         m_PDF_PathAllegati = PathAllegati
+        m_PDF_DefaultPath = Me.txtPdfPath.Text
         m_PDF_Password = CreatePdfPassword(System.IO.Path.GetFileNameWithoutExtension(myFileName))
     End Sub
 

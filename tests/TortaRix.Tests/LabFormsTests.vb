@@ -266,12 +266,15 @@ Public Class LabFormsTests
     Public Sub PdfViewerSignsProtectsAndAttaches()
         Dim host As New Global.TortaRix.TortaRix() With {.PDF_PasswordEnabled = True}
         Dim frm = NewLab("", A, B)
-        Dim dir = frm.PdfPath
+        Dim dir = frm.PdfPath, cwd = Environment.CurrentDirectory
         Try
             DoubleClick(frm.LstPDF, A)
             Dim pdf = Application.OpenForms.OfType(Of FrmPDF).Last()
             Dim pw = frm.CreatePdfPassword(A.Replace(".pdf", ""))
+            ' the host's working directory is one the program cannot write to
+            Environment.CurrentDirectory = "/proc"
             Answer(Sub() pdf.btnPw.PerformClick(), "OK", "OK")
+            Environment.CurrentDirectory = cwd
             Assert.True(IsProtected(dir & A))
             ' a wrong current password changes nothing
             Assert.Equal("Errore inaspettato ... verificare correttezza password ...", Answer(Sub() pdf.btnPw.PerformClick(), "Yes", "sbagliata", "nuova", "OK").Last())
@@ -294,6 +297,7 @@ Public Class LabFormsTests
             pdf.btnEsc.PerformClick()
             Assert.False(pdf.Visible)
         Finally
+            Environment.CurrentDirectory = cwd
             Done(frm)
         End Try
     End Sub
