@@ -1,4 +1,4 @@
-' Stand-in for FtpUpload's two SMS providers, answering the calls MainForm.6.vb, FrmSMS.vb,
+' Stand-in for FtpUpload's two SMS providers, answering the calls MainForm.Sms.vb, FrmSMS.vb,
 ' FrmSettings.vb and the Dillo.Sms stand-in make:
 ' - service 0, api.dillo.cloud, here under /dillo/api/: POST sendaction, GET sendaction/sms/<id>,
 '   GET customercredit (CustomerCode/ApiKey headers);
