@@ -40,7 +40,7 @@ Partial Public Class MainForm
                 'කොපි  පේජ් එක
                 Dim page1 = pdfWriter.GetImportedPage(inputPdf, i)
                 pdfDocument.NewPage()
-                Dim font As Object = iTextSharp.text.pdf.BaseFont.CreateFont("Helvetica", "Cp1252", False)
+                Dim font As Object = iTextSharp.text.pdf.BaseFont.CreateFont(iTextSharp.text.pdf.BaseFont.HELVETICA, iTextSharp.text.pdf.BaseFont.CP1252, iTextSharp.text.pdf.BaseFont.NOT_EMBEDDED)
                 Dim page As Object = pdfWriter.GetImportedPage(inputPdf, i)
 
                 Dim cb As iTextSharp.text.pdf.PdfContentByte = pdfWriter.DirectContent
@@ -83,30 +83,30 @@ Partial Public Class MainForm
 
             Dim essCertIDs As EssCertIDv2() = {esscertid}
 
-            Dim SigningCertificateV2 As New SigningCertificateV2(essCertIDs)
-            Dim attribute As New Org.BouncyCastle.Asn1.Cms.Attribute(PkcsObjectIdentifiers.IdAASigningCertificateV2, New Org.BouncyCastle.Asn1.DerSet(SigningCertificateV2))
+            Dim signingCert As New SigningCertificateV2(essCertIDs)
+            Dim attribute As New Org.BouncyCastle.Asn1.Cms.Attribute(PkcsObjectIdentifiers.IdAASigningCertificateV2, New Org.BouncyCastle.Asn1.DerSet(signingCert))
 
-            Dim V As New Asn1EncodableVector(New Asn1Encodable() {})
-            V.Add(New Asn1Encodable() {attribute})
+            Dim attrVector As New Asn1EncodableVector(New Asn1Encodable() {})
+            attrVector.Add(New Asn1Encodable() {attribute})
 
-            Dim sAttr As New Org.BouncyCastle.Asn1.Cms.AttributeTable(V)
+            Dim sAttr As New Org.BouncyCastle.Asn1.Cms.AttributeTable(attrVector)
 
-            Dim lsa As New CmsSignedDataGenWithRsaCsp
+            Dim cmsGen As New CmsSignedDataGenWithRsaCsp
             ' Creare firma
-            Dim meRSA As System.Security.Cryptography.RSACryptoServiceProvider
+            Dim rsa As System.Security.Cryptography.RSACryptoServiceProvider
             ' A key that is not an RSACryptoServiceProvider makes the cast throw, and the function
             ' returns False.
-            meRSA = CType(cert.PrivateKey, System.Security.Cryptography.RSACryptoServiceProvider)
-            Dim cQ As Org.BouncyCastle.X509.X509Certificate = Org.BouncyCastle.Security.DotNetUtilities.FromX509Certificate(cert)
+            rsa = CType(cert.PrivateKey, System.Security.Cryptography.RSACryptoServiceProvider)
+            Dim bcCert As Org.BouncyCastle.X509.X509Certificate = Org.BouncyCastle.Security.DotNetUtilities.FromX509Certificate(cert)
             ' The private key is passed as the CSP object together with the BouncyCastle form of
             ' the certificate. The OIDs select RSA with SHA-256.
-            lsa.MyAddSigner(meRSA, cQ, "1.2.840.113549.1.1.1", "2.16.840.1.101.3.4.2.1", sAttr, Nothing)
+            cmsGen.MyAddSigner(rsa, bcCert, "1.2.840.113549.1.1.1", "2.16.840.1.101.3.4.2.1", sAttr, Nothing)
 
             ' Creare Certificati 
             Dim certList As New List(Of Org.BouncyCastle.X509.X509Certificate)
-            certList.Add(cQ)
+            certList.Add(bcCert)
             Dim x509Certs = Org.BouncyCastle.Utilities.Collections.CollectionUtilities.CreateStore(certList)
-            lsa.AddCertificates(x509Certs)
+            cmsGen.AddCertificates(x509Certs)
             ' Apri file da firmare
             Dim fileToSign As System.IO.FileInfo
             fileToSign = New System.IO.FileInfo(NomeFile)
@@ -117,7 +117,7 @@ Partial Public Class MainForm
             Dim signedData As CmsSignedData
             ' True encapsulates the PDF in the output, so "a.pdf" yields a self-contained
             ' "a.pdf.p7m".
-            signedData = lsa.Generate(cmsBytes, True)
+            signedData = cmsGen.Generate(cmsBytes, True)
             'salva firma digitale
             Dim Bytes() As Byte
             Bytes = signedData.GetEncoded()
@@ -134,7 +134,7 @@ Partial Public Class MainForm
                   As String
         Dim data2Sign As Byte() = File2Array(FileName)
         Dim Content As New System.Security.Cryptography.Pkcs.ContentInfo(data2Sign)
-        Dim Sign As New System.Security.Cryptography.Pkcs.SignedCms(Content, False)
+        Dim signedCms As New System.Security.Cryptography.Pkcs.SignedCms(Content, False)
 
         Dim cmsigner As New System.Security.Cryptography.Pkcs.CmsSigner(System.Security.Cryptography.Pkcs.SubjectIdentifierType.IssuerAndSerialNumber, cert)
 
@@ -147,8 +147,8 @@ Partial Public Class MainForm
 
         ' False keeps the content inside the SignedCms. EndCertOnly embeds only the signer
         ' certificate, not its chain.
-        Sign.ComputeSignature(cmsigner, False)
-        Dim signature As Byte() = Sign.Encode
+        signedCms.ComputeSignature(cmsigner, False)
+        Dim signature As Byte() = signedCms.Encode
 
         ' The output name differs from SignFileBC's, so "a.pdf" gives "a.pdf_NoBC.p7m" and neither
         ' overwrites the other.
@@ -183,12 +183,12 @@ L0:
         Dim abytData() As Byte
 
         Dim objFileInfo As New System.IO.FileInfo(sFile)
-        Dim br As System.IO.FileStream = objFileInfo.OpenRead()
-        lngLen = br.Length()
+        Dim fs As System.IO.FileStream = objFileInfo.OpenRead()
+        lngLen = fs.Length()
         If lngLen > 0 Then
             ReDim abytData(lngLen - 1)
-            br.Read(abytData, 0, lngLen)
-            br.Close()
+            fs.Read(abytData, 0, lngLen)
+            fs.Close()
         Else
             ' An empty file yields Nothing instead of a zero-length array.
             Return Nothing
@@ -269,7 +269,7 @@ L0:
             Exit Sub
         End If
         ' Riverifica controllo ......
-        If MsgBox("Attenzione!! Chiudere eventuali documenti se aperti con altre applicazioni  ..." & vbCrLf & "Confermare elaborazione firma di " & iCount & " file(s) selezionati?", vbYesNo) = 7 Then Exit Sub
+        If MsgBox("Attenzione!! Chiudere eventuali documenti se aperti con altre applicazioni  ..." & vbCrLf & "Confermare elaborazione firma di " & iCount & " file(s) selezionati?", vbYesNo) = vbNo Then Exit Sub
         SignFiles()
 
     End Sub
@@ -295,7 +295,7 @@ L0:
         ' double-click assumes one row is selected.
         Dim pathPdf As String = txtPdfPath.Text & lstCollection.SelectedItems(0).SubItems(9).Text
         If IO.File.Exists(pathPdf) Then
-            FrmPdf.lblClipboard.Visible = IIf(IsPasswordProtected(pathPdf), True, False)
+            FrmPdf.lblClipboard.Visible = IsPasswordProtected(pathPdf)
 
             FrmPdf.Text = pathPdf
             FrmPdf.PdfReader.src = pathPdf
@@ -320,7 +320,7 @@ L0:
         Dim pathPdf As String = txtPdfPath.Text & LstPDF.SelectedItems(0).SubItems(9).Text
         ' The viewer opens only when ChkView is checked.
         If IO.File.Exists(pathPdf) And ChkView.Checked Then
-            FrmPdf.lblClipboard.Visible = IIf(IsPasswordProtected(pathPdf), True, False)
+            FrmPdf.lblClipboard.Visible = IsPasswordProtected(pathPdf)
             FrmPdf.Text = pathPdf
             FrmPdf.PdfReader.src = pathPdf
             Clipboard.SetText(CreatePdfPassword(IO.Path.GetFileNameWithoutExtension(pathPdf)))
@@ -371,8 +371,7 @@ L0:
 
     Private Sub sendEmails(sender As Object, lst As ListView, ByVal fCheck As Boolean)
         If emailEnabled Then
-            Dim iAns = MsgBox("Confermare l'invio delle email con Referto in allegato?", vbYesNo)
-            If iAns = MsgBoxResult.Yes Then
+            If MsgBox("Confermare l'invio delle email con Referto in allegato?", vbYesNo) = MsgBoxResult.Yes Then
                 Dim flagPuSent As Boolean = False
                 For Each item As ListViewItem In lst.Items
                     ' With UploadSigned set, only files whose name contains SignedString are
@@ -388,14 +387,14 @@ L0:
                                 ' handled.
                                 Dim patReferto As String = txtPdfPath.Text & "Referto_Analisi.pdf"
                                 Dim fProtect As Boolean = IsPasswordProtected(pathPdf)
-                                Dim ans As Integer = 6
+                                Dim ans As MsgBoxResult = MsgBoxResult.Yes
                                 If Not fProtect And Not flagEmailNoPw Then
                                     MsgBox("Referto NON PROTETTO da password per: " & item.SubItems(0).Text & " " & item.SubItems(1).Text, vbOKCancel)
-                                    ' Whatever the user clicks, ans becomes 7, so an unprotected
+                                    ' Whatever the user clicks, ans becomes No, so an unprotected
                                     ' report is sent only when flagEmailNoPw is True.
-                                    ans = 7
+                                    ans = MsgBoxResult.No
                                 End If
-                                If fProtect Or ans = 6 Then
+                                If fProtect Or ans = MsgBoxResult.Yes Then
 
                                     If flagArchPdf Then
                                         FileCopy(pathPdf, PathArchPdf & "\" & item.SubItems(9).Text)
@@ -473,7 +472,7 @@ Nosms:
                                                     If DeleteAfterEmail Then Kill(pathPdf)
                                                     flagDelete = True
                                                 Catch
-                                                    flagDelete = IIf(MsgBox("Errore su cancellazione del file  ... chiudere il documento se aperto in visualizzazione ....", vbRetryCancel) = vbCancel, True, False)
+                                                    flagDelete = (MsgBox("Errore su cancellazione del file  ... chiudere il documento se aperto in visualizzazione ....", vbRetryCancel) = vbCancel)
                                                 End Try
                                             Loop
                                             ' Swaps the last four characters for ".enc", so
@@ -485,7 +484,7 @@ Nosms:
                                                     Kill(pathPdf)
                                                     flagDelete = True
                                                 Catch
-                                                    flagDelete = IIf(MsgBox("Errore su cancellazione del file .enc", vbRetryCancel) = vbCancel, True, False)
+                                                    flagDelete = (MsgBox("Errore su cancellazione del file .enc", vbRetryCancel) = vbCancel)
                                                 End Try
                                             End If
                                         End If
@@ -554,8 +553,8 @@ Nosms:
         Dim s As String
         Dim MyPath As String = ""
         ' Creates each prefix in turn, so missing parent folders are made one level at a time.
-        Dim Path As String() = Split(Folder, "\")
-        For Each s In Path
+        Dim parts As String() = Split(Folder, "\")
+        For Each s In parts
             MyPath = MyPath & s & "\"
             If Not Directory.Exists(MyPath) Then
                 Directory.CreateDirectory(MyPath)

@@ -67,10 +67,10 @@ Partial Public Class MainForm
     Private Sub bWorker_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles bWorker.DoWork
         ' Upload the files in a thread; the list is read, and each status written, on the form's thread
         Dim items = CType(Invoke(New Func(Of ListViewItem())(Function() lstCollection.Items.Cast(Of ListViewItem).ToArray())), ListViewItem())
-        For Each lstItems As ListViewItem In items
+        For Each lstItem As ListViewItem In items
             Dim status As String
             Try
-                Dim ftp As Net.FtpWebRequest = DirectCast(Net.FtpWebRequest.Create(New Uri(lstItems.SubItems(1).Text)), Net.FtpWebRequest)
+                Dim ftp As Net.FtpWebRequest = DirectCast(Net.FtpWebRequest.Create(New Uri(lstItem.SubItems(1).Text)), Net.FtpWebRequest)
                 ' Set our credentials and options
                 ftp.Credentials = New Net.NetworkCredential(FtpUsername, FtpPassword)
                 ftp.Method = Net.WebRequestMethods.Ftp.UploadFile
@@ -78,26 +78,26 @@ Partial Public Class MainForm
                 ftp.UsePassive = False
                 ftp.EnableSsl = False
                 ' Create buffer variables, 1KB 'sample' data
-                Dim sampledata As Byte() = New Byte(1023) {}
-                Dim offset As Long = 1L
+                Dim buffer As Byte() = New Byte(1023) {}
+                Dim bytesRead As Long = 1L
                 Dim ttlRead As Long = 0 ' This var is for reporting back progress.
 
-                Dim fInfo As New IO.FileInfo(lstItems.SubItems(3).Text)
+                Dim fInfo As New IO.FileInfo(lstItem.SubItems(3).Text)
                 Dim UploadFileReader As IO.FileStream = fInfo.OpenRead()
                 Dim fileSize As Long = UploadFileReader.Length
 
                 ' Get a requeststream that ftps (duh..) our 1KB 'samples'.
                 Dim uploadStream As IO.Stream = ftp.GetRequestStream()
 
-                While offset >= 1L
-                    offset = UploadFileReader.Read(sampledata, 0, 1024)
-                    If offset > 0L Then
-                        uploadStream.Write(sampledata, 0, CInt(offset))
-                        ttlRead = ttlRead + offset
+                While bytesRead >= 1L
+                    bytesRead = UploadFileReader.Read(buffer, 0, 1024)
+                    If bytesRead > 0L Then
+                        uploadStream.Write(buffer, 0, CInt(bytesRead))
+                        ttlRead = ttlRead + bytesRead
                         If fileSize > 0 Then
                             ' Make our 'percent' int and report that back to the background worker.
                             Dim percent As Integer = CInt((CDbl(ttlRead) / CDbl(fileSize) * 100))
-                            bWorker.ReportProgress(percent, Array.IndexOf(items, lstItems) + 1)
+                            bWorker.ReportProgress(percent, Array.IndexOf(items, lstItem) + 1)
                         End If
                     End If
                 End While
@@ -108,7 +108,7 @@ Partial Public Class MainForm
             Catch ex As Exception
                 status = "Errore " & CStr(Err.Number) & " - " & Err.Description
             End Try
-            Invoke(New MethodInvoker(Sub() lstItems.SubItems(2).Text = status))
+            Invoke(New MethodInvoker(Sub() lstItem.SubItems(2).Text = status))
         Next
     End Sub
 
@@ -201,8 +201,6 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub btnUpload_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnUpload.Click
-        Dim flag As Integer
-
         If Not fDecWeb Then
             MsgBox("Funzione non abilitata ... contattare GalreTix!")
             Exit Sub
@@ -214,9 +212,7 @@ Partial Public Class MainForm
             Exit Sub
         End If
 
-        flag = MsgBox("Confermare pubblicazione files" & IIf(ChkEmail.Checked, " ed invio Email/SMS di Notifica?", "?"), vbYesNo)
-
-        If flag = vbYes Then
+        If MsgBox("Confermare pubblicazione files" & IIf(ChkEmail.Checked, " ed invio Email/SMS di Notifica?", "?"), vbYesNo) = vbYes Then
             UploadFiles()
         End If
 
@@ -224,8 +220,8 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub CmdUpload2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdUpload2.Click
-        For Each lstItems As ListViewItem In lstCollection.Items
-            My.Computer.Network.UploadFile(lstItems.SubItems(3).Text, lstItems.SubItems(1).Text, FtpUsername, FtpPassword, True, 100)
+        For Each lstItem As ListViewItem In lstCollection.Items
+            My.Computer.Network.UploadFile(lstItem.SubItems(3).Text, lstItem.SubItems(1).Text, FtpUsername, FtpPassword, True, 100)
         Next
     End Sub
 
@@ -399,26 +395,26 @@ Partial Public Class MainForm
                         TempItem.SubItems.Add(StringItemNum(strFileName, 3))
                         TempItem.SubItems.Add(StringItemNum(strFileName, 4))
                         TempItem.SubItems.Add(StringItemNum(strFileName, 5))
-                        Dim b As String = StringItemNum(strFileName, 6)
-                        Dim sidnome = StringItemNum(strFileName, 7)
-                        'if SymName end with #PU b is Surname Row 2
-                        If sidnome.Contains("#PU") Then
-                            sidnome = sidnome.Substring(0, sidnome.IndexOf("#PU"))
+                        Dim strEmail As String = StringItemNum(strFileName, 6)
+                        Dim strTelefono = StringItemNum(strFileName, 7)
+                        ' The phone field may end with #PU and a code: keep the number alone
+                        If strTelefono.Contains("#PU") Then
+                            strTelefono = strTelefono.Substring(0, strTelefono.IndexOf("#PU"))
                         End If
-                        If b.Length > 0 And strFileName.Contains("@") Then
-                            Dim bii = 7
-                            While Not b.Contains("@") And bii < Split(strFileName, "_").Length
-                                b = b & "_" & sidnome
-                                bii = bii + 1
-                                sidnome = StringItemNum(strFileName, bii)
+                        If strEmail.Length > 0 And strFileName.Contains("@") Then
+                            Dim iField = 7
+                            While Not strEmail.Contains("@") And iField < Split(strFileName, "_").Length
+                                strEmail = strEmail & "_" & strTelefono
+                                iField = iField + 1
+                                strTelefono = StringItemNum(strFileName, iField)
                             End While
                         End If
-                        TempItem.SubItems.Add(b)
-                        TempItem.SubItems.Add(sidnome.Replace(SignedString, ""))
-                        Dim AdjustedItem As String
-                        AdjustedItem = IIf(IsPasswordProtected(strFullFileName), "Pw ", "")
-                        AdjustedItem = AdjustedItem & IIf(strFullFileName.Contains(SignedString), IIf(AdjustedItem = "", "Firmato", "/ Firmato"), "")
-                        TempItem.SubItems.Add(AdjustedItem)
+                        TempItem.SubItems.Add(strEmail)
+                        TempItem.SubItems.Add(strTelefono.Replace(SignedString, ""))
+                        Dim strStato As String
+                        strStato = IIf(IsPasswordProtected(strFullFileName), "Pw ", "")
+                        strStato = strStato & IIf(strFullFileName.Contains(SignedString), IIf(strStato = "", "Firmato", "/ Firmato"), "")
+                        TempItem.SubItems.Add(strStato)
                         TempItem.SubItems.Add(System.IO.Path.GetFileName(strFullFileName))
                         LstPDF.Items.Add(TempItem)
                     Catch ex As Exception
@@ -488,21 +484,21 @@ Partial Public Class MainForm
                         TempItem.SubItems.Add(StringItemNum(strFileName, 3))
                         TempItem.SubItems.Add(StringItemNum(strFileName, 4))
                         TempItem.SubItems.Add(StringItemNum(strFileName, 5))
-                        Dim b As String = StringItemNum(strFileName, 6)
-                        Dim sidnome = StringItemNum(strFileName, 7)
-                        If b.Length > 0 And strFileName.Contains("@") Then
-                            Dim bii = 7
-                            While Not b.Contains("@") And bii < Split(strFileName, "_").Length
-                                b = b & "_" & sidnome
-                                bii = bii + 1
-                                sidnome = StringItemNum(strFileName, bii)
+                        Dim strEmail As String = StringItemNum(strFileName, 6)
+                        Dim strTelefono = StringItemNum(strFileName, 7)
+                        If strEmail.Length > 0 And strFileName.Contains("@") Then
+                            Dim iField = 7
+                            While Not strEmail.Contains("@") And iField < Split(strFileName, "_").Length
+                                strEmail = strEmail & "_" & strTelefono
+                                iField = iField + 1
+                                strTelefono = StringItemNum(strFileName, iField)
                             End While
                         End If
-                        TempItem.SubItems.Add(b)
-                        TempItem.SubItems.Add(sidnome.Replace(SignedString, ""))
-                        Dim AdjustedItem As String = IIf(IsPasswordProtected(strFullFileName), "Pw ", "")
-                        AdjustedItem = AdjustedItem & IIf(strFullFileName.Contains(SignedString), IIf(AdjustedItem = "", "Firmato", "/ Firmato"), "")
-                        TempItem.SubItems.Add(AdjustedItem)
+                        TempItem.SubItems.Add(strEmail)
+                        TempItem.SubItems.Add(strTelefono.Replace(SignedString, ""))
+                        Dim strStato As String = IIf(IsPasswordProtected(strFullFileName), "Pw ", "")
+                        strStato = strStato & IIf(strFullFileName.Contains(SignedString), IIf(strStato = "", "Firmato", "/ Firmato"), "")
+                        TempItem.SubItems.Add(strStato)
                         TempItem.SubItems.Add(System.IO.Path.GetFileName(strFullFileName))
                         lstCollection.Items.Add(TempItem)
                     Catch ex As Exception
@@ -514,8 +510,7 @@ Partial Public Class MainForm
         Next
 
         If fAutoLoad Then
-            Dim i As Integer = MsgBox(Files.Count & " File(s) pronti per l'upload ... premere 'Ok' per pubblicare i files sul sito o Annulla per interrompere e modificare le impostazioni.", vbOKCancel)
-            If i = vbOK Then
+            If MsgBox(Files.Count & " File(s) pronti per l'upload ... premere 'Ok' per pubblicare i files sul sito o Annulla per interrompere e modificare le impostazioni.", vbOKCancel) = vbOK Then
                 UploadFiles()
             End If
         End If

@@ -78,21 +78,21 @@ Partial Public Class MainForm
             LoadPDFFiles()
         End If
     End Sub
-    Private Sub CmdEmail_Click(sender As Object, e As EventArgs) Handles CmdEmail2.Click
-        Dim L As ListView
-        Dim fCollection As Boolean
+    Private Sub CmdEmail2_Click(sender As Object, e As EventArgs) Handles CmdEmail2.Click
+        Dim lst As ListView
+        Dim fCheck As Boolean
         If fDecMail = False Then
             MsgBox("Funzione non abilitata ... contattare GalreTix!")
             Exit Sub
         End If
-        L = IIf(sender.name = "cmdEmail", LstPDF, lstCollection)
-        fCollection = IIf(sender.name = "cmdEmail", True, False)
-        If L.Items.Count = 0 Then
+        lst = IIf(sender.name = "cmdEmail", LstPDF, lstCollection)
+        fCheck = (sender.name = "cmdEmail")
+        If lst.Items.Count = 0 Then
             MsgBox("Nessun file pronto per l'invio!")
             Exit Sub
         End If
 
-        sendEmails(sender, L, fCollection)
+        sendEmails(sender, lst, fCheck)
         If sender.name = "cmdEmail" Then
             LoadPDFFiles()
         Else
@@ -134,8 +134,7 @@ Partial Public Class MainForm
             .Multiselect = True
             .InitialDirectory = iniPath
             If .ShowDialog() = DialogResult.OK Then
-                Dim conferma As Long = MsgBox("Confermare l'accodamento di n. " & .FileNames.Count & " Files PDF?", MsgBoxStyle.YesNo)
-                If conferma = vbNo Then
+                If MsgBox("Confermare l'accodamento di n. " & .FileNames.Count & " Files PDF?", MsgBoxStyle.YesNo) = vbNo Then
                     Exit Function
                 End If
                 Dim s As Integer
@@ -264,15 +263,13 @@ Partial Public Class MainForm
 
     Private Sub EliminaToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles EliminaToolStripMenuItem.Click
         Dim fFile As String
-        Dim conferma As Long
         If LstPDF.Visible Then
             fFile = txtPdfPath.Text & LstPDF.SelectedItems(0).SubItems(9).Text
         Else
             fFile = txtPdfPath.Text & lstCollection.SelectedItems(0).SubItems(9).Text
         End If
 
-        conferma = MsgBox("Conferma eliminazione del file: " & fFile & "?", vbYesNo)
-        If conferma = vbYes Then
+        If MsgBox("Conferma eliminazione del file: " & fFile & "?", vbYesNo) = vbYes Then
             Try
                 Kill(fFile)
             Catch
@@ -321,9 +318,7 @@ Partial Public Class MainForm
                 End If
             End If
         Else
-            Dim Butt As MsgBoxResult
-            Butt = MsgBox("Referto già protetto ... proseguire?", vbYesNo)
-            If Butt = vbNo Then
+            If MsgBox("Referto già protetto ... proseguire?", vbYesNo) = vbNo Then
                 PasswordMng = True
                 Exit Function
             End If
@@ -337,8 +332,7 @@ Partial Public Class MainForm
                 Exit Function
             End If
             If pdfPassword = "" Then
-                Dim tmp As MsgBoxResult = MsgBox("Annullare la protezione?", vbYesNo)
-                If tmp = vbNo Then
+                If MsgBox("Annullare la protezione?", vbYesNo) = vbNo Then
                     PasswordMng = True
                     Exit Function
                 End If
@@ -356,45 +350,42 @@ Partial Public Class MainForm
     End Function
 
     Public Function PasswordAssign(inputPdf As String, oldPassword As String, pdfPassword As String) As Boolean
-        Dim rs As FileStream = Nothing, newFile As FileStream = Nothing
+        Dim inputStream As FileStream = Nothing, outputStream As FileStream = Nothing
 
         Try
-            Dim nome As String
-            Dim inputFileName As String
+            Dim tempFile As String
 
-            inputFileName = Path.GetFileNameWithoutExtension(inputPdf)
-
-            rs = New FileStream(inputPdf, FileMode.Open, _
+            inputStream = New FileStream(inputPdf, FileMode.Open, _
                                             FileAccess.Read, FileShare.Read)
 
-            nome = Path.GetDirectoryName(inputPdf) & "\" & Path.GetFileNameWithoutExtension(inputPdf) & ".tmp"
-            newFile = New FileStream(nome, FileMode.Create, _
+            tempFile = Path.GetDirectoryName(inputPdf) & "\" & Path.GetFileNameWithoutExtension(inputPdf) & ".tmp"
+            outputStream = New FileStream(tempFile, FileMode.Create, _
                                           FileAccess.Write)
             Dim oldPwd As Byte() = System.Text.Encoding.ASCII.GetBytes(oldPassword)
 
-            Dim reader As New PdfReader(rs, oldPwd)
+            Dim reader As New PdfReader(inputStream, oldPwd)
 
             'Se - ad esempio - le password erano differenti ... Potrebbe essere forzato l'accesso al file 
             'senza l'offerta della password di encrypt con la riga seguente, non è però garantita la sicurezza.
             If reader.IsEncrypted Then PdfReader.AllowOpenWithFullPermissions = True
 
-            PdfEncryptor.Encrypt(reader, newFile, True, pdfPassword, "", _
+            PdfEncryptor.Encrypt(reader, outputStream, True, pdfPassword, "", _
                                  PdfWriter.ALLOW_PRINTING Or _
                                   PdfWriter.ALLOW_SCREENREADERS)
-            rs.Close()
-            newFile.Close()
+            inputStream.Close()
+            outputStream.Close()
             If File.Exists(txtPdfPath.Text & "temp.pdf") Then File.Delete(txtPdfPath.Text & "temp.pdf")
 
             Rename(inputPdf, txtPdfPath.Text & "temp.pdf")
             File.Delete(inputPdf)
-            Rename(nome, inputPdf)
+            Rename(tempFile, inputPdf)
 
             File.Delete(txtPdfPath.Text & "temp.pdf")
 
             Return True
         Catch er As Exception
-            If rs IsNot Nothing Then rs.Close()
-            If newFile IsNot Nothing Then newFile.Close()
+            If inputStream IsNot Nothing Then inputStream.Close()
+            If outputStream IsNot Nothing Then outputStream.Close()
             MsgBox("Errore inaspettato ... verificare correttezza password ...")
             Return False
         End Try
@@ -403,36 +394,36 @@ Partial Public Class MainForm
 
     Public Function CreatePdfPassword(fileName As String) As String
         Try
-            Dim astr As String
-            Dim numtar As String
-            Dim firstItem As String = StringItemNum(fileName, 0)
-            Dim secondItem As String = StringItemNum(fileName, 1)
+            Dim puCode As String
+            Dim acceptDate As String
+            Dim surname As String = StringItemNum(fileName, 0)
+            Dim firstName As String = StringItemNum(fileName, 1)
             Dim userPart1 As Long
             Dim userPart2 As Long
             Dim passwordPart1 As Long
             Dim passwordPart2 As Long
 
             ' Calcolo username
-            userPart1 = (Val(Asc(firstItem.Substring(0, 1))) + _
-                        Val(Asc(firstItem.Substring(firstItem.Length - 1, 1)))) * _
+            userPart1 = (Val(Asc(surname.Substring(0, 1))) + _
+                        Val(Asc(surname.Substring(surname.Length - 1, 1)))) * _
                         999999
 
 
-            userPart2 = (Val(Asc(secondItem.Substring(0, 1))) + _
-                       Val(Asc(secondItem.Substring(secondItem.Length - 1, 1)))) * _
+            userPart2 = (Val(Asc(firstName.Substring(0, 1))) + _
+                       Val(Asc(firstName.Substring(firstName.Length - 1, 1)))) * _
                        999999
 
             ' Calcolo password (con e senza #PU)
             If fileName.Contains("#PU") = False Then
-                numtar = StringItemNum(fileName, 3)
+                acceptDate = StringItemNum(fileName, 3)
                 passwordPart1 = IIf(Val(Paziente_ID(StringItemNum(fileName, 4))) > 18159, Val(Paziente_ID(StringItemNum(fileName, 4))), Paziente_ID(StringItemNum(fileName, 4)) * 99999L)
 
-                passwordPart2 = (Val(numtar.Substring(0, 2)) + Val(numtar.Substring(3, 2))) * 9999
+                passwordPart2 = (Val(acceptDate.Substring(0, 2)) + Val(acceptDate.Substring(3, 2))) * 9999
 
             Else
-                astr = fileName.Substring(fileName.IndexOf("#PU") + 3, 6)
-                passwordPart1 = Val(astr.Substring(0, 2)) * 99999
-                passwordPart2 = (Val(astr.Substring(2, 2)) + Val(astr.Substring(4, 2))) * 9999
+                puCode = fileName.Substring(fileName.IndexOf("#PU") + 3, 6)
+                passwordPart1 = Val(puCode.Substring(0, 2)) * 99999
+                passwordPart2 = (Val(puCode.Substring(2, 2)) + Val(puCode.Substring(4, 2))) * 9999
             End If
             Return ((Hex(userPart1 + userPart2 + passwordPart1 + passwordPart2) & "00000000").Substring(0, 8)).ToLower
         Catch
@@ -461,17 +452,17 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub ApriConPDFReaderToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ApriConPDFReaderToolStripMenuItem.Click
-        Dim PdfPath As String
+        Dim pathPdf As String
 
         If LstPDF.Visible Then
-            PdfPath = txtPdfPath.Text & LstPDF.SelectedItems(0).SubItems(9).Text
+            pathPdf = txtPdfPath.Text & LstPDF.SelectedItems(0).SubItems(9).Text
         Else
-            PdfPath = txtPdfPath.Text & lstCollection.SelectedItems(0).SubItems(9).Text
+            pathPdf = txtPdfPath.Text & lstCollection.SelectedItems(0).SubItems(9).Text
         End If
 
-        If File.Exists(PdfPath) Then
-            Clipboard.SetText(CreatePdfPassword(Path.GetFileNameWithoutExtension(PdfPath)))
-            OpenWithReader(PdfPath)
+        If File.Exists(pathPdf) Then
+            Clipboard.SetText(CreatePdfPassword(Path.GetFileNameWithoutExtension(pathPdf)))
+            OpenWithReader(pathPdf)
         End If
 
     End Sub
@@ -483,7 +474,6 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub ContextMenuStrip1_Opened(sender As Object, e As EventArgs) Handles ContextMenuStrip1.Opened
-        Dim Currentcontrol As Control = ContextMenuStrip1.SourceControl
         If LstPDF.Visible Then
             AggiungiAllegatoPDFToolStripMenuItem.Enabled = True
             ProteggiRefertoConPaswordToolStripMenuItem.Enabled = True

@@ -147,7 +147,7 @@ Partial Public Class MainForm
         OpenWithReader(IO.Path.Combine(Application.StartupPath, Application.ProductName & ".pdf"))
     End Sub
 
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles CmdPassword.Click
+    Private Sub CmdPassword_Click(sender As Object, e As EventArgs) Handles CmdPassword.Click
         Dim n% = 0
         If Not fDecPdf Then
             MsgBox("Funzione non abilitata ... contattare Contoso Software!")
@@ -189,14 +189,14 @@ Partial Public Class MainForm
         ris = MsgBox("Confermare la duplicazione dei referti destinati alle Strutture Convenzionate per i rispettivi pazienti?", MsgBoxStyle.YesNo)
         If ris = MsgBoxResult.No Then Exit Sub
 
-        Dim newName, lstDest As String
+        Dim newName, oldName As String
         For Each lstitem As ListViewItem In LstPDF.Items
             If lstitem.Checked And (lstitem.SubItems(5).Text.Length = 2) Then
-                lstDest = txtPdfPath.Text & lstitem.SubItems(9).Text
-                newName = lstDest.Replace("_" & lstitem.SubItems(5).Text & "_", "__")
+                oldName = txtPdfPath.Text & lstitem.SubItems(9).Text
+                newName = oldName.Replace("_" & lstitem.SubItems(5).Text & "_", "__")
                 'Copy!
                 Try
-                    FileCopy(lstDest, newName)
+                    FileCopy(oldName, newName)
                 Catch ex As Exception
                     MsgBox(ex.Message)
                 End Try
@@ -222,22 +222,22 @@ Partial Public Class MainForm
         ris = MsgBox("Scegliere SI per Contrassegnare l'invio SMS, NO per Non contrassegnare l'invio di SMS", MsgBoxStyle.YesNoCancel)
         If ris = MsgBoxResult.Cancel Then Exit Sub
 
-        Dim newName, lstDest As String
+        Dim newName, newTel As String
         For Each lstitem As ListViewItem In LstPDF.Items
             If lstitem.Checked And (lstitem.SubItems(7).Text.Length >= 9) And lstitem.SubItems(5).Text = "" Then
                 If ris = vbYes And (lstitem.SubItems(7).Text.Substring(0, 1) <> "§") And (lstitem.SubItems(7).Text.Substring(0, 1) = "3") Then
-                    lstDest = "§" & lstitem.SubItems(7).Text
-                    newName = lstitem.SubItems(9).Text.Replace(lstitem.SubItems(7).Text, lstDest)
+                    newTel = "§" & lstitem.SubItems(7).Text
+                    newName = lstitem.SubItems(9).Text.Replace(lstitem.SubItems(7).Text, newTel)
                     'Rename!
                     Rename(txtPdfPath.Text & "\" & lstitem.SubItems(9).Text, txtPdfPath.Text & "\" & newName)
-                    lstitem.SubItems(7).Text = lstDest
+                    lstitem.SubItems(7).Text = newTel
                     lstitem.SubItems(9).Text = newName
                 ElseIf ris = vbNo And (lstitem.SubItems(7).Text.Substring(0, 1) = "§") And (lstitem.SubItems(7).Text.Substring(1, 1) = "3") Then
-                    lstDest = lstitem.SubItems(7).Text.Substring(1, lstitem.SubItems(7).Text.Length - 1)
-                    newName = lstitem.SubItems(9).Text.Replace(lstitem.SubItems(7).Text, lstDest)
+                    newTel = lstitem.SubItems(7).Text.Substring(1, lstitem.SubItems(7).Text.Length - 1)
+                    newName = lstitem.SubItems(9).Text.Replace(lstitem.SubItems(7).Text, newTel)
                     'Rename!
                     Rename(txtPdfPath.Text & "\" & lstitem.SubItems(9).Text, txtPdfPath.Text & "\" & newName)
-                    lstitem.SubItems(7).Text = lstDest
+                    lstitem.SubItems(7).Text = newTel
                     lstitem.SubItems(9).Text = newName
                 End If
             End If
@@ -273,20 +273,18 @@ Partial Public Class MainForm
                     client.Headers.Add("ApiKey", smsPassword)
                     client.Headers.Set(HttpRequestHeader.ContentType, "application/json")
                     response = client.UploadString(DilloUrl() & "sendaction", "POST", requestJson)
-                    Dim resParseJs As New SMSSent With {
+                    Return New SMSSent With {
                         .result = "OK",
                         .order_id = response
                     }
-                    Return resParseJs
                 Catch ex As WebException
                     ' With no reply (no network, a timeout) there is no status.
                     Dim statusCode As HttpStatusCode? = (CType(ex.Response, HttpWebResponse))?.StatusCode
                     Dim serverResponse As String = ReplyText(ex)
-                    Dim resParseJs As New SMSSent With {
+                    Return New SMSSent With {
                         .result = "Error",
                         .order_id = ""
                     }
-                    Return resParseJs
                 End Try
             End Using
 
@@ -335,11 +333,9 @@ Partial Public Class MainForm
                 webClient.Headers.Add("Session_key", auth(1))
                 Dim jsonData = JsonConvert.SerializeObject(sndSMS)
                 Dim json = webClient.UploadString(BASEURL & "sms", "POST", jsonData)
-                Dim smsSent As SMSSent = JsonConvert.DeserializeObject(Of SMSSent)(json)
-                Return smsSent
+                Return JsonConvert.DeserializeObject(Of SMSSent)(json)
             Catch ex As Exception
-                Dim smsSent As SMSSent = JsonConvert.DeserializeObject(Of SMSSent)("{'result':'Testo SMS non valido!','order_id':'','total_sent':0,'remaining_credits':0,'internal_order_id':''}")
-                Return smsSent
+                Return JsonConvert.DeserializeObject(Of SMSSent)("{'result':'Testo SMS non valido!','order_id':'','total_sent':0,'remaining_credits':0,'internal_order_id':''}")
             End Try
 
         End Using
@@ -362,8 +358,7 @@ Partial Public Class MainForm
                         Return qty
                     Catch wexc As WebException
                         Dim statusCode As HttpStatusCode? = (CType(wexc.Response, HttpWebResponse))?.StatusCode
-                        Dim errorMsg As String = ReplyText(wexc)
-                        MsgBox("Errore SMS Query: " & errorMsg)
+                        MsgBox("Errore SMS Query: " & ReplyText(wexc))
                     End Try
                 End Using
 
@@ -385,8 +380,7 @@ Partial Public Class MainForm
                     Return If(response.EndsWith(".0"), response.Substring(0, response.Length - 2), response)
                 Catch wexc As WebException
                     Dim statusCode As HttpStatusCode? = (CType(wexc.Response, HttpWebResponse))?.StatusCode
-                    Dim errorMsg As String = ReplyText(wexc)
-                    MsgBox("Errore SMS Query: " & errorMsg)
+                    MsgBox("Errore SMS Query: " & ReplyText(wexc))
                 End Try
             End Using
 
@@ -397,16 +391,15 @@ Partial Public Class MainForm
         Dim smsLog = CurDir() & "\SMSLog\" & DataLog.Value.Year.ToString & "\SMSLog" & Format(DataLog.Value.Month, "00") & "-" & Format(DataLog.Value.Day, "00") & ".csv"
         If My.Computer.FileSystem.FileExists(smsLog) Then
             lstSMS.Items.Clear()
-            Dim SmsValues As New List(Of String)
-            SmsValues = IO.File.ReadAllLines(smsLog).ToList
-            Dim smsToRead As String()
+            Dim smsLines As List(Of String) = IO.File.ReadAllLines(smsLog).ToList
+            Dim smsFields As String()
             Dim lvItem As ListViewItem
-            For z As Integer = 0 To SmsValues.Count - 1
-                smsToRead = SmsValues(z).Split(";")
-                lvItem = New ListViewItem(smsToRead(0))
-                lvItem.Name = smsToRead(0)
-                For subs = 1 To smsToRead.Count - 1
-                    lvItem.SubItems.Add(smsToRead(subs))
+            For z As Integer = 0 To smsLines.Count - 1
+                smsFields = smsLines(z).Split(";")
+                lvItem = New ListViewItem(smsFields(0))
+                lvItem.Name = smsFields(0)
+                For subs = 1 To smsFields.Count - 1
+                    lvItem.SubItems.Add(smsFields(subs))
                 Next
                 lstSMS.Items.Add(lvItem)
             Next
@@ -450,12 +443,10 @@ Partial Public Class MainForm
                     client.Headers.Add("ApiKey", smsPassword)
                     client.Headers.Set(HttpRequestHeader.ContentType, "application/x-www-form-urlencoded")
                     response = client.DownloadString(DilloUrl() & "sendaction/sms/" & smsId)
-                    Dim logOrderJS As String = ParseJson(response)
-                    Return logOrderJS
+                    Return ParseJson(response)
                 Catch wexc As WebException
                     Dim statusCode As HttpStatusCode? = (CType(wexc.Response, HttpWebResponse))?.StatusCode
-                    Dim errorMsg As String = ReplyText(wexc)
-                    Return "Errore: " & errorMsg
+                    Return "Errore: " & ReplyText(wexc)
                 End Try
             End Using
         End With
@@ -476,15 +467,15 @@ Partial Public Class MainForm
         Dim errorTag As String = jsonObject("status")("statusCode")
         Dim primaryCode As String = jsonObject("status")("primaryStatus")("code")
         Dim primDescription As String = jsonObject("status")("primaryStatus")("description")
-        Dim variou As String = "Primary Status: " + primaryCode.ToString + " (" + primDescription.ToString + ")" + vbCrLf
+        Dim statusText As String = "Primary Status: " + primaryCode.ToString + " (" + primDescription.ToString + ")" + vbCrLf
         If primaryCode.ToString = "200" Then
             Dim secondaryCode As String = jsonObject("status")("secondaryStatus")("code")
             Dim secondaryDescription As String = jsonObject("status")("secondaryStatus")("description")
-            variou = variou + "Secondary Status: " + secondaryCode.ToString + " (" + secondaryDescription + ")" + vbCrLf
+            statusText = statusText + "Secondary Status: " + secondaryCode.ToString + " (" + secondaryDescription + ")" + vbCrLf
         End If
-        variou = variou + "Json Status:" + jsonObject.ToString
+        statusText = statusText + "Json Status:" + jsonObject.ToString
 
-        Return variou
+        Return statusText
     End Function
 
     Private Sub lstSMS_DoubleClick(sender As Object, e As EventArgs) Handles lstSMS.DoubleClick

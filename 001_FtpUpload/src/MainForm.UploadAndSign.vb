@@ -157,11 +157,11 @@ Partial Public Class MainForm
                                     FrmWaitMsg.Refresh()
 
                                     'crifro il testo dell'sms ..
-                                    Dim smsPassword As String
-                                    smsPassword = CreatePdfPassword(myItem.SubItems(9).Text)
+                                    Dim pwPdf As String
+                                    pwPdf = CreatePdfPassword(myItem.SubItems(9).Text)
                                     Dim secretTxtSms As String
                                     secretTxtSms = myItem.SubItems(3).Text.Substring(9, 1) + myItem.SubItems(3).Text.Substring(3, 2) + myItem.SubItems(4).Text
-                                    ris = SMSSend(telNum, smsWeb.Replace("§PW", smsPassword).Replace("§NA", secretTxtSms))
+                                    ris = SMSSend(telNum, smsWeb.Replace("§PW", pwPdf).Replace("§NA", secretTxtSms))
                                     If Not "OK".Equals(ris.result) Then
                                         smsSent = True
                                         smsSentFlagtoNotDelete = True
@@ -169,12 +169,12 @@ Partial Public Class MainForm
                                         GoTo SkipSMS
                                     Else
                                         ' qui va in esito ok
-                                        Dim qq As JObject = JObject.Parse(ris.order_id)
-                                        Dim LastId As String
-                                        LastId = qq("id").ToString()
+                                        Dim orderId As JObject = JObject.Parse(ris.order_id)
+                                        Dim SmsId As String
+                                        SmsId = orderId("id").ToString()
                                         smsSent = True
                                         smsSentFlagtoNotDelete = False
-                                        UpdateLogFile(myItem.SubItems(4).Text, myItem.SubItems(3).Text, myItem.SubItems(2).Text, myItem.SubItems(0).Text, myItem.SubItems(1).Text, telNum, LastId)
+                                        UpdateLogFile(myItem.SubItems(4).Text, myItem.SubItems(3).Text, myItem.SubItems(2).Text, myItem.SubItems(0).Text, myItem.SubItems(1).Text, telNum, SmsId)
                                     End If
 
                                 Catch ex As Exception
@@ -221,9 +221,7 @@ SkipSMS:
 
 
         If NumErr = 0 Then
-            Dim Ris As Integer
-            Ris = MsgBox("Upload di " & NumPdf & " File(s) terminato con successo! ", vbOKCancel)
-            If Ris = vbYes Then
+            If MsgBox("Upload di " & NumPdf & " File(s) terminato con successo! ", vbOKCancel) = vbYes Then
                 For Each myItem In lstCollection.Items
                     Dim NamePDf As String
                     NamePDf = txtPdfPath.Text & myItem.SubItems(9).Text
@@ -391,29 +389,29 @@ SkipSMS:
 
 
     Public Function SignPDFWithSC(ByVal NomeFile As String, ByVal Password As String, ByVal cert As X509Certificate2, ByVal CertCN As String) As Boolean
-        Dim isPDfPasswPrtd As Boolean
+        Dim isProtected As Boolean
         Dim fileOut As String
         Dim chain As Org.BouncyCastle.X509.X509Certificate()
-        Dim path As String
-        Dim cerP As New Org.BouncyCastle.X509.X509CertificateParser
+        Dim fileIn As String
+        Dim certParser As New Org.BouncyCastle.X509.X509CertificateParser
         Dim pks As iTextSharp.text.pdf.security.IExternalSignature
-        Dim encrPdfFilePassw As Byte()
+        Dim passwordBytes As Byte()
 
         Try
-            path = NomeFile & ".pdf"
+            fileIn = NomeFile & ".pdf"
             fileOut = NomeFile & SignedString & ".pdf"
 
-            chain = New Org.BouncyCastle.X509.X509Certificate() {cerP.ReadCertificate(cert.RawData)}
+            chain = New Org.BouncyCastle.X509.X509Certificate() {certParser.ReadCertificate(cert.RawData)}
             pks = New iTextSharp.text.pdf.security.X509Certificate2Signature(cert, "SHA-256")
 
 
-            encrPdfFilePassw = System.Text.Encoding.ASCII.GetBytes("")
-            isPDfPasswPrtd = IsPasswordProtected(path)
-            If isPDfPasswPrtd Then
-                encrPdfFilePassw = System.Text.Encoding.ASCII.GetBytes(Password)
+            passwordBytes = System.Text.Encoding.ASCII.GetBytes("")
+            isProtected = IsPasswordProtected(fileIn)
+            If isProtected Then
+                passwordBytes = System.Text.Encoding.ASCII.GetBytes(Password)
             End If
             Dim reader As iTextSharp.text.pdf.PdfReader
-            reader = New iTextSharp.text.pdf.PdfReader(path, encrPdfFilePassw)
+            reader = New iTextSharp.text.pdf.PdfReader(fileIn, passwordBytes)
 
             If reader.IsEncrypted() Then
                 iTextSharp.text.pdf.PdfReader.AllowOpenWithFullPermissions = True
@@ -423,7 +421,7 @@ SkipSMS:
             Dim stamper As iTextSharp.text.pdf.PdfStamper
             stamper = iTextSharp.text.pdf.PdfStamper.CreateSignature(reader, fOut, vbNullChar)
             ' A protected report stays protected with its password.
-            If isPDfPasswPrtd Then stamper.SetEncryption(True, Password, "", iTextSharp.text.pdf.PdfWriter.ALLOW_PRINTING Or iTextSharp.text.pdf.PdfWriter.ALLOW_SCREENREADERS)
+            If isProtected Then stamper.SetEncryption(True, Password, "", iTextSharp.text.pdf.PdfWriter.ALLOW_PRINTING Or iTextSharp.text.pdf.PdfWriter.ALLOW_SCREENREADERS)
             Dim appear As iTextSharp.text.pdf.PdfSignatureAppearance
             appear = stamper.SignatureAppearance
             appear.Reason = ""
@@ -437,10 +435,10 @@ SkipSMS:
             Dim flagok As Boolean = False
             Do Until flagok
                 Try
-                    Kill(path)
+                    Kill(fileIn)
                     flagok = True
                 Catch
-                    flagok = IIf(MsgBox("Errore su cancellazione del file non firmato ... chiudere il documento se aperto in visualizzazione ....", vbRetryCancel) = vbCancel, True, False)
+                    flagok = (MsgBox("Errore su cancellazione del file non firmato ... chiudere il documento se aperto in visualizzazione ....", vbRetryCancel) = vbCancel)
                 End Try
             Loop
             Return True
@@ -455,7 +453,7 @@ SkipSMS:
 
     Public Function AddTextSign(ByVal nomeFile As String, ByVal Password As String, ByVal textSign As String) As Boolean
 
-        Dim XText As Integer = 5
+        Dim xPos As Integer = 5
         Dim TestoFinale As String
         Dim sizeFont As Single = 10
         Dim yPos As Integer = 5
@@ -514,7 +512,7 @@ SkipSMS:
             cb.SaveState()
             cb.BeginText()
             cb.SetFontAndSize(bf, sizeFont)
-            cb.ShowTextAligned(0, TestoFinale, XText, yPos, 0)
+            cb.ShowTextAligned(iTextSharp.text.pdf.PdfContentByte.ALIGN_LEFT, TestoFinale, xPos, yPos, 0)
 
             cb.EndText()
             cb.RestoreState()
