@@ -8,8 +8,7 @@ Public Class FrmPdf
 
     Private Sub btnSign_Click(sender As Object, e As EventArgs) Handles btnSign.Click
 
-        Dim strName As String, strPdw As String
-        Dim ln As Long
+        Dim strName As String, strPwd As String
 
 
         ' Signed state is read only from the window title, which gets the SignedString suffix once
@@ -21,27 +20,23 @@ Public Class FrmPdf
 
         If MainForm.GetCSN = False Then Exit Sub
 
-        ln = MsgBox("Conferma apposizione firma digitale?", MsgBoxStyle.YesNo)
-        ' MsgBox returns 7 for No, so only an explicit No cancels; any other answer goes on to
-        ' sign.
-        If ln = 7 Then Exit Sub
+        ' Only an explicit No cancels; any other answer goes on to sign.
+        If MsgBox("Conferma apposizione firma digitale?", MsgBoxStyle.YesNo) = MsgBoxResult.No Then Exit Sub
 
         Cursor.Current = Cursors.WaitCursor
 
         ' Plain concatenation, so txtPdfPath.Text must already end with a directory separator.
         strName = MainForm.txtPdfPath.Text + System.IO.Path.GetFileNameWithoutExtension(Me.Text)
 
-        strPdw = MainForm.CreatePdfPassword(System.IO.Path.GetFileName(Me.Text))
-        strPdw = InputBox("Digitare l'attuale Password di protezione", , strPdw)
+        strPwd = MainForm.CreatePdfPassword(System.IO.Path.GetFileName(Me.Text))
+        strPwd = InputBox("Digitare l'attuale Password di protezione", , strPwd)
         ' Cancel (an empty answer) stops the signing.
-        If strPdw = "" Then Cursor.Current = Cursors.Default : Exit Sub
+        If strPwd = "" Then Cursor.Current = Cursors.Default : Exit Sub
 
         ' The text stamp goes on before the signature, since changing the file afterwards would
         ' invalidate it.
         If MainForm.flagSignText = True Then
-            Dim flagSign As Boolean
-            flagSign = MainForm.AddTextSign(strName + ".pdf", strPdw, MainForm.signText)
-            If flagSign = False Then
+            If MainForm.AddTextSign(strName + ".pdf", strPwd, MainForm.signText) = False Then
                 MsgBox("Errore su apposizione testo di firma sul referto!")
                 Cursor.Current = Cursors.Default
                 Exit Sub
@@ -49,7 +44,7 @@ Public Class FrmPdf
         End If
 
 
-        If MainForm.SignPDFWithSC(strName, strPdw, MainForm.decCert, MainForm.CName) = True Then
+        If MainForm.SignPDFWithSC(strName, strPwd, MainForm.decCert, MainForm.CName) = True Then
             ' Keeps the suffix in the title so later Sign, Password and Attach clicks are refused.
             Me.Text = strName + MainForm.SignedString + ".pdf"
 
@@ -95,13 +90,13 @@ Public Class FrmPdf
             Exit Sub
         End If
 
-        Dim strAllegati As String
-        strAllegati = MainForm.AppendFiles(System.IO.Path.GetFileNameWithoutExtension(Me.Text), MainForm.PathAllegati)
+        Dim strPdfFile As String
+        strPdfFile = MainForm.AppendFiles(System.IO.Path.GetFileNameWithoutExtension(Me.Text), MainForm.PathAllegati)
         ' The viewer reloads only when AppendFiles returns a path that differs from the current
         ' one, ignoring case.
-        If strAllegati.ToLower <> Me.Text.ToLower Then
-            Me.Text = strAllegati
-            PdfReader.src = strAllegati
+        If strPdfFile.ToLower <> Me.Text.ToLower Then
+            Me.Text = strPdfFile
+            PdfReader.src = strPdfFile
             PdfReader.Refresh()
         End If
 

@@ -41,16 +41,13 @@ Public Class FrmSMS
             Exit Sub
         End If
         fNoUpdateTxt = True
-        Dim CurId As New SMSSent
-        CurId = MainForm.SMSSend(txtNumTel.Text, txtMsg.Text)
-        Dim JsonReply As JObject
+        Dim sendResult As SMSSent = MainForm.SMSSend(txtNumTel.Text, txtMsg.Text)
         ' Only for service 0 is the message id (the "id" of order_id's JSON) shown. Any other case
         ' shows the result text instead.
-        If CurId.result = "OK" And MainForm.smsService = 0 Then
-            JsonReply = JObject.Parse(CurId.order_id)
-            txtId.Text = JsonReply("id").ToString
+        If sendResult.result = "OK" And MainForm.smsService = 0 Then
+            txtId.Text = JObject.Parse(sendResult.order_id)("id").ToString
         Else
-            txtId.Text = CurId.result
+            txtId.Text = sendResult.result
         End If
         Application.DoEvents()
     End Sub
@@ -88,20 +85,17 @@ Public Class FrmSMS
             Password = .txtSmsPassword.Text
 
             Using wc As New WebClient()
-                Dim txt As String
                 Try
                     wc.Encoding = System.Text.Encoding.UTF8
                     wc.Headers.Add("CustomerCode", User)
                     wc.Headers.Add("ApiKey", Password)
                     wc.Headers.Set(HttpRequestHeader.ContentType, "application/x-www-form-urlencoded")
-                    txt = wc.DownloadString(MainForm.DilloUrl() & "sendaction/sms/" & txtId.Text)
-                    txtStatus.Text = ParseJson(txt)
+                    txtStatus.Text = ParseJson(wc.DownloadString(MainForm.DilloUrl() & "sendaction/sms/" & txtId.Text))
                 Catch ex As WebException
                     Dim statusCode As HttpStatusCode? = DirectCast(ex.Response, HttpWebResponse)?.StatusCode
                     ' The body of the server's error reply is shown to the user; with no reply (no
                     ' network, a timeout), the error itself.
-                    Dim responseText As String = MainForm.ReplyText(ex)
-                    MsgBox("Errore SMS Query: " & responseText)
+                    MsgBox("Errore SMS Query: " & MainForm.ReplyText(ex))
                 End Try
             End Using
         End With

@@ -152,7 +152,7 @@ Public Class FrmSettings
         Dim xArchFlag As XName = xns.GetName("FlagArchPdf")
         Dim xDigitalSign As XName = xns.GetName("DigitalSign")
         Dim xPartIVA As XName = xns.GetName("PartIVA")
-        Dim xCodiceNazionaleServizio As XName = xns.GetName("CNS")
+        Dim xCNS As XName = xns.GetName("CNS")
         Dim xCName As XName = xns.GetName("CName")
         Dim xPIN As XName = xns.GetName("PIN")
         Dim xFlagText As XName = xns.GetName("FlagText")
@@ -244,7 +244,7 @@ Public Class FrmSettings
         '==================================
         'Firma Digitale
         '==================================
-        s = New XElement(xCodiceNazionaleServizio)
+        s = New XElement(xCNS)
         ' CNS groups the digital-signature values CName, PIN, FlagText and SignText.
         Dim s1 As XElement = New XElement(xCName)
         s1.Add(fpMain.CName)
@@ -420,9 +420,9 @@ Public Class FrmSettings
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
         Dim xdoc As XmlDocument = New XmlDocument
         xdoc.Load("c:\Temp\xmlresponse0.xml")
-        Dim iinList As XmlNodeList = xdoc.GetElementsByTagName("SANITA:incarico")
+        Dim iNodeList As XmlNodeList = xdoc.GetElementsByTagName("SANITA:incarico")
 
-        For Each iNode As XmlNode In iinList
+        For Each iNode As XmlNode In iNodeList
             For Each iElement As XmlElement In iNode
                 Select Case iElement.Name
                     Case "SANITA:codAmministrazione"
@@ -437,12 +437,12 @@ Public Class FrmSettings
     Private Sub ChkSign_CheckedChanged(sender As Object, e As EventArgs) Handles ChkSign.CheckedChanged
         ' The designer starts PanelSign disabled and ChkSign unchecked, so this handler is the
         ' only place the panel is enabled.
-        Me.PanelSign.Enabled = IIf(ChkSign.Checked, True, False)
+        Me.PanelSign.Enabled = ChkSign.Checked
     End Sub
 
     Private Sub ChkArch_CheckedChanged(sender As Object, e As EventArgs) Handles ChkArch.CheckedChanged
-        txtPathArch.Enabled = IIf(sender.Checked, True, False)
-        btnArch.Enabled = IIf(sender.Checked, True, False)
+        txtPathArch.Enabled = sender.Checked
+        btnArch.Enabled = sender.Checked
     End Sub
 
     Private Sub ChkDeleteFiles_CheckedChanged(sender As Object, e As EventArgs) Handles ChkDeleteFiles.CheckedChanged
@@ -521,18 +521,13 @@ Public Class FrmSettings
 
                 ' A whole credit drops its ".0", so 125.0 shows as 125.
                 MsgBox(If(jsonResponse.EndsWith(".0"), jsonResponse.Substring(0, jsonResponse.Length - 2), jsonResponse))
-            Catch odEx As WebException
-                Dim jsonError As String
-
-                Dim odResponse As HttpWebResponse = CType(odEx.Response, HttpWebResponse)
-                Dim statusCode As HttpStatusCode? = odResponse?.StatusCode
+            Catch ex As WebException
+                Dim response As HttpWebResponse = CType(ex.Response, HttpWebResponse)
+                Dim statusCode As HttpStatusCode? = response?.StatusCode
 
                 ' The service's error body is read from the failed response and shown as it is;
                 ' with no reply (no network, a timeout), the error itself.
-                jsonError = MainForm.ReplyText(odEx)
-
-
-                MsgBox("Errore SMS Query: " & jsonError)
+                MsgBox("Errore SMS Query: " & MainForm.ReplyText(ex))
                 Exit Sub
 
             End Try
