@@ -11,7 +11,7 @@ Public Class FrmFSE
         Me.Hide()
     End Sub
 
-    Private Sub FrmPdfFtp_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
+    Private Sub FrmFSE_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
 
     End Sub
 
@@ -127,13 +127,13 @@ Public Class FrmFSE
             xdsDoc.Nosologico = "987123"
 
             ' il documento si aspetta il recupero o la creazione del documento e il suo inserimento in un array di byte
-            Dim nome As String = "D:\LabnetW\ProvaFSE.pdf"
-            Dim flstr As IO.FileStream = IO.File.OpenRead(nome)
+            Dim filePath As String = "D:\LabnetW\ProvaFSE.pdf"
+            Dim fs As IO.FileStream = IO.File.OpenRead(filePath)
             ' The upper bound is Length - 1, so a 1024-byte file gives 1024 elements and an empty
             ' file gives an empty array. CInt overflows on files above about 2 GB.
-            ReDim xdsDoc.FileByteStream(CInt(flstr.Length - 1))
-            flstr.Read(xdsDoc.FileByteStream, 0, xdsDoc.FileByteStream.Length)
-            flstr.Close()
+            ReDim xdsDoc.FileByteStream(CInt(fs.Length - 1))
+            fs.Read(xdsDoc.FileByteStream, 0, xdsDoc.FileByteStream.Length)
+            fs.Close()
 
             ' ulteriori metadati del documento
             With xdsDoc

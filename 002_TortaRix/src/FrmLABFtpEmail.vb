@@ -43,7 +43,7 @@ Public Class FrmLABFtpEmail
 
     Public cnsCert As Security.Cryptography.X509Certificates.X509Certificate2 = New Security.Cryptography.X509Certificates.X509Certificate2()
 
-    Private Sub MainForm_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub FrmLABFtpEmail_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         GetConfig()
         TabFiles.SelectedTab = IIf(DigitalSign, Firma, Upload)
         LoadPDFFiles()
@@ -90,7 +90,7 @@ Public Class FrmLABFtpEmail
         For Each lvi As ListViewItem In items
             Dim status As String
             Try
-                Dim FtpRequest As System.Net.FtpWebRequest = CType(System.Net.FtpWebRequest.Create(New Uri(CStr(lvi.SubItems(1).Text))), System.Net.FtpWebRequest)
+                Dim FtpRequest As System.Net.FtpWebRequest = CType(System.Net.FtpWebRequest.Create(New Uri(lvi.SubItems(1).Text)), System.Net.FtpWebRequest)
                 FtpRequest.Credentials = New Net.NetworkCredential(FtpUsername, FtpPassword)
                 FtpRequest.Method = Net.WebRequestMethods.Ftp.UploadFile
                 FtpRequest.UseBinary = True
@@ -294,17 +294,17 @@ Public Class FrmLABFtpEmail
         LoadReadyFiles()
     End Sub
 
-    Private Sub MainForm_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown
+    Private Sub FrmLABFtpEmail_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown
 
     End Sub
 
     Sub LoadPDFFiles()
         Dim AppoPath As String() = System.IO.Directory.GetFiles(Me.txtPdfPath.Text)
         LstPDF.Items.Clear()
-        For Each semy As String In AppoPath
-            Dim FileName As String = System.IO.Path.GetFileName(semy)
+        For Each strFullFileName As String In AppoPath
+            Dim FileName As String = System.IO.Path.GetFileName(strFullFileName)
             If Strings.Right(FileName.ToLower, 4) = ".pdf" Then
-                FileName = System.IO.Path.GetFileNameWithoutExtension(semy)
+                FileName = System.IO.Path.GetFileNameWithoutExtension(strFullFileName)
                 If Not UploadSigned Or (UploadSigned And InStr(FileName, SignedString)) = 0 Then
                     Try
                         Dim item As New ListViewItem(StringItemNum(FileName, 0))
@@ -326,10 +326,10 @@ Public Class FrmLABFtpEmail
                         item.SubItems.Add(Appo1)
 
                         item.SubItems.Add(Appo2.Replace(SignedString, ""))
-                        Dim Appo3 As String = IIf(IsPasswordProtected(semy), "Pw ", "")
-                        Appo3 += IIf(semy.Contains(SignedString), IIf(Appo3 = "", "Firmato", "/ Firmato"), "")
+                        Dim Appo3 As String = IIf(IsPasswordProtected(strFullFileName), "Pw ", "")
+                        Appo3 += IIf(strFullFileName.Contains(SignedString), IIf(Appo3 = "", "Firmato", "/ Firmato"), "")
                         item.SubItems.Add(Appo3)
-                        item.SubItems.Add(System.IO.Path.GetFileName(semy))
+                        item.SubItems.Add(System.IO.Path.GetFileName(strFullFileName))
                         LstPDF.Items.Add(item)
                     Catch ex As Exception
 
@@ -360,12 +360,12 @@ Public Class FrmLABFtpEmail
         Dim AppoPath As String() = System.IO.Directory.GetFiles(Me.txtPdfPath.Text)
         lstCollection.Items.Clear()
 
-        For Each semy As String In AppoPath
-            If Strings.Right(semy.ToLower, 4) = ".pdf" Then
-                Dim FileName As String = System.IO.Path.GetFileName(semy)
+        For Each strFullFileName As String In AppoPath
+            If Strings.Right(strFullFileName.ToLower, 4) = ".pdf" Then
+                Dim FileName As String = System.IO.Path.GetFileName(strFullFileName)
 
                 ' SE non ho flag upload file firmati, o se è firmato o se ho upload e non è firmato ma è protetto da password
-                If Not UploadSigned Or (UploadSigned And FileName.Contains(SignedString)) Or IsPasswordProtected(semy) Then
+                If Not UploadSigned Or (UploadSigned And FileName.Contains(SignedString)) Or IsPasswordProtected(strFullFileName) Then
                     Try
                         Dim item As New ListViewItem(StringItemNum(FileName, 0))
                         item.SubItems.Add(StringItemNum(FileName, 1))
@@ -385,10 +385,10 @@ Public Class FrmLABFtpEmail
                         End If
                         item.SubItems.Add(Appo1)
                         item.SubItems.Add(Appo2.Replace(SignedString & ".pdf", ""))
-                        Dim Appo3 As String = IIf(IsPasswordProtected(semy), "Pw ", "")
-                        Appo3 += IIf(semy.Contains(SignedString), IIf(Appo3 = "", "Firmato", "/ Firmato"), "")
+                        Dim Appo3 As String = IIf(IsPasswordProtected(strFullFileName), "Pw ", "")
+                        Appo3 += IIf(strFullFileName.Contains(SignedString), IIf(Appo3 = "", "Firmato", "/ Firmato"), "")
                         item.SubItems.Add(Appo3)
-                        item.SubItems.Add(System.IO.Path.GetFileName(semy))
+                        item.SubItems.Add(System.IO.Path.GetFileName(strFullFileName))
                         lstCollection.Items.Add(item)
                     Catch ex As Exception
 
@@ -398,7 +398,7 @@ Public Class FrmLABFtpEmail
         Next
         If fAutoLoad Then
             Dim Appo = MsgBox(AppoPath.Length & " File(s) pronti per l'upload ... premere 'Ok' per pubblicare i files sul sito o Annulla per interrompere e modificare le impostazioni.", MsgBoxStyle.OkCancel)
-            If Appo = 1 Then UploadFiles()
+            If Appo = MsgBoxResult.Ok Then UploadFiles()
         End If
     End Sub
     Sub UploadFiles()
@@ -406,19 +406,19 @@ Public Class FrmLABFtpEmail
             MsgBox("Nessun file da caricare ...")
             Return
         End If
-        Dim e As Int32
+        Dim NumErr As Int32
         Dim _FtpWebRequest As System.Net.FtpWebRequest
-        Dim y As Int32
+        Dim NumPdf As Int32
         Dim nSC As Int32
         For Each lvi As ListViewItem In lstCollection.Items
             If Not UploadSigned Or (UploadSigned And lvi.SubItems(9).Text.Contains(SignedString)) Then
-                y += 1
+                NumPdf += 1
 
                 Dim TargetPdfPath = Me.txtPdfPath.Text & lvi.SubItems(9).Text
-                Dim ipTarg As String
+                Dim ftpPath As String
 
                 If goSanital Then
-                    ipTarg = Me.txtFTPServer.Text & "/" & lvi.SubItems(1).Text & "_" & lvi.SubItems(0).Text & "_" & lvi.SubItems(2).Text & "_" & lvi.SubItems(6).Text & "_" & "REFERTOMEDICO_" & pIva & ".pdf"
+                    ftpPath = Me.txtFTPServer.Text & "/" & lvi.SubItems(1).Text & "_" & lvi.SubItems(0).Text & "_" & lvi.SubItems(2).Text & "_" & lvi.SubItems(6).Text & "_" & "REFERTOMEDICO_" & pIva & ".pdf"
                 Else
                     Dim CF As String = IIf(lvi.SubItems(5).Text.Length = 2 And flagSC, Mid(lvi.SubItems(3).Text, 4, 2) & Mid(lvi.SubItems(3).Text, 1, 2), lvi.SubItems(2).Text)
 
@@ -431,15 +431,15 @@ Public Class FrmLABFtpEmail
                     codRep = Mid(lvi.SubItems(3).Text, 1, 2) & Mid(lvi.SubItems(3).Text, 4, 2) & Mid(lvi.SubItems(3).Text, 7, 4)
                     Dim TempEncPath As String = Mid(TargetPdfPath, 1, TargetPdfPath.Length - 4) & ".enc"
                     ' Encrypt File
-                    If Not EncryptFile(TargetPdfPath, TempEncPath, keyEnc, codRep) Then e += 1 : Exit For
-                    ipTarg = Me.txtFTPServer.Text & "/Referti/" & Mid(lvi.SubItems(3).Text, 7, 4) & "/" & CF & "_" & lvi.SubItems(3).Text & "_" & lvi.SubItems(4).Text & IIf(lvi.SubItems(5).Text <> "", "_" & lvi.SubItems(5).Text, "_--") & "_" & lvi.SubItems(0).Text & "_" & lvi.SubItems(1).Text & ".enc"
+                    If Not EncryptFile(TargetPdfPath, TempEncPath, keyEnc, codRep) Then NumErr += 1 : Exit For
+                    ftpPath = Me.txtFTPServer.Text & "/Referti/" & Mid(lvi.SubItems(3).Text, 7, 4) & "/" & CF & "_" & lvi.SubItems(3).Text & "_" & lvi.SubItems(4).Text & IIf(lvi.SubItems(5).Text <> "", "_" & lvi.SubItems(5).Text, "_--") & "_" & lvi.SubItems(0).Text & "_" & lvi.SubItems(1).Text & ".enc"
 
                     TargetPdfPath = TempEncPath
                 End If
 
                 Dim fi As New System.IO.FileInfo(TargetPdfPath)
 
-                _FtpWebRequest = CType(System.Net.FtpWebRequest.Create(New System.Uri(ipTarg)), System.Net.FtpWebRequest)
+                _FtpWebRequest = CType(System.Net.FtpWebRequest.Create(New System.Uri(ftpPath)), System.Net.FtpWebRequest)
 
                 _FtpWebRequest.Credentials = New System.Net.NetworkCredential(FtpUsername, FtpPassword)
 
@@ -461,20 +461,20 @@ Public Class FrmLABFtpEmail
                     Dim contentLen As Integer
                     contentLen = _FileStream.Read(buffer, 0, buffLength)
 
-                    Dim toto As Long = 0
+                    Dim total As Long = 0
 
                     Do While contentLen <> 0
                         _Stream.Write(buffer, 0, contentLen)
-                        toto += contentLen
+                        total += contentLen
 
                         If fi.Length > 0 Then
-                            Dim progress As Int32 = toto / fi.Length * 100
+                            Dim progress As Int32 = total / fi.Length * 100
                             Me.pBar.Value = progress
                             Me.pBar.Refresh()
                             Application.DoEvents()
                             Me.lblPercent.Text = CInt(progress)
                             Me.lblPercent.Refresh()
-                            Me.lblCount.Text = y & " / " & lstCollection.Items.Count
+                            Me.lblCount.Text = NumPdf & " / " & lstCollection.Items.Count
                         End If
 
                         contentLen = _FileStream.Read(buffer, 0, buffLength)
@@ -499,7 +499,7 @@ Public Class FrmLABFtpEmail
                     End If
 
                 Catch ex As Exception
-                    e += 1
+                    NumErr += 1
                     lvi.SubItems(8).Text = "Errore " & Err.Number & " - " & Err.Description
 
                 End Try
@@ -507,9 +507,9 @@ Public Class FrmLABFtpEmail
 
             End If
         Next
-        If e = 0 Then
-            Dim Appo = MsgBox("Upload di " & y & " File(s) terminato con successo! " & IIf(DeleteFiles, "... procedere con la cancellazione dei files dalla cartella di transito?", ""), IIf(DeleteFiles, MsgBoxStyle.YesNo, MsgBoxStyle.OkOnly))
-            If Appo = 6 Then
+        If NumErr = 0 Then
+            Dim Appo = MsgBox("Upload di " & NumPdf & " File(s) terminato con successo! " & IIf(DeleteFiles, "... procedere con la cancellazione dei files dalla cartella di transito?", ""), IIf(DeleteFiles, MsgBoxStyle.YesNo, MsgBoxStyle.OkOnly))
+            If Appo = MsgBoxResult.Yes Then
                 For Each lvi As ListViewItem In lstCollection.Items
                     ' Only the reports uploaded above; the skipped ones stay.
                     If lvi.SubItems(8).Text <> "File caricato!" Then Continue For
@@ -533,8 +533,8 @@ Public Class FrmLABFtpEmail
             End If
             LoadReadyFiles()
         Else
-            If e <> 0 Then
-                MsgBox("Upload di " & e & " File(s) terminato con errori!" & vbCrLf & "Si consiglia di controllare le impostazioni (o attendere) e riprovare ...")
+            If NumErr <> 0 Then
+                MsgBox("Upload di " & NumErr & " File(s) terminato con errori!" & vbCrLf & "Si consiglia di controllare le impostazioni (o attendere) e riprovare ...")
             Else
                 MsgBox("Upload Referti completato con successo ...")
                 LoadReadyFiles()
@@ -670,7 +670,7 @@ Public Class FrmLABFtpEmail
                     Kill(OrgFile)
                     appo = True
                 Catch ex As Exception
-                    appo = IIf(MsgBox("Errore su cancellazione del file non firmato ... chiudere il documento se aperto in visualizzazione ....", MsgBoxStyle.RetryCancel) = MsgBoxResult.Cancel, True, False)
+                    appo = (MsgBox("Errore su cancellazione del file non firmato ... chiudere il documento se aperto in visualizzazione ....", MsgBoxStyle.RetryCancel) = MsgBoxResult.Cancel)
                 End Try
             Loop
 
@@ -721,7 +721,7 @@ Public Class FrmLABFtpEmail
             canvas.SaveState()
             canvas.BeginText()
             canvas.SetFontAndSize(tb, FontSign)
-            canvas.ShowTextAligned(0, textToApply, 5, 5, 0)
+            canvas.ShowTextAligned(iTextSharp.text.pdf.PdfContentByte.ALIGN_LEFT, textToApply, 5, 5, 0)
             canvas.EndText()
             canvas.RestoreState()
         Next
@@ -760,7 +760,7 @@ Public Class FrmLABFtpEmail
                 Dim cb = writer.DirectContent
                 cb.BeginText()
                 cb.SetFontAndSize(bf, 12)
-                cb.ShowTextAligned(0, textSign, 5, 5, 0)
+                cb.ShowTextAligned(iTextSharp.text.pdf.PdfContentByte.ALIGN_LEFT, textSign, 5, 5, 0)
                 cb.EndText()
             Next
 
@@ -938,15 +938,15 @@ Err_Array2File:
             MsgBox("Funzione non abilitata ... contattare GalreTix!")
             Return
         End If
-        Dim key As Int32
+        Dim nSelected As Int32
         For Each itm As ListViewItem In LstPDF.Items
-            If itm.Checked Then key += 1
+            If itm.Checked Then nSelected += 1
         Next
-        If key = 0 Then
+        If nSelected = 0 Then
             MsgBox("Selezionare i files da firmare ... ")
             Exit Sub
         End If
-        If MsgBox("Attenzione!! Chiudere eventuali documenti se aperti con altre applicazioni  ..." & vbCrLf & "Confermare elaborazione firma di " & key & " file(s) selezionati?", MsgBoxStyle.YesNo) = MsgBoxResult.No Then Exit Sub
+        If MsgBox("Attenzione!! Chiudere eventuali documenti se aperti con altre applicazioni  ..." & vbCrLf & "Confermare elaborazione firma di " & nSelected & " file(s) selezionati?", MsgBoxStyle.YesNo) = MsgBoxResult.No Then Exit Sub
         SignFiles()
     End Sub
     Private Sub btnChkAll_Click(sender As Object, e As EventArgs) Handles btnChkAll.Click
@@ -967,7 +967,7 @@ Err_Array2File:
         Dim myFileName As String = Me.txtPdfPath.Text & Me.lstCollection.SelectedItems(0).SubItems(9).Text
         If IO.File.Exists(myFileName) Then
             Dim frm As New FrmPDF()
-            frm.lblClipboard.Visible = IIf(IsPasswordProtected(myFileName), True, False)
+            frm.lblClipboard.Visible = IsPasswordProtected(myFileName)
             frm.Text = myFileName
             frm.PdfReader.src = myFileName
             Clipboard.SetText(CreatePdfPassword(System.IO.Path.GetFileNameWithoutExtension(myFileName)))
@@ -988,7 +988,7 @@ Err_Array2File:
         Dim myFileName As String = Me.txtPdfPath.Text & Me.LstPDF.SelectedItems(0).SubItems(9).Text
         If IO.File.Exists(myFileName) And ChkView.Checked Then
             Dim frm As New FrmPDF()
-            frm.lblClipboard.Visible = IIf(IsPasswordProtected(myFileName), True, False)
+            frm.lblClipboard.Visible = IsPasswordProtected(myFileName)
             frm.Text = myFileName
             frm.PdfReader.src = myFileName
             Clipboard.SetText(CreatePdfPassword(System.IO.Path.GetFileNameWithoutExtension(myFileName)))
@@ -1043,7 +1043,7 @@ Err_Array2File:
     Private Sub sendEmails(sender As Object, lst As ListView, fCheck As Boolean)
         If emailEnabled Then
             Dim Appo As Integer = MsgBox("Confermare l'invio delle email con Referto in allegato?", MsgBoxStyle.YesNo)
-            If Appo = 6 Then
+            If Appo = MsgBoxResult.Yes Then
                 Dim f As New FrmWaitMsg()
                 For Each itm As ListViewItem In lst.Items
                     If (fCheck And itm.Checked) Or Not fCheck Then
@@ -1051,13 +1051,13 @@ Err_Array2File:
                             Dim TargPdf As String = Me.txtPdfPath.Text & itm.SubItems(9).Text
                             Dim ReferPdf As String = Me.txtPdfPath.Text & "Referto_Analisi.pdf"
                             Dim PassProtect As Boolean = IsPasswordProtected(TargPdf)
-                            Dim resultAttach As Integer = 6
+                            Dim resultAttach As MsgBoxResult = MsgBoxResult.Yes
 
                             If Not PassProtect Then
                                 MsgBox("Referto NON PROTETTO da password per: " & itm.SubItems(0).Text & " " & itm.SubItems(1).Text, MsgBoxStyle.OkCancel)
-                                resultAttach = 7
+                                resultAttach = MsgBoxResult.No
                             End If
-                            If PassProtect Or resultAttach = 6 Then
+                            If PassProtect Or resultAttach = MsgBoxResult.Yes Then
                                 FileCopy(TargPdf, ReferPdf)
                                 f.Show()
                                 f.lblText.Text = "Invio Email al Paziente: " & itm.SubItems(0).Text & " " & itm.SubItems(1).Text & vbCrLf & itm.SubItems(6).Text
@@ -1070,7 +1070,7 @@ Err_Array2File:
                                             Kill(TargPdf)
                                             deleted = True
                                         Catch ex As Exception
-                                            deleted = IIf(MsgBox("Errore su cancellazione del file  ... chiudere il documento se aperto in visualizzazione ....", MsgBoxStyle.RetryCancel) = MsgBoxResult.Cancel, True, False)
+                                            deleted = (MsgBox("Errore su cancellazione del file  ... chiudere il documento se aperto in visualizzazione ....", MsgBoxStyle.RetryCancel) = MsgBoxResult.Cancel)
                                         End Try
                                     Loop
 
@@ -1081,7 +1081,7 @@ Err_Array2File:
                                             Kill(TargPdf)
                                             deleted = True
                                         Catch ex As Exception
-                                            deleted = IIf(MsgBox("Errore su cancellazione del file .enc", MsgBoxStyle.RetryCancel) = MsgBoxResult.Cancel, True, False)
+                                            deleted = (MsgBox("Errore su cancellazione del file .enc", MsgBoxStyle.RetryCancel) = MsgBoxResult.Cancel)
                                         End Try
                                     End If
 
@@ -1166,18 +1166,18 @@ Err_Array2File:
         End If
 
     End Sub
-    Private Sub CmdEmail_Click(sender As Object, e As EventArgs) Handles CmdEmail2.Click
+    Private Sub CmdEmail2_Click(sender As Object, e As EventArgs) Handles CmdEmail2.Click
         If Not fDecMail Then
             MsgBox("Funzione non abilitata ... contattare GalreTix!")
             Return
         End If
-        Dim itm1 As ListView = IIf(sender.name = "cmdEmail", LstPDF, lstCollection)
-        Dim Appo As Boolean = IIf(sender.name = "cmdEmail", True, False)
-        If itm1.Items.Count = 0 Then
+        Dim lst As ListView = IIf(sender.name = "cmdEmail", LstPDF, lstCollection)
+        Dim fCheck As Boolean = (sender.name = "cmdEmail")
+        If lst.Items.Count = 0 Then
             MsgBox("Nessun file pronto per l'invio!")
             Return
         End If
-        sendEmails(sender, itm1, Appo)
+        sendEmails(sender, lst, fCheck)
         If sender.name = "cmdEmail" Then
             LoadPDFFiles()
         Else
@@ -1224,21 +1224,21 @@ Err_Array2File:
                     InputFile = System.IO.Path.GetFileNameWithoutExtension(InputFile)
                 End If
 
-                Dim TrgOut As String = Me.txtPdfPath.Text & fileName & ".pdf"
+                Dim OrgFile As String = Me.txtPdfPath.Text & fileName & ".pdf"
                 InputFile = Me.txtPdfPath.Text & InputFile & "_+" & CStr(offset + openFileDialog1.FileNames.Length) & ".pdf"
 
                 Dim f As New List(Of String)
-                f.Add(TrgOut)
+                f.Add(OrgFile)
 
                 For Each File As String In openFileDialog1.FileNames
                     f.Add(File)
                 Next
 
-                If AppendToDocument(TrgOut, f, InputFile) Then
-                    Kill(TrgOut)
+                If AppendToDocument(OrgFile, f, InputFile) Then
+                    Kill(OrgFile)
                     MsgBox("Elaborazione terminata!")
                 Else
-                    InputFile = TrgOut
+                    InputFile = OrgFile
                 End If
 
             End If
@@ -1295,7 +1295,7 @@ Err_Array2File:
             myFileName = Me.txtPdfPath.Text & Me.lstCollection.SelectedItems(0).SubItems(9).Text
         End If
         Dim Appo As Long = MsgBox("Conferma eliminazione del file: " & myFileName & "?", MsgBoxStyle.YesNo)
-        If Appo = 6 Then
+        If Appo = MsgBoxResult.Yes Then
             Try
                 Kill(myFileName)
             Catch
@@ -1348,7 +1348,7 @@ Err_Array2File:
                 Return False
             End If
             If Me.pdfPassword = "" Then
-                Dim appo As Boolean = IIf(MsgBox("Annullare la protezione?", MsgBoxStyle.YesNo) = MsgBoxResult.No, True, False)
+                Dim appo As Boolean = (MsgBox("Annullare la protezione?", MsgBoxStyle.YesNo) = MsgBoxResult.No)
                 If appo Then Return True
             End If
             If Not PasswordAssign(InputPdf, oldPassword, Me.pdfPassword) Then Return False
@@ -1367,8 +1367,8 @@ Err_Array2File:
             Dim TargPdf As String = System.IO.Path.GetFileNameWithoutExtension(inputPdf)
 
             fs = New IO.FileStream(inputPdf, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
-            Dim TPwd As String = System.IO.Path.GetDirectoryName(inputPdf) & "\" & System.IO.Path.GetFileNameWithoutExtension(inputPdf) & ".tmp"
-            fsTemp = New IO.FileStream(TPwd, IO.FileMode.Create, IO.FileAccess.Write)
+            Dim TempFile As String = System.IO.Path.GetDirectoryName(inputPdf) & "\" & System.IO.Path.GetFileNameWithoutExtension(inputPdf) & ".tmp"
+            fsTemp = New IO.FileStream(TempFile, IO.FileMode.Create, IO.FileAccess.Write)
 
             Dim pwd As Byte() = System.Text.ASCIIEncoding.ASCII.GetBytes(oldPassword)
             Dim PdfDoc2 As New iTextSharp.text.pdf.PdfReader(fs, pwd)
@@ -1380,7 +1380,7 @@ Err_Array2File:
             If IO.File.Exists(Me.txtPdfPath.Text & "temp.pdf") Then IO.File.Delete(Me.txtPdfPath.Text & "temp.pdf")
             Rename(inputPdf, Me.txtPdfPath.Text & "temp.pdf")
             IO.File.Delete(inputPdf)
-            Rename(TPwd, inputPdf)
+            Rename(TempFile, inputPdf)
             IO.File.Delete(Me.txtPdfPath.Text & "temp.pdf")
 
             Return True
@@ -1407,7 +1407,7 @@ Err_Array2File:
 
         Dim Metric4 As Long = (Val(Appo3.Substring(0, 2)) + Val(Appo3.Substring(3, 2))) * 9999
 
-        Return (Hex(Metric1 + Metric2 + Metric3 + Metric4).ToString & "00000000").Substring(0, 8).ToLower
+        Return (Hex(Metric1 + Metric2 + Metric3 + Metric4) & "00000000").Substring(0, 8).ToLower
     End Function
 
     Private Sub txtPdfPath_TextChanged(sender As Object, e As EventArgs) Handles txtPdfPath.TextChanged
@@ -1559,20 +1559,20 @@ Err_Array2File:
         System.Diagnostics.Process.Start(Application.ProductName & ".pdf")
     End Sub
 
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles CmdPassword.Click
+    Private Sub CmdPassword_Click(sender As Object, e As EventArgs) Handles CmdPassword.Click
         If Not fDecPdf Then
             MsgBox("Funzione non abilitata ... contattare GalreTix!")
             Return
         End If
-        Dim key As Int32
+        Dim nSelected As Int32
         For Each itm As ListViewItem In LstPDF.Items
-            If itm.Checked Then key += 1
+            If itm.Checked Then nSelected += 1
         Next
-        If key = 0 Then
+        If nSelected = 0 Then
             MsgBox("Selezionare i files da proteggere con Password ... ")
             Exit Sub
         End If
-        If MsgBox("Attenzione!! Chiudere eventuali documenti se aperti con altre applicazioni  ..." & vbCrLf & "Confermare assegnazione automatica Password per " & key & " file(s) selezionati?", MsgBoxStyle.YesNo) = MsgBoxResult.No Then Exit Sub
+        If MsgBox("Attenzione!! Chiudere eventuali documenti se aperti con altre applicazioni  ..." & vbCrLf & "Confermare assegnazione automatica Password per " & nSelected & " file(s) selezionati?", MsgBoxStyle.YesNo) = MsgBoxResult.No Then Exit Sub
         AddFilesPassword(LstPDF, True)
     End Sub
 

@@ -19,7 +19,7 @@ Public Class FrmLABFtpEmailSettings
     ''' calling it earlier would save the previous settings.
     ''' </summary>
     Private Sub btnOk_Click(sender As Object, e As EventArgs) Handles btnOk.Click
-        Dim Txml As XmlDocument
+        Dim xmlDoc As XmlDocument
         Dim Doc As System.Xml.Linq.XDocument 'xml
         With MainForm
             .flagSignText = chkSignText.Checked
@@ -63,13 +63,13 @@ Public Class FrmLABFtpEmailSettings
 
         End With
 
-        Txml = New XmlDocument
+        xmlDoc = New XmlDocument
         Doc = New System.Xml.Linq.XDocument
         Doc.Add(xConfig())
         ' XDocument.ToString leaves out the XML declaration, so it is added here and the text is
         ' parsed again so the saved file starts with a UTF-8 declaration.
-        Txml.LoadXml("<?xml version='1.0' encoding='UTF-8'?>" & Doc.ToString)
-        Txml.Save(MainForm.IniFileName)
+        xmlDoc.LoadXml("<?xml version='1.0' encoding='UTF-8'?>" & Doc.ToString)
+        xmlDoc.Save(MainForm.IniFileName)
 
         Me.Close()
     End Sub
@@ -152,7 +152,7 @@ Public Class FrmLABFtpEmailSettings
     ''' <summary>
     ''' MainForm must be assigned before the form is shown; every field is read from it.
     ''' </summary>
-    Private Sub FrmSettings_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub FrmLABFtpEmailSettings_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         With MainForm
             txtFTPServer.Text = .FtpServerName
             txtFTPUsername.Text = .FtpUsername
@@ -227,7 +227,7 @@ Public Class FrmLABFtpEmailSettings
     ''' runs and enables the panel to match.
     ''' </summary>
     Private Sub ChkSign_CheckedChanged(sender As Object, e As EventArgs) Handles ChkSign.CheckedChanged
-        PanelSign.Enabled = IIf(ChkSign.Checked, True, False)
+        PanelSign.Enabled = ChkSign.Checked
     End Sub
 
     Private Sub txtFTPUsername_TextChanged(sender As Object, e As EventArgs) Handles txtFTPUsername.TextChanged
@@ -239,7 +239,7 @@ Public Class FrmLABFtpEmailSettings
     End Sub
 
 
-    Private Sub Button2_Click(sender As Object, e As EventArgs) Handles btnAllegati.Click
+    Private Sub btnAllegati_Click(sender As Object, e As EventArgs) Handles btnAllegati.Click
 
     End Sub
 End Class

@@ -3,7 +3,7 @@ Imports System.Drawing.Printing, System.Runtime.InteropServices
 Public Class FrmPDF
 
     Private Sub btnSign_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSign.Click
-        Dim PWstr As String, pdfSign As String, stRes As Long
+        Dim pdfPassword As String, pdfSign As String
 
         If m_CNS_CName = "" Then
             MsgBox("Nome CNS non impostato!")
@@ -24,8 +24,7 @@ Public Class FrmPDF
 
         If Not (CNS_GetCert()) Then Exit Sub
 
-        stRes = MsgBox("Conferma apposizione firma digitale?", MsgBoxStyle.YesNo)
-        If stRes = vbNo Then
+        If MsgBox("Conferma apposizione firma digitale?", MsgBoxStyle.YesNo) = vbNo Then
             Exit Sub
         End If
 
@@ -35,14 +34,14 @@ Public Class FrmPDF
         'preparazione file PDF da firmare: se la password e' preimpostata la toglie prima di firmare quindi la mette dopo
 
         'verifica Password preimpostata x togliere password se presente
-        PWstr = m_PDF_Password
+        pdfPassword = m_PDF_Password
         'vede se il pdf e' protetto, se si lo toglie provvisoriamente altrimenti lo lascia .....
         If PdfIsPasswordProtected(Me.Text) Then
             ' The pre-set password is offered as default; the same value is used for the text
             ' stamp and the signature.
-            PWstr = InputBox("Digitare l'attuale Password di protezione", , PWstr)
+            pdfPassword = InputBox("Digitare l'attuale Password di protezione", , pdfPassword)
             ' Cancel (an empty answer) stops the signing.
-            If PWstr = "" Then System.Windows.Forms.Cursor.Current = Cursors.Default : Exit Sub
+            If pdfPassword = "" Then System.Windows.Forms.Cursor.Current = Cursors.Default : Exit Sub
         End If
 
         'Preparazione e determinazione path e nome del file  da firmare
@@ -52,7 +51,7 @@ Public Class FrmPDF
         ' gives C:\Ref\r1_F.pdf.
         If PDF_FlagSignText Then
             'se richiesto aggiunge il testo di firma sul referto
-            pdfSign = PDF_AddTextSign(pdfSign, PWstr, m_PDF_SignText)
+            pdfSign = PDF_AddTextSign(pdfSign, pdfPassword, m_PDF_SignText)
             ' An empty result means stamping failed; the cursor is reset before leaving.
             If pdfSign = "" Then
                 MsgBox("Errore su apposizione testo di firma sul referto!")
@@ -62,7 +61,7 @@ Public Class FrmPDF
         End If
 
         'apposizione firma digitale
-        If PDF_SignWithSC(pdfSign, PWstr, m_CNS_Cert, m_CNS_CName) Then
+        If PDF_SignWithSC(pdfSign, pdfPassword, m_CNS_Cert, m_CNS_CName) Then
             ' Retitling to the signed path makes the password and attach buttons refuse further
             ' changes.
             Me.Text = pdfSign.Replace(".tmp", "") & m_CNS_SignedString & ".pdf"
