@@ -42,13 +42,13 @@ Module ModCNS_PDF
         Dim doc As New PdfConcatenate(stream)
 
         Dim reader As PdfReader
-        Dim Files As FileStream
+        Dim inputStream As FileStream
 
         Try
             For Each filePath In pdfList
 
-                Files = New System.IO.FileStream(filePath, System.IO.FileMode.Open)
-                reader = New PdfReader(Files)
+                inputStream = New System.IO.FileStream(filePath, System.IO.FileMode.Open)
+                reader = New PdfReader(inputStream)
 
                 Dim pages As New List(Of Integer)()
                 For p As Integer = 1 To reader.NumberOfPages
@@ -58,7 +58,7 @@ Module ModCNS_PDF
                 reader.SelectPages(pages)
                 doc.AddPages(reader)
                 reader.Close()
-                Files.Close()
+                inputStream.Close()
             Next
             doc.Close()
             stream.Close()
@@ -93,8 +93,7 @@ Module ModCNS_PDF
                 For Each file In openFileDialog1.FileNames
                     Num += 1
                 Next
-                Dim I = MsgBox("Confermare l'accodamento di n. " & Num & " Files PDF?", vbYesNo)
-                If I = vbNo Then Return filePath
+                If MsgBox("Confermare l'accodamento di n. " & Num & " Files PDF?", vbYesNo) = vbNo Then Return filePath
                 '
                 Dim NumFile As Integer
                 Dim PosFile As Integer
@@ -172,9 +171,9 @@ Module ModCNS_PDF
 
     End Function
     Public Function m_PDF_PasswordMng(InputPdf As String) As Boolean
-        Dim Msg = Path.GetFileNameWithoutExtension(InputPdf)
+        Dim InputFile = Path.GetFileNameWithoutExtension(InputPdf)
         If m_CNS_SignedString <> "" Then
-            If Msg.Contains(m_CNS_SignedString) Then
+            If InputFile.Contains(m_CNS_SignedString) Then
                 MsgBox("Il referto risulta firmato digitalmente ... !!")
                 Return False
             End If
@@ -275,7 +274,7 @@ Module ModCNS_PDF
                         Kill(pdfFilePath)
                         DelOk = True
                     Catch
-                        DelOk = IIf(MsgBox("Errore su cancellazione del file non firmato ... chiudere il documento se aperto in visualizzazione ....", MsgBoxStyle.RetryCancel) = vbCancel, True, False)
+                        DelOk = (MsgBox("Errore su cancellazione del file non firmato ... chiudere il documento se aperto in visualizzazione ....", MsgBoxStyle.RetryCancel) = vbCancel)
                     End Try
                 End While
 
@@ -292,34 +291,33 @@ Module ModCNS_PDF
     Private Function StringItemNum(s As String, index As Integer) As String
         Dim InS = s
         Dim i = 0
-        Dim Num As Integer
+        Dim startPos As Integer
         While InS.Length > 0
-            Num = InStr(InS, "_")
-            If Num > 0 Then
+            startPos = InStr(InS, "_")
+            If startPos > 0 Then
                 If i = index Then
-                    Return Mid(InS, 1, Num - 1)
+                    Return Mid(InS, 1, startPos - 1)
                 Else
-                    InS = Mid(InS, Num + 1)
+                    InS = Mid(InS, startPos + 1)
                     i += 1
                 End If
             Else
-                Num = InStr(InS, m_CNS_SignedString)
-                Return IIf(i = index And Num <> 1, InS, "")
+                startPos = InStr(InS, m_CNS_SignedString)
+                Return IIf(i = index And startPos <> 1, InS, "")
             End If
         End While
         Return InS
     End Function
     Public Function PDF_CreatePassword(ByVal fileName As String) As String
-        Dim sFirma = StringItemNum(fileName, 0)
+        Dim sSurname = StringItemNum(fileName, 0)
         Dim sName = StringItemNum(fileName, 1)
-        Dim sTime = StringItemNum(fileName, 3)
+        Dim sDate = StringItemNum(fileName, 3)
 
-        Dim Tm1 = CLng((Val(Asc(sFirma.Substring(0, 1))) + Val(Asc(sFirma.Substring(sFirma.Length - 1, 1)))) * 999999)
+        Dim Tm1 = CLng((Val(Asc(sSurname.Substring(0, 1))) + Val(Asc(sSurname.Substring(sSurname.Length - 1, 1)))) * 999999)
         Dim Tm2 = CLng((Val(Asc(sName.Substring(0, 1))) + Val(Asc(sName.Substring(sName.Length - 1, 1)))) * 999999)
         Dim Tm3 = CLng(Val(StringItemNum(fileName, 4)) * 99999)
-        Dim Tm4 = CLng((Val(sTime.Substring(0, 2)) + Val(sTime.Substring(3, 2))) * 9999)
-        Dim Tm = Hex(Tm1 + Tm2 + Tm3 + Tm4)
-        Return (Tm.ToString & "00000000").Substring(0, 8).ToLower
+        Dim Tm4 = CLng((Val(sDate.Substring(0, 2)) + Val(sDate.Substring(3, 2))) * 9999)
+        Return (Hex(Tm1 + Tm2 + Tm3 + Tm4) & "00000000").Substring(0, 8).ToLower
     End Function
 
     Public Function PDF_AddTextSign(nomeFile As String, Password As String, textSign As String) As String

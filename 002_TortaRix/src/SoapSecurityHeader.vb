@@ -48,8 +48,8 @@ Public Class SoapSecurityHeader
     'Id header firmato
     Private Shared tsID As String
     'Namespace firmati
-    Private Shared iNs1 As String
-    Private Shared iNs2 As String
+    Private Shared signedInfoPrefixes As String
+    Private Shared timestampPrefixes As String
     'Xpath primo nodo firmato
     Private Shared sv As String
     'Data creazione
@@ -64,11 +64,11 @@ Public Class SoapSecurityHeader
     Public Sub New(ByVal CertCN As String, ByVal PinCNS As String)
         _CertCn = CertCN
         _pinCNS = PinCNS
-        ' iNs1, iNs2, tsID and sv are Shared. Every New overwrites them for all instances, and the
-        ' Shared SignXmlDoc reads them, so an instance must have been constructed before it is
-        ' called.
-        iNs1 = "s"
-        iNs2 = "wsse s"
+        ' signedInfoPrefixes, timestampPrefixes, tsID and sv are Shared. Every New overwrites them
+        ' for all instances, and the Shared SignXmlDoc reads them, so an instance must have been
+        ' constructed before it is called.
+        signedInfoPrefixes = "s"
+        timestampPrefixes = "wsse s"
 
         ' The timestamp is fixed when the header is constructed, not when it is sent. The header
         ' must be written within five minutes of New. For example, created at 10:00:00.000Z, it
@@ -182,7 +182,7 @@ Public Class SoapSecurityHeader
     End Sub
 
     '
-    '   (3) Assign the namespace prefix to namespace for this part
+    '   Assign the namespace prefix to namespace for this part
     '
     Private Shared Sub AssignNameSpacePrefixToElementTree(element As XmlElement, prefix As String)
         element.Prefix = prefix
@@ -193,7 +193,7 @@ Public Class SoapSecurityHeader
         Next
     End Sub
     '
-    '   (9) Create the tree path
+    '   Create the tree path
     '
     Private Shared Function xmlPath(s As String) As String
         Dim t As Integer
@@ -216,13 +216,11 @@ Public Class SoapSecurityHeader
         Return xmlPath
     End Function
     '
-    '   (10) Sign the XML part
+    '   Sign the XML part
     '
     Public Shared Function SignXmlDoc(xmlDoc As XmlDocument, cert As X509Certificate2, pinCNS As String) As XmlElement
-        ' Found is True when the certificate has no private key. In that case the method stops
-        ' with Nothing and nothing is appended.
-        Dim Found As Boolean = Not cert.HasPrivateKey
-        If Found Then
+        ' A certificate with no private key stops the method with Nothing, and nothing is appended.
+        If Not cert.HasPrivateKey Then
             MsgBox("Chiave privata non trovata su certificato/CNS")
             Return Nothing
         End If
@@ -234,25 +232,25 @@ Public Class SoapSecurityHeader
             For Each c As Char In pinCNS
                 ss.AppendChar(c)
             Next
-            Dim skp As Security.Cryptography.RSACryptoServiceProvider
-            Dim kc As String
-            Dim kn As String
-            Dim nt As Integer
-            skp = cert.PrivateKey
+            Dim keyProvider As Security.Cryptography.RSACryptoServiceProvider
+            Dim keyContainerName As String
+            Dim providerName As String
+            Dim providerType As Integer
+            keyProvider = cert.PrivateKey
             ' Provider type, provider name and container are copied from the certificate's key, so
             ' the new provider addresses the same key container.
-            kc = skp.CspKeyContainerInfo.KeyContainerName
-            kn = skp.CspKeyContainerInfo.ProviderName
-            nt = skp.CspKeyContainerInfo.ProviderType
+            keyContainerName = keyProvider.CspKeyContainerInfo.KeyContainerName
+            providerName = keyProvider.CspKeyContainerInfo.ProviderName
+            providerType = keyProvider.CspKeyContainerInfo.ProviderType
             Dim cspParameters As CspParameters
-            cspParameters = New CspParameters(nt, kn, kc, New System.Security.AccessControl.CryptoKeySecurity(), ss)
+            cspParameters = New CspParameters(providerType, providerName, keyContainerName, New System.Security.AccessControl.CryptoKeySecurity(), ss)
             Dim rsaProvider As RSACryptoServiceProvider
             rsaProvider = New RSACryptoServiceProvider(cspParameters)
         End If
 
         ' The key must be reachable as RSACryptoServiceProvider. Any other key type fails this
         ' conversion, which is outside the Try below.
-        Dim l_cert As RSACryptoServiceProvider = cert.PrivateKey
+        Dim l_key As RSACryptoServiceProvider = cert.PrivateKey
         Identifier = Guid.NewGuid.ToString
 
         Dim l_is_temp_key As Boolean = False
@@ -265,9 +263,9 @@ Public Class SoapSecurityHeader
         Dim l_signed_xml As SignedXmlWithId
         Dim l_key_info As KeyInfo = Nothing
         Dim l_node As XmlElement = Nothing
-        Dim El As XmlElement
-        Dim kiNode As XmlElement
-        Dim aCanon As XmlAttribute
+        Dim tokenRef As XmlElement
+        Dim refElement As XmlElement
+        Dim uriAttr As XmlAttribute
         Dim l_ss As Security.SecureString = Nothing
 
 
@@ -284,9 +282,9 @@ Public Class SoapSecurityHeader
         l_exc14ntranf = l_signed_xml.SignedInfo.CanonicalizationMethodObject
         ' Exclusive canonicalization drops namespace declarations that are not visibly used,
         ' except for the prefixes listed here. SignedInfo keeps s.
-        l_exc14ntranf.InclusiveNamespacesPrefixList = iNs1
+        l_exc14ntranf.InclusiveNamespacesPrefixList = signedInfoPrefixes
 
-        l_signed_xml.SigningKey = l_cert
+        l_signed_xml.SigningKey = l_key
 
         'Firma timestamp
         l_reference = New Reference
@@ -298,24 +296,24 @@ Public Class SoapSecurityHeader
         ' prefixes wsse and s must bind the same URIs in both places, or the digest the receiver
         ' recomputes will differ.
         Dim exc14nTrans As New XmlDsigExcC14NTransform()
-        exc14nTrans.InclusiveNamespacesPrefixList = iNs2
+        exc14nTrans.InclusiveNamespacesPrefixList = timestampPrefixes
         l_reference.AddTransform(exc14nTrans)
         l_reference.DigestMethod = SignedXml.XmlDsigSHA1Url
         l_signed_xml.AddReference(l_reference)
 
         l_key_info = New KeyInfo
-        Dim Nd As New KeyInfoNode()
-        El = xmlDoc.CreateElement("wsse", "SecurityTokenReference", "http://docs.oasis-open.org/wss/2004/01/oasis-200401-wss-wssecurity-secext-1.0.xsd")
-        kiNode = xmlDoc.CreateElement("wsse:Reference", "http://docs.oasis-open.org/wss/2004/01/oasis-200401-wss-wssecurity-secext-1.0.xsd")
-        aCanon = xmlDoc.CreateAttribute("URI")
+        Dim tokenRefClause As New KeyInfoNode()
+        tokenRef = xmlDoc.CreateElement("wsse", "SecurityTokenReference", "http://docs.oasis-open.org/wss/2004/01/oasis-200401-wss-wssecurity-secext-1.0.xsd")
+        refElement = xmlDoc.CreateElement("wsse:Reference", "http://docs.oasis-open.org/wss/2004/01/oasis-200401-wss-wssecurity-secext-1.0.xsd")
+        uriAttr = xmlDoc.CreateAttribute("URI")
         ' This must match the wsu:Id "cert" written on BinarySecurityToken in
         ' OnWriteHeaderContents. That is how the receiver finds the signing certificate.
-        aCanon.Value = "#cert"
-        kiNode.Attributes.Append(aCanon)
-        El.AppendChild(kiNode)
+        uriAttr.Value = "#cert"
+        refElement.Attributes.Append(uriAttr)
+        tokenRef.AppendChild(refElement)
 
-        Nd.Value = El
-        l_key_info.AddClause(Nd)
+        tokenRefClause.Value = tokenRef
+        l_key_info.AddClause(tokenRefClause)
 
         l_signed_xml.KeyInfo = l_key_info
         Dim err As String = ""
@@ -324,15 +322,15 @@ Public Class SoapSecurityHeader
 
             l_signed_xml.ComputeSignature()
             l_node = l_signed_xml.GetXml()
-            Dim Sec As XmlElement
+            Dim securityElement As XmlElement
             ' The lookup is by qualified name, so it only matches because soapHeader declares wsse
             ' on the Envelope. If no match is found, AppendChild fails inside the Try and the
             ' method ends through the Catch with Nothing.
-            Sec = xmlDoc.GetElementsByTagName("wsse:Security").Item(0)
+            securityElement = xmlDoc.GetElementsByTagName("wsse:Security").Item(0)
             ' GetXml builds the Signature in a document of its own, so it has to be imported
             ' before it can be appended. OnWriteHeaderContents reads the Signature only from
             ' xmlDoc, not from the return value.
-            Sec.AppendChild(xmlDoc.ImportNode(l_node, True))
+            securityElement.AppendChild(xmlDoc.ImportNode(l_node, True))
 
             Return l_node
         Catch e As Exception
@@ -1014,7 +1012,7 @@ Public Class SoapSecurityHeader
         reqDoc.PreserveWhitespace = False
 
 
-        Dim X509 As New X509Certificate2
+        Dim X509 As X509Certificate2
 
         ' An empty CN shows a message and writes no contents, leaving wsse:Security empty.
         If _CertCn = "" Then
@@ -1025,12 +1023,12 @@ Public Class SoapSecurityHeader
         End If
 
 
-        Dim x As String = ""
+        Dim encodedCert As String = ""
 
         ' If no certificate matches, nothing is written inside wsse:Security.
         If Not X509 Is Nothing Then
 
-            x = GetEncoded(X509)
+            encodedCert = GetEncoded(X509)
 
             SignXmlDoc(reqDoc, X509, _pinCNS)
 
@@ -1044,15 +1042,13 @@ Public Class SoapSecurityHeader
             writer.WriteAttributeString("wsu", "Id", NAMESPACEURI_WSSECURITY_WSU, "cert")
 
 
-            writer.WriteValue(x)
+            writer.WriteValue(encodedCert)
             writer.WriteEndElement()
 
             Dim strNode As String
             Dim NodeElement As XmlElement
 
             strNode = "wsu:Timestamp"
-
-            NodeElement = reqDoc.GetElementsByTagName(strNode).Item(0)
 
             NodeElement = reqDoc.GetElementsByTagName(strNode).Item(0)
             ' soapHeader always builds a Timestamp, so this throws only if that builder changes.
@@ -1087,8 +1083,7 @@ Public Class SoapSecurityHeader
         Else
             Dim rsa2 As RSACryptoServiceProvider = TryCast(cert.PublicKey.Key, System.Security.Cryptography.RSACryptoServiceProvider)
             Dim oidSha1 As String = CryptoConfig.MapNameToOID("SHA1")
-            Dim blResult As Boolean = rsa2.VerifyHash(signedXmlData, oidSha1, bSignValue)
-            Result = blResult
+            Result = rsa2.VerifyHash(signedXmlData, oidSha1, bSignValue)
         End If
 
         Return Result
@@ -1097,10 +1092,7 @@ Public Class SoapSecurityHeader
     Private Shared Function GetEncoded(cert As X509Certificate2) As String
         ' Exports only the public certificate in DER form. No private key is included. The Base64
         ' text becomes the BinarySecurityToken value.
-        Dim Rawdata As Byte() = cert.Export(X509ContentType.Cert)
-        Dim returnValue As String = Convert.ToBase64String(Rawdata)
-
-        Return returnValue
+        Return Convert.ToBase64String(cert.Export(X509ContentType.Cert))
     End Function
 
     Private Shared CertificatoCN As String
@@ -1122,36 +1114,36 @@ Public Class SoapSecurityHeader
         myCerts.Add(CertificateCollection(StoreName.Root, StoreLocation.LocalMachine))
         myCerts.Add(CertificateCollection(StoreName.Root, StoreLocation.CurrentUser))
 
-        Dim c As X509CertificateCollection
-        Dim k As X509Certificate2
+        Dim certs As X509CertificateCollection
+        Dim cert As X509Certificate2
 
-        For Each c In myCerts
-            For Each k In c
-                If InStr(k.Subject, "CN=" & subject) > 0 Then
-                    Return k
+        For Each certs In myCerts
+            For Each cert In certs
+                If InStr(cert.Subject, "CN=" & subject) > 0 Then
+                    Return cert
                 End If
-            Next k
-        Next c
+            Next cert
+        Next certs
         'prima una piccola prevenzione
         If FrmCert.LstCert.Tag <> "Pieno" Then
             MsgBox("Certificato CNS non installato/riconosciuto ...")
             FrmCert.LstCert.Items.Clear()
-            For Each c In myCerts
-                For Each k In c
+            For Each certs In myCerts
+                For Each cert In certs
                     CertificatoCN = ""
-                    If InStr(k.Subject, "CN=") > 0 Then
+                    If InStr(cert.Subject, "CN=") > 0 Then
                         ' Everything from just after "CN=" to the end of the subject is taken. For
                         ' example, "CN=abc, O=x" (length 11, InStr 1) gives Mid from 4 for 10
                         ' characters, which is "abc, O=x".
-                        CertificatoCN = Mid(k.Subject, InStr(k.Subject, "CN=") + 3, Len(k.Subject) - InStr(k.Subject, "CN="))
+                        CertificatoCN = Mid(cert.Subject, InStr(cert.Subject, "CN=") + 3, Len(cert.Subject) - InStr(cert.Subject, "CN="))
                         If Len(Trim(CertificatoCN)) > 0 Then
                             ' A certificate held in several stores is listed once per store.
                             FrmCert.LstCert.Items.Add(CertificatoCN)
                             FrmCert.LstCert.Tag = "Pieno"
                         End If
                     End If
-                Next k
-            Next c
+                Next cert
+            Next certs
             ' The form is shown without waiting. This call still returns Nothing, so a choice made
             ' there can only apply to a later lookup.
             FrmCert.Show()
