@@ -164,7 +164,7 @@ Partial Public Class TortaRix
                                                <streetAddressLine><%= m_cda_custodianStreetName %></streetAddressLine>
                                                <city><%= m_cda_custodianCity %></city>
                                                <country><%= m_cda_custodianCountry %></country>
-                                               <postalCode><%= m_cda_custodianPostalcCode %></postalCode>
+                                               <postalCode><%= m_cda_custodianPostalCode %></postalCode>
                                            </addr>
                                        </participantRole>
                                    </participant>
@@ -198,7 +198,7 @@ Partial Public Class TortaRix
                                                        <streetAddressLine><%= m_cda_custodianStreetName %></streetAddressLine>
                                                        <city><%= m_cda_custodianCity %></city>
                                                        <country><%= m_cda_custodianCountry %></country>
-                                                       <postalCode><%= m_cda_custodianPostalcCode %></postalCode>
+                                                       <postalCode><%= m_cda_custodianPostalCode %></postalCode>
                                                    </addr>
                                                </participantRole>
                                            </participant>
@@ -257,12 +257,12 @@ Partial Public Class TortaRix
                                                         )%>
                                                        <%= From colDett In secId
                                                            Where colDett.renderLine = ""
-                                                           Select <component><%= cda2_OmViri(colDett) %></component>
+                                                           Select <component><%= cda2_Observation(colDett) %></component>
                                                        %>
                                                    </organizer>,
                                                   (From colDett In secId
                                                   Where colDett.renderLine = ""
-                                                  Select cda2_OmViri(colDett))
+                                                  Select cda2_Observation(colDett))
                                                )%>
                                           </entryRelationship>
                                  )%>
@@ -286,7 +286,7 @@ Partial Public Class TortaRix
     ''' <summary>
     ''' The observation of one exam with the cda2_ code: the lab's code plus its LOINC translation.
     ''' </summary>
-    Private Function cda2_OmViri(ByVal colDett As cdaEsame) As XElement
+    Private Function cda2_Observation(ByVal colDett As cdaEsame) As XElement
         Return cda_observation(colDett,
                    <code code=<%= colDett.observationCode %> codeSystemName="Codifica Interna Laboratorio" displayName=<%= colDett.observationCodeDisplay %>>
                        <%= If(colDett.observationCodeLoinc = "", Nothing,

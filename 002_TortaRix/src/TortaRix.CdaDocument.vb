@@ -287,7 +287,7 @@ Partial Public Class TortaRix
                                     <streetAddressLine><%= m_cda_custodianStreetName %></streetAddressLine>
                                     <city><%= m_cda_custodianCity %></city>
                                     <country><%= m_cda_custodianCountry %></country>
-                                    <postalCode><%= m_cda_custodianPostalcCode %></postalCode>
+                                    <postalCode><%= m_cda_custodianPostalCode %></postalCode>
                                 </addr>
                             </representedCustodianOrganization>
                         </assignedCustodian>

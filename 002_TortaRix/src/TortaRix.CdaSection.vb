@@ -190,7 +190,7 @@ Partial Public Class TortaRix
                                               </specimen>
                                               ) %>
 
-                                       <%= From esami In secId Where esami.renderLine = "" Select cda2_Observation_CheckSpec(esami) %>
+                                       <%= From esami In secId Where esami.renderLine = "" Select cda_ObservationComponent(esami) %>
 
                                    </organizer>
                                    ) %>
@@ -303,7 +303,7 @@ Partial Public Class TortaRix
     ''' carries the section's specimen, so the observation keeps its own only for a repeated exam,
     ''' whose specimen id tells the collections apart.
     ''' </summary>
-    Private Function cda2_Observation_CheckSpec(ByVal es As cdaEsame) As XElement
+    Private Function cda_ObservationComponent(ByVal es As cdaEsame) As XElement
         Dim obs As XElement = cda_observation(es)
         If Val(es.RipTot) <= 1 Then obs.<specimen>.Remove()
         Return <component><%= obs %></component>

@@ -215,7 +215,7 @@ Partial Public Class TortaRix
                         m_cda_custodianCountry = value
 
                     Case "custodianPostalCode"
-                        m_cda_custodianPostalcCode = value
+                        m_cda_custodianPostalCode = value
 
                     Case "custodianPIVA"
                         m_cda_custodianPIVA = value

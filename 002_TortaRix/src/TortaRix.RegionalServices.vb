@@ -460,35 +460,35 @@ Partial Public Class TortaRix
 
         Select Case FSE_RegioneID
             Case "SI"
-                Dim TestCancellazioneMetadatiRichiesta As New FSE_CancMetadati.CancellazioneMetadatiRichiesta
-                Dim TestReference2 As New FSE_CancMetadati.CancellazioneMetadatiRicevuta
+                Dim richiestaCancellazione As New FSE_CancMetadati.CancellazioneMetadatiRichiesta
+                Dim ricevuta As New FSE_CancMetadati.CancellazioneMetadatiRicevuta
 
 
-                Dim TestEndPoint As New EndpointAddress(Me.m_SR_Endpoint)
+                Dim serviceAddress As New EndpointAddress(Me.m_SR_Endpoint)
 
                 System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls12
 
                 'Creiamo la classe wcf-
-                Dim TSWcf As FSE_CancMetadati.cancellazioneMetadatiPTClient
+                Dim wcfClient As FSE_CancMetadati.cancellazioneMetadatiPTClient
 
                 ' Mode 1 authenticates with pdfCert over transport TLS, set both as the WCF
                 ' client certificate and on the behavior. Other modes pass user name and password
                 ' to the behavior instead.
                 If Me.m_FSE_TsAuthMode = 1 Then
 
-                    Dim TestBinding As New BasicHttpsBinding
+                    Dim binding As New BasicHttpsBinding
 
-                    TestBinding.MessageEncoding = WSMessageEncoding.Mtom
-                    TestBinding.Security.Mode = BasicHttpsSecurityMode.Transport
-                    TestBinding.Security.Transport.ClientCredentialType = HttpClientCredentialType.Certificate
+                    binding.MessageEncoding = WSMessageEncoding.Mtom
+                    binding.Security.Mode = BasicHttpsSecurityMode.Transport
+                    binding.Security.Transport.ClientCredentialType = HttpClientCredentialType.Certificate
 
-                    TSWcf = New FSE_CancMetadati.cancellazioneMetadatiPTClient(TestBinding, TestEndPoint)
+                    wcfClient = New FSE_CancMetadati.cancellazioneMetadatiPTClient(binding, serviceAddress)
 
-                    TSWcf.ClientCredentials.ClientCertificate.Certificate = pdfCert
+                    wcfClient.ClientCredentials.ClientCertificate.Certificate = pdfCert
 
-                    SR_BasAuth = New BasicAuthenticationBehavior("", "", pdfCert)
+                    m_FSE_BasicAuthBehavior = New BasicAuthenticationBehavior("", "", pdfCert)
 
-                    TSWcf.Endpoint.Behaviors.Add(SR_BasAuth)
+                    wcfClient.Endpoint.Behaviors.Add(m_FSE_BasicAuthBehavior)
 
                     ' Assertions are switched off only in certificate mode. The other branch
                     ' leaves the flag as it was.
@@ -498,23 +498,23 @@ Partial Public Class TortaRix
 
                     ' BasicHttpsBinding defaults to transport security with no client credential,
                     ' so authentication here comes only from the behavior.
-                    Dim TestBinding As New BasicHttpsBinding
+                    Dim binding As New BasicHttpsBinding
 
-                    TestBinding.MessageEncoding = WSMessageEncoding.Mtom
+                    binding.MessageEncoding = WSMessageEncoding.Mtom
 
-                    TSWcf = New FSE_CancMetadati.cancellazioneMetadatiPTClient(TestBinding, TestEndPoint)
+                    wcfClient = New FSE_CancMetadati.cancellazioneMetadatiPTClient(binding, serviceAddress)
 
-                    SR_BasAuth = New BasicAuthenticationBehavior(m_FSE_UserName, m_FSE_Password, Nothing)
+                    m_FSE_BasicAuthBehavior = New BasicAuthenticationBehavior(m_FSE_UserName, m_FSE_Password, Nothing)
 
 
                     System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls12
 
-                    TSWcf.Endpoint.Behaviors.Add(SR_BasAuth)
+                    wcfClient.Endpoint.Behaviors.Add(m_FSE_BasicAuthBehavior)
 
                 End If
 
 
-                With TestCancellazioneMetadatiRichiesta
+                With richiestaCancellazione
                     Try
                         .IdentificativoUtente = Me.m_FSE_IdentificativoUtente
                         .pinCode = Me.m_FSE_pinCode
@@ -538,7 +538,7 @@ Partial Public Class TortaRix
                         System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls12
                         ' Any failure is recorded with ex.ToString, which includes the stack
                         ' trace.
-                        TestReference2 = TSWcf.cancellazioneMetadati(TestCancellazioneMetadatiRichiesta)
+                        ricevuta = wcfClient.cancellazioneMetadati(richiestaCancellazione)
                     Catch ex As Exception
                         FSE_SendError = True
                         FSE_SendErrorDes = "Errore su invio richiesta: " + ex.ToString + vbLf
@@ -551,8 +551,8 @@ Partial Public Class TortaRix
                     Me.m_FSE_XmlRequest = ""
                     Me.m_FSE_XmlResponse = ""
                     Try
-                        Me.m_FSE_XmlRequest = SR_BasAuth.LastRequestXML
-                        Me.m_FSE_XmlResponse = SR_BasAuth.LastResponseXML
+                        Me.m_FSE_XmlRequest = m_FSE_BasicAuthBehavior.LastRequestXML
+                        Me.m_FSE_XmlResponse = m_FSE_BasicAuthBehavior.LastResponseXML
                     Catch ex As Exception
 
                     End Try
@@ -575,56 +575,56 @@ Partial Public Class TortaRix
 
         Select Case FSE_RegioneID
             Case "SI"
-                Dim TestRicercaDocumentiRichiesta As New FSE_RicercaDocumenti.RicercaDocumentiRichiesta
-                Dim TestReference2 As New FSE_RicercaDocumenti.RicercaDocumentiRicevuta
+                Dim richiestaRicerca As New FSE_RicercaDocumenti.RicercaDocumentiRichiesta
+                Dim ricevuta As New FSE_RicercaDocumenti.RicercaDocumentiRicevuta
 
 
-                Dim TestEndPoint As New EndpointAddress(Me.m_SR_Endpoint)
+                Dim serviceAddress As New EndpointAddress(Me.m_SR_Endpoint)
 
                 System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls12
 
                 'Creiamo la classe wcf-
-                Dim TSWcf As FSE_RicercaDocumenti.ricercaDocumentiPTClient
+                Dim wcfClient As FSE_RicercaDocumenti.ricercaDocumentiPTClient
 
                 ' Same authentication choice as FSE_DeleteDoc: a certificate for mode 1, user name
                 ' and password otherwise.
                 If Me.m_FSE_TsAuthMode = 1 Then
 
-                    Dim TestBinding As New BasicHttpsBinding
+                    Dim binding As New BasicHttpsBinding
 
-                    TestBinding.MessageEncoding = WSMessageEncoding.Mtom
-                    TestBinding.Security.Mode = BasicHttpsSecurityMode.Transport
-                    TestBinding.Security.Transport.ClientCredentialType = HttpClientCredentialType.Certificate
+                    binding.MessageEncoding = WSMessageEncoding.Mtom
+                    binding.Security.Mode = BasicHttpsSecurityMode.Transport
+                    binding.Security.Transport.ClientCredentialType = HttpClientCredentialType.Certificate
 
-                    TSWcf = New FSE_RicercaDocumenti.ricercaDocumentiPTClient(TestBinding, TestEndPoint)
+                    wcfClient = New FSE_RicercaDocumenti.ricercaDocumentiPTClient(binding, serviceAddress)
 
-                    TSWcf.ClientCredentials.ClientCertificate.Certificate = pdfCert
+                    wcfClient.ClientCredentials.ClientCertificate.Certificate = pdfCert
 
-                    SR_BasAuth = New BasicAuthenticationBehavior("", "", pdfCert)
+                    m_FSE_BasicAuthBehavior = New BasicAuthenticationBehavior("", "", pdfCert)
 
-                    TSWcf.Endpoint.Behaviors.Add(SR_BasAuth)
+                    wcfClient.Endpoint.Behaviors.Add(m_FSE_BasicAuthBehavior)
 
                     Me.m_FSE_datiAssertion.addAssertions = False
 
                 Else
 
-                    Dim TestBinding As New BasicHttpsBinding
+                    Dim binding As New BasicHttpsBinding
 
-                    TestBinding.MessageEncoding = WSMessageEncoding.Mtom
+                    binding.MessageEncoding = WSMessageEncoding.Mtom
 
-                    TSWcf = New FSE_RicercaDocumenti.ricercaDocumentiPTClient(TestBinding, TestEndPoint)
+                    wcfClient = New FSE_RicercaDocumenti.ricercaDocumentiPTClient(binding, serviceAddress)
 
-                    SR_BasAuth = New BasicAuthenticationBehavior(m_FSE_UserName, m_FSE_Password, Nothing)
+                    m_FSE_BasicAuthBehavior = New BasicAuthenticationBehavior(m_FSE_UserName, m_FSE_Password, Nothing)
 
 
                     System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls12
 
-                    TSWcf.Endpoint.Behaviors.Add(SR_BasAuth)
+                    wcfClient.Endpoint.Behaviors.Add(m_FSE_BasicAuthBehavior)
 
                 End If
 
 
-                With TestRicercaDocumentiRichiesta
+                With richiestaRicerca
                     Try
                         .IdentificativoUtente = Me.m_FSE_IdentificativoUtente
                         .pinCode = Me.m_FSE_pinCode
@@ -646,7 +646,7 @@ Partial Public Class TortaRix
 
                         ServicePointManager.ServerCertificateValidationCallback = AddressOf ValidaCertificatoServer
                         System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls12
-                        TestReference2 = TSWcf.ricercaDocumenti(TestRicercaDocumentiRichiesta)
+                        ricevuta = wcfClient.ricercaDocumenti(richiestaRicerca)
                     Catch ex As Exception
                         FSE_SendError = True
                         FSE_SendErrorDes = "Errore su invio richiesta: " + ex.ToString + vbLf
@@ -657,8 +657,8 @@ Partial Public Class TortaRix
                     Me.m_FSE_XmlRequest = ""
                     Me.m_FSE_XmlResponse = ""
                     Try
-                        Me.m_FSE_XmlRequest = SR_BasAuth.LastRequestXML
-                        Me.m_FSE_XmlResponse = SR_BasAuth.LastResponseXML
+                        Me.m_FSE_XmlRequest = m_FSE_BasicAuthBehavior.LastRequestXML
+                        Me.m_FSE_XmlResponse = m_FSE_BasicAuthBehavior.LastResponseXML
                     Catch ex As Exception
 
                     End Try

@@ -42,14 +42,14 @@ Partial Public Class TortaRix
     ''' FSE ________________________________________________________________FSE
     ''' =========================================================================
 
-    Dim FSE_Richiesta, FSE_Ricevuta, SR_BasAuth
+    Dim FSE_Richiesta, FSE_Ricevuta, m_FSE_BasicAuthBehavior
 
     Dim SecurityInterceptor
     Dim MyDoc As XDSbDocument
     Dim MyDocSet
 
     Dim m_cda_AuthorRole, m_cda_DateTime, m_cda_AuthorDateTime As String
-    Dim m_cda_custodian, m_cda_custodianStreetName, m_cda_custodianCity As String, m_cda_custodianCountry As Object, m_cda_custodianPostalcCode, m_cda_custodianPIVA As String
+    Dim m_cda_custodian, m_cda_custodianStreetName, m_cda_custodianCity As String, m_cda_custodianCountry As Object, m_cda_custodianPostalCode, m_cda_custodianPIVA As String
     Dim m_cda_Regione, m_cda_CodSSA, m_cda_CodSTS11, m_cda_confidentialityCode, m_cda_confidentialityDisplay As String
     Dim relatedDocument_Ext, relatedDocument_AssAuthName, componentOf_TimeLow, componentOf_TimeHigh, m_rootId, m_rootAuthorityName As String
 
@@ -230,7 +230,6 @@ Partial Public Class TortaRix
 
         'Impostazioni
         Dim jwtAuthorization As String = "Bearer " & jwtBearer
-        Dim jwtSign As String = jwtSignature
 
         'Aggiunto Tls1.2
         ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
@@ -247,7 +246,7 @@ Partial Public Class TortaRix
         Dim cert As New X509Certificate2(p12FilePath, p12Password)
         request.ClientCertificates.Add(cert)
         request.Headers.Add("Authorization", jwtAuthorization)
-        request.Headers.Add("FSE-JWT-Signature", jwtSign)
+        request.Headers.Add("FSE-JWT-Signature", jwtSignature)
         request.Accept = json_Type
 
         Try
@@ -296,7 +295,6 @@ Partial Public Class TortaRix
 
         'Impostazioni
         Dim jwtAuthorization As String = "Bearer " & jwtBearer
-        Dim jwtSign As String = jwtSignature
         Dim json_Type As String = "application/json"
         Dim form_Type As String = "multipart/form-data"
 
@@ -322,7 +320,7 @@ Partial Public Class TortaRix
         Dim cert As New X509Certificate2(p12FilePath, p12Password)
         request.ClientCertificates.Add(cert)
         request.Headers.Add("Authorization", jwtAuthorization)
-        request.Headers.Add("FSE-JWT-Signature", jwtSign)
+        request.Headers.Add("FSE-JWT-Signature", jwtSignature)
         request.Accept = json_Type
 
         Dim requestPayload As New StringBuilder
@@ -386,22 +384,22 @@ Partial Public Class TortaRix
         End If
 
         Try
-            Using responseStream As HttpWebResponse = request.GetResponse
-                Dim sr As StreamReader = New StreamReader(responseStream.GetResponseStream)
-                Dim myquote As String = sr.ReadToEnd
+            Using response As HttpWebResponse = request.GetResponse
+                Dim sr As StreamReader = New StreamReader(response.GetResponseStream)
+                Dim responseBody As String = sr.ReadToEnd
                 If m_FSE_RichiestaHttpType <> "V" Then
-                    FSE_ResponseText = myquote
+                    FSE_ResponseText = responseBody
                 Else
-                    FSE_ResponseText = (myquote = "")
+                    FSE_ResponseText = (responseBody = "")
                 End If
-                Dim obj_jsonResponse As OKResponse = JsonConvert.DeserializeObject(Of OKResponse)(myquote)
+                Dim obj_jsonResponse As OKResponse = JsonConvert.DeserializeObject(Of OKResponse)(responseBody)
                 FSE_TraceId = obj_jsonResponse.traceID
                 FSE_SpanId = obj_jsonResponse.spanId
                 FSE_WorkFlowId = obj_jsonResponse.workflowInstanceId
                 FSE_Warnig = obj_jsonResponse.warning
 
                 sr.Close()
-                responseStream.Close()
+                response.Close()
             End Using
         Catch ex As WebException
             FSE_SendError = True
@@ -409,14 +407,14 @@ Partial Public Class TortaRix
 
             Dim httpResponse As HttpWebResponse = CType(ex.Response, HttpWebResponse)
             If Not httpResponse Is Nothing Then
-                Dim myquote As String
+                Dim responseBody As String
                 Using body As Stream = httpResponse.GetResponseStream
                     Using sr As New StreamReader(body)
-                        myquote = sr.ReadToEnd
+                        responseBody = sr.ReadToEnd
                     End Using
 
                     Try
-                        Dim obj_jsonProblem As ProblemDetails = JsonConvert.DeserializeObject(Of ProblemDetails)(myquote)
+                        Dim obj_jsonProblem As ProblemDetails = JsonConvert.DeserializeObject(Of ProblemDetails)(responseBody)
 
                         FSE_TraceId = obj_jsonProblem.traceID
                         FSE_SpanId = obj_jsonProblem.spanId
@@ -424,7 +422,7 @@ Partial Public Class TortaRix
 
                         FSE_Problem = "Type: " & obj_jsonProblem.Type.ToString & vbNewLine & "Status: " & obj_jsonProblem.Status.ToString & vbNewLine & "Title: " & obj_jsonProblem.Title & vbNewLine & "Detail: " & obj_jsonProblem.Detail & vbNewLine & "Govway_id: " & obj_jsonProblem.Govway_id
                     Catch
-                        FSE_Problem = myquote
+                        FSE_Problem = responseBody
                     End Try
                 End Using
 
