@@ -34,7 +34,7 @@ Partial Public Class TortaRix
 
 
         ' InStr and Mid count from 1, so the scan starts at the first character.
-        Dim x As Integer = 1
+        Dim pos As Integer = 1
         ' m_DatePrelievi is a class member that keeps values between calls. It is cleared first so
         ' dates from a previously built section do not appear in this one. The collection-date
         ' entryRelationships below are produced from this list, so it must be filled before the
@@ -44,14 +44,14 @@ Partial Public Class TortaRix
         ' DatePrelievi ends with a comma. For example, "202101010800,202101020900," yields two
         ' dates, but "202101010800,202101020900" yields just the first. An empty DatePrelievi adds
         ' nothing, and the loop never runs.
-        While InStr(x, secId(0).DatePrelievi, ",") <> 0
-            ' The length is the distance from x to the next comma, so the comma itself is not
+        While InStr(pos, secId(0).DatePrelievi, ",") <> 0
+            ' The length is the distance from pos to the next comma, so the comma itself is not
             ' stored.
-            m_DatePrelievi.Add(Mid(secId(0).DatePrelievi, x, InStr(x, secId(0).DatePrelievi, ",") - x))
-            ' The position moves past the segment just added plus its comma. For "a,bb," x goes 1
-            ' → 3 → 6. An empty segment between two commas adds an empty string and moves x by 1,
+            m_DatePrelievi.Add(Mid(secId(0).DatePrelievi, pos, InStr(pos, secId(0).DatePrelievi, ",") - pos))
+            ' The position moves past the segment just added plus its comma. For "a,bb," pos goes 1
+            ' → 3 → 6. An empty segment between two commas adds an empty string and moves pos by 1,
             ' and it still produces an effectiveTime with an empty value.
-            x += Len(m_DatePrelievi.Item(m_DatePrelievi.Count - 1)) + 1
+            pos += Len(m_DatePrelievi.Item(m_DatePrelievi.Count - 1)) + 1
         End While
 
         Return <component>
@@ -89,9 +89,9 @@ Partial Public Class TortaRix
                                    <%= cda2_narrativeHeader(secId) %>
                                </thead>
                                <tbody>
-                                   <%= From colDett In secId
-                                       Where colDett.renderLine = ""
-                                       Select cda2_narrativeRow(colDett)
+                                   <%= From esame In secId
+                                       Where esame.renderLine = ""
+                                       Select cda2_narrativeRow(esame)
                                    %>
                                </tbody>
                            </table>
@@ -147,12 +147,12 @@ Partial Public Class TortaRix
                                                   </specimenRole>
                                               </specimen>
                                 )%>
-                               <%= (From DtPr In m_DatePrelievi
+                               <%= (From dataPrelievo In m_DatePrelievi
                                     Select <entryRelationship typeCode="COMP">
                                                <observation moodCode="EVN" classCode="OBS">
                                                    <code code="33882-2" codeSystem="2.16.840.1.113883.6.1"
                                                          codeSystemName="LOINC" displayName="Data di raccolta"/>
-                                                   <effectiveTime value=<%= DtPr %>/>
+                                                   <effectiveTime value=<%= dataPrelievo %>/>
                                                </observation>
                                            </entryRelationship>
                                     ) %>
@@ -255,14 +255,14 @@ Partial Public Class TortaRix
                                                                           </specimenRole>
                                                                       </specimen>
                                                         )%>
-                                                       <%= From colDett In secId
-                                                           Where colDett.renderLine = ""
-                                                           Select <component><%= cda2_Observation(colDett) %></component>
+                                                       <%= From esame In secId
+                                                           Where esame.renderLine = ""
+                                                           Select <component><%= cda2_Observation(esame) %></component>
                                                        %>
                                                    </organizer>,
-                                                  (From colDett In secId
-                                                  Where colDett.renderLine = ""
-                                                  Select cda2_Observation(colDett))
+                                                  (From esame In secId
+                                                  Where esame.renderLine = ""
+                                                  Select cda2_Observation(esame))
                                                )%>
                                           </entryRelationship>
                                  )%>
@@ -279,19 +279,19 @@ Partial Public Class TortaRix
         Return cda_narrativeHeader(secId)
     End Function
 
-    Private Function cda2_narrativeRow(ByVal colDett As cdaEsame) As XElement
-        Return cda_narrative(colDett)
+    Private Function cda2_narrativeRow(ByVal esame As cdaEsame) As XElement
+        Return cda_narrative(esame)
     End Function
 
     ''' <summary>
     ''' The observation of one exam with the cda2_ code: the lab's code plus its LOINC translation.
     ''' </summary>
-    Private Function cda2_Observation(ByVal colDett As cdaEsame) As XElement
-        Return cda_observation(colDett,
-                   <code code=<%= colDett.observationCode %> codeSystemName="Codifica Interna Laboratorio" displayName=<%= colDett.observationCodeDisplay %>>
-                       <%= If(colDett.observationCodeLoinc = "", Nothing,
-                              <translation code=<%= colDett.observationCodeLoinc %> codeSystem="2.16.840.1.113883.6.1" codeSystemName="LOINC"
-                                  displayName=<%= colDett.observationCodeDisplay %>/>) %>
+    Private Function cda2_Observation(ByVal esame As cdaEsame) As XElement
+        Return cda_observation(esame,
+                   <code code=<%= esame.observationCode %> codeSystemName="Codifica Interna Laboratorio" displayName=<%= esame.observationCodeDisplay %>>
+                       <%= If(esame.observationCodeLoinc = "", Nothing,
+                              <translation code=<%= esame.observationCodeLoinc %> codeSystem="2.16.840.1.113883.6.1" codeSystemName="LOINC"
+                                  displayName=<%= esame.observationCodeDisplay %>/>) %>
                    </code>)
     End Function
 

@@ -32,7 +32,7 @@ Partial Public Class TortaRix
     ''' element, it stores the confidentiality display text in m_cda_confidentialityDisplay, so that
     ''' field reflects the last call.
     ''' </summary>
-    Private Function cda2_headers(todayTime As String, confidentialityCode As String) As XElement
+    Private Function cda2_headers(effectiveTime As String, confidentialityCode As String) As XElement
         m_cda_confidentialityDisplay = "Normal"
         ' Only the exact code "V" changes the display text. In VB a Nothing string compares equal
         ' to "", so a missing code gives "Normal" and does not throw.
@@ -53,31 +53,31 @@ Partial Public Class TortaRix
             setId = "2.16.840.1.113883.2.9.2." & m_cda_Regione & ".4.4"
             lang_code = "It-IT"
         End If
-        Dim XMLres As XElement
+        Dim clinicalDocument As XElement
 
-        XMLres = New XElement(XName.Get("ClinicalDocument", "urn:hl7-org:v3"))
+        clinicalDocument = New XElement(XName.Get("ClinicalDocument", "urn:hl7-org:v3"))
         ' This declares the default namespace and must equal the root element's own namespace. A
         ' different value conflicts with the element's namespace when the document is saved.
-        XMLres.Add(New XAttribute(XName.Get("xmlns", ""), "urn:hl7-org:v3"))
-        XMLres.Add(New XAttribute(XName.Get("mif", "http://www.w3.org/2000/xmlns/"), "urn:hl7-org:v3/mif"))
+        clinicalDocument.Add(New XAttribute(XName.Get("xmlns", ""), "urn:hl7-org:v3"))
+        clinicalDocument.Add(New XAttribute(XName.Get("mif", "http://www.w3.org/2000/xmlns/"), "urn:hl7-org:v3/mif"))
         ' Declares the xsi prefix so that schemaLocation on the next line is written as
         ' xsi:schemaLocation.
-        XMLres.Add(New XAttribute(XName.Get("xsi", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema-instance"))
+        clinicalDocument.Add(New XAttribute(XName.Get("xsi", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema-instance"))
         ' The order of these Add calls is the order of the header elements in the output, and the
         ' CDA schema fixes that sequence. Insert new elements in position, not at the end.
-        XMLres.Add(New XAttribute(XName.Get("schemaLocation", "http://www.w3.org/2001/XMLSchema-instance"), "urn:hl7-org:v3 CDA.xsd"))
+        clinicalDocument.Add(New XAttribute(XName.Get("schemaLocation", "http://www.w3.org/2001/XMLSchema-instance"), "urn:hl7-org:v3 CDA.xsd"))
 
         ' .INT.CDA2 header
 
-        XMLres.Add(New XElement(XName.Get("realmCode", "urn:hl7-org:v3"), New XAttribute(XName.Get("code", ""), "IT")))
+        clinicalDocument.Add(New XElement(XName.Get("realmCode", "urn:hl7-org:v3"), New XAttribute(XName.Get("code", ""), "IT")))
 
-        XMLres.Add(New XElement(XName.Get("typeId", "urn:hl7-org:v3"), New XAttribute(XName.Get("root", ""), "2.16.840.1.113883.1.3"), New XAttribute(XName.Get("extension", ""), "POCD_HD000040")))
+        clinicalDocument.Add(New XElement(XName.Get("typeId", "urn:hl7-org:v3"), New XAttribute(XName.Get("root", ""), "2.16.840.1.113883.1.3"), New XAttribute(XName.Get("extension", ""), "POCD_HD000040")))
 
-        XMLres.Add(New XElement(XName.Get("templateId", "urn:hl7-org:v3"), New XAttribute(XName.Get("root", ""), "2.16.840.1.113883.2.9.10.1.1"), New XAttribute(XName.Get("extension", ""), "1.1")))
+        clinicalDocument.Add(New XElement(XName.Get("templateId", "urn:hl7-org:v3"), New XAttribute(XName.Get("root", ""), "2.16.840.1.113883.2.9.10.1.1"), New XAttribute(XName.Get("extension", ""), "1.1")))
 
         ' XContainer.Add ignores Nothing, so outside custodian "80" this regional templateId is
         ' simply left out rather than written empty.
-        XMLres.Add(If(m_cda_custodian <> "80",
+        clinicalDocument.Add(If(m_cda_custodian <> "80",
         Nothing,
         New XElement(XName.Get("templateId", "urn:hl7-org:v3"),
                 New XAttribute(XName.Get("root", ""), "2.16.840.1.113883.2.9.2.80.3.1.10.1"),
@@ -85,11 +85,11 @@ Partial Public Class TortaRix
 
         ' id and setId share m_rootId as their extension. When it is Nothing, both are written
         ' without an extension attribute.
-        XMLres.Add(New XElement(XName.Get("id", "urn:hl7-org:v3"), New XAttribute(XName.Get("root", ""), id_code), If(m_rootId Is Nothing, Nothing, New XAttribute(XName.Get("extension", ""), m_rootId))))
+        clinicalDocument.Add(New XElement(XName.Get("id", "urn:hl7-org:v3"), New XAttribute(XName.Get("root", ""), id_code), If(m_rootId Is Nothing, Nothing, New XAttribute(XName.Get("extension", ""), m_rootId))))
 
         ' Both branches emit the same LOINC code. Only custodian "80" adds the regional
         ' translation with its priority qualifier.
-        XMLres.Add(If(m_cda_custodian <> "80",
+        clinicalDocument.Add(If(m_cda_custodian <> "80",
         New XElement(XName.Get("code", "urn:hl7-org:v3"), New XAttribute(XName.Get("code", ""), "11502-2"),
                                             New XAttribute(XName.Get("codeSystem", ""), "2.16.840.1.113883.6.1"),
                                             New XAttribute(XName.Get("codeSystemName", ""), "LOINC"), New XAttribute(XName.Get("displayName", ""), "Referto di Laboratorio")),
@@ -112,14 +112,14 @@ Partial Public Class TortaRix
                                                                                                 New XAttribute(XName.Get("codeSystemName", ""), "SOLE"),
                                                                                                 New XAttribute(XName.Get("displayName", ""), "Priorita Normale")))))))
 
-        XMLres.Add(New XElement(XName.Get("title", "urn:hl7-org:v3"), "Referto di Laboratorio"))
+        clinicalDocument.Add(New XElement(XName.Get("title", "urn:hl7-org:v3"), "Referto di Laboratorio"))
 
         ' A Nothing time leaves effectiveTime as an empty element with no value attribute.
-        XMLres.Add(New XElement(XName.Get("effectiveTime", "urn:hl7-org:v3"), If(todayTime Is Nothing, Nothing, New XAttribute(XName.Get("value", ""), todayTime))))
+        clinicalDocument.Add(New XElement(XName.Get("effectiveTime", "urn:hl7-org:v3"), If(effectiveTime Is Nothing, Nothing, New XAttribute(XName.Get("value", ""), effectiveTime))))
 
         ' displayName comes from the field set at the top of this function, so that assignment
         ' must run before this line.
-        XMLres.Add(New XElement(XName.Get("confidentialityCode", "urn:hl7-org:v3"), If(confidentialityCode Is Nothing, Nothing, New XAttribute(XName.Get("code", ""), confidentialityCode)), New XAttribute(XName.Get("codeSystem", ""), "2.16.840.1.113883.5.25"), New XAttribute(XName.Get("codeSystemName", ""), "HL7 Confidentiality"),
+        clinicalDocument.Add(New XElement(XName.Get("confidentialityCode", "urn:hl7-org:v3"), If(confidentialityCode Is Nothing, Nothing, New XAttribute(XName.Get("code", ""), confidentialityCode)), New XAttribute(XName.Get("codeSystem", ""), "2.16.840.1.113883.5.25"), New XAttribute(XName.Get("codeSystemName", ""), "HL7 Confidentiality"),
                 New XAttribute(XName.Get("displayName", ""), m_cda_confidentialityDisplay),
                                     If(m_cda_custodian <> "80",
                                         Nothing,
@@ -129,21 +129,21 @@ Partial Public Class TortaRix
                                                                                     New XAttribute(XName.Get("displayName", ""), "Accesso Normale")))))
 
         ' .INT.Inf. del paziente
-        XMLres.Add(New XElement(XName.Get("languageCode", "urn:hl7-org:v3"), New XAttribute(XName.Get("code", ""), lang_code)))
+        clinicalDocument.Add(New XElement(XName.Get("languageCode", "urn:hl7-org:v3"), New XAttribute(XName.Get("code", ""), lang_code)))
         ' For custodian "80", setId.root equals id.root because setId was assigned from id_code.
-        XMLres.Add(New XElement(XName.Get("setId", "urn:hl7-org:v3"), New XAttribute(XName.Get("root", ""), setId), If(m_rootId Is Nothing, Nothing, New XAttribute(XName.Get("extension", ""), m_rootId)), If(m_rootAuthorityName Is Nothing, Nothing, New XAttribute(XName.Get("assigningAuthorityName", ""), m_rootAuthorityName))))
+        clinicalDocument.Add(New XElement(XName.Get("setId", "urn:hl7-org:v3"), New XAttribute(XName.Get("root", ""), setId), If(m_rootId Is Nothing, Nothing, New XAttribute(XName.Get("extension", ""), m_rootId)), If(m_rootAuthorityName Is Nothing, Nothing, New XAttribute(XName.Get("assigningAuthorityName", ""), m_rootAuthorityName))))
         ' This layout always writes version "1". cda_headers writes "2", so the two layouts can be
         ' told apart by this value.
-        XMLres.Add(New XElement(XName.Get("versionNumber", "urn:hl7-org:v3"), New XAttribute(XName.Get("value", ""), "1")))
+        clinicalDocument.Add(New XElement(XName.Get("versionNumber", "urn:hl7-org:v3"), New XAttribute(XName.Get("value", ""), "1")))
 
-        Return XMLres
+        Return clinicalDocument
     End Function
 
     ''' <summary>
     ''' Second header layout. Unlike cda2_headers, it branches on m_cda_Regione, uses
     ''' m_cda_custodian inside the id root, and adds codeSystemVersion to the code element.
     ''' </summary>
-    Private Function cda_headers(todayTime As String, confidentialityCode As String) As XElement
+    Private Function cda_headers(effectiveTime As String, confidentialityCode As String) As XElement
         Dim id_code As String
         Dim lang_code As String
 
@@ -161,33 +161,33 @@ Partial Public Class TortaRix
             setId = "2.16.840.1.113883.2.9.2.50120.4.4"
             lang_code = "ita-IT"
         End If
-        Dim XMLres As XElement
-        XMLres = New XElement(XName.Get("ClinicalDocument", "urn:hl7-org:v3"))
-        XMLres.Add(New XAttribute(XName.Get("xmlns", ""), "urn:hl7-org:v3"))
-        XMLres.Add(New XAttribute(XName.Get("mif", "http://www.w3.org/2000/xmlns/"), "urn:hl7-org:v3/mif"))
-        XMLres.Add(New XAttribute(XName.Get("xsi", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema-instance"))
-        XMLres.Add(New XAttribute(XName.Get("schemaLocation", "http://www.w3.org/2001/XMLSchema-instance"), "urn:hl7-org:v3 CDA.xsd"))
+        Dim clinicalDocument As XElement
+        clinicalDocument = New XElement(XName.Get("ClinicalDocument", "urn:hl7-org:v3"))
+        clinicalDocument.Add(New XAttribute(XName.Get("xmlns", ""), "urn:hl7-org:v3"))
+        clinicalDocument.Add(New XAttribute(XName.Get("mif", "http://www.w3.org/2000/xmlns/"), "urn:hl7-org:v3/mif"))
+        clinicalDocument.Add(New XAttribute(XName.Get("xsi", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema-instance"))
+        clinicalDocument.Add(New XAttribute(XName.Get("schemaLocation", "http://www.w3.org/2001/XMLSchema-instance"), "urn:hl7-org:v3 CDA.xsd"))
 
         ' .INT.CDA2 header
 
-        XMLres.Add(New XElement(XName.Get("realmCode", "urn:hl7-org:v3"), New XAttribute(XName.Get("code", ""), "IT")))
+        clinicalDocument.Add(New XElement(XName.Get("realmCode", "urn:hl7-org:v3"), New XAttribute(XName.Get("code", ""), "IT")))
 
-        XMLres.Add(New XElement(XName.Get("typeId", "urn:hl7-org:v3"), New XAttribute(XName.Get("root", ""), "2.16.840.1.113883.1.3"), New XAttribute(XName.Get("extension", ""), "POCD_HD000040")))
+        clinicalDocument.Add(New XElement(XName.Get("typeId", "urn:hl7-org:v3"), New XAttribute(XName.Get("root", ""), "2.16.840.1.113883.1.3"), New XAttribute(XName.Get("extension", ""), "POCD_HD000040")))
 
-        XMLres.Add(New XElement(XName.Get("templateId", "urn:hl7-org:v3"), New XAttribute(XName.Get("root", ""), "2.16.840.1.113883.2.9.10.1.1"), New XAttribute(XName.Get("extension", ""), "1.1")))
+        clinicalDocument.Add(New XElement(XName.Get("templateId", "urn:hl7-org:v3"), New XAttribute(XName.Get("root", ""), "2.16.840.1.113883.2.9.10.1.1"), New XAttribute(XName.Get("extension", ""), "1.1")))
 
-        XMLres.Add(If(m_cda_Regione <> "80",
+        clinicalDocument.Add(If(m_cda_Regione <> "80",
         Nothing,
         New XElement(XName.Get("templateId", "urn:hl7-org:v3"),
                 New XAttribute(XName.Get("root", ""), "2.16.840.1.113883.2.9.2.80.3.1.10.1"),
                 New XAttribute(XName.Get("extension", ""), "2018.05"))))
 
 
-        XMLres.Add(New XElement(XName.Get("id", "urn:hl7-org:v3"), New XAttribute(XName.Get("root", ""), id_code), If(m_rootId Is Nothing, Nothing, New XAttribute(XName.Get("extension", ""), m_rootId))))
+        clinicalDocument.Add(New XElement(XName.Get("id", "urn:hl7-org:v3"), New XAttribute(XName.Get("root", ""), id_code), If(m_rootId Is Nothing, Nothing, New XAttribute(XName.Get("extension", ""), m_rootId))))
 
         ' The same code element as in cda2_headers, plus codeSystemVersion "2.19" in both
         ' branches.
-        XMLres.Add(If(m_cda_Regione <> "80",
+        clinicalDocument.Add(If(m_cda_Regione <> "80",
         New XElement(XName.Get("code", "urn:hl7-org:v3"), New XAttribute(XName.Get("code", ""), "11502-2"),
                                             New XAttribute(XName.Get("codeSystem", ""), "2.16.840.1.113883.6.1"),
                                             New XAttribute(XName.Get("codeSystemName", ""), "LOINC"),
@@ -213,13 +213,13 @@ Partial Public Class TortaRix
                                                                                                 New XAttribute(XName.Get("codeSystemName", ""), "SOLE"),
                                                                                                 New XAttribute(XName.Get("displayName", ""), "Priorita Normale")))))))
 
-        XMLres.Add(New XElement(XName.Get("title", "urn:hl7-org:v3"), "Referto di Laboratorio"))
+        clinicalDocument.Add(New XElement(XName.Get("title", "urn:hl7-org:v3"), "Referto di Laboratorio"))
 
-        XMLres.Add(New XElement(XName.Get("effectiveTime", "urn:hl7-org:v3"), If(todayTime Is Nothing, Nothing, New XAttribute(XName.Get("value", ""), todayTime))))
+        clinicalDocument.Add(New XElement(XName.Get("effectiveTime", "urn:hl7-org:v3"), If(effectiveTime Is Nothing, Nothing, New XAttribute(XName.Get("value", ""), effectiveTime))))
 
         ' Here displayName is always "Normal", whatever confidentialityCode is passed. This layout
         ' also never reads or writes m_cda_confidentialityDisplay.
-        XMLres.Add(New XElement(XName.Get("confidentialityCode", "urn:hl7-org:v3"), If(confidentialityCode Is Nothing, Nothing, New XAttribute(XName.Get("code", ""), confidentialityCode)), New XAttribute(XName.Get("codeSystem", ""), "2.16.840.1.113883.5.25"), New XAttribute(XName.Get("codeSystemName", ""), "HL7 Confidentiality"),
+        clinicalDocument.Add(New XElement(XName.Get("confidentialityCode", "urn:hl7-org:v3"), If(confidentialityCode Is Nothing, Nothing, New XAttribute(XName.Get("code", ""), confidentialityCode)), New XAttribute(XName.Get("codeSystem", ""), "2.16.840.1.113883.5.25"), New XAttribute(XName.Get("codeSystemName", ""), "HL7 Confidentiality"),
                 New XAttribute(XName.Get("displayName", ""), "Normal"),
                                     If(m_cda_Regione <> "80",
                                         Nothing,
@@ -229,11 +229,11 @@ Partial Public Class TortaRix
                                                                                     New XAttribute(XName.Get("displayName", ""), "Accesso Normale")))))
 
         ' .INT.Inf. del paziente
-        XMLres.Add(New XElement(XName.Get("languageCode", "urn:hl7-org:v3"), New XAttribute(XName.Get("code", ""), lang_code)))
-        XMLres.Add(New XElement(XName.Get("setId", "urn:hl7-org:v3"), New XAttribute(XName.Get("root", ""), setId), If(m_rootId Is Nothing, Nothing, New XAttribute(XName.Get("extension", ""), m_rootId)), If(m_rootAuthorityName Is Nothing, Nothing, New XAttribute(XName.Get("assigningAuthorityName", ""), m_rootAuthorityName))))
+        clinicalDocument.Add(New XElement(XName.Get("languageCode", "urn:hl7-org:v3"), New XAttribute(XName.Get("code", ""), lang_code)))
+        clinicalDocument.Add(New XElement(XName.Get("setId", "urn:hl7-org:v3"), New XAttribute(XName.Get("root", ""), setId), If(m_rootId Is Nothing, Nothing, New XAttribute(XName.Get("extension", ""), m_rootId)), If(m_rootAuthorityName Is Nothing, Nothing, New XAttribute(XName.Get("assigningAuthorityName", ""), m_rootAuthorityName))))
         ' Marks this layout as version "2" of the header.
-        XMLres.Add(New XElement(XName.Get("versionNumber", "urn:hl7-org:v3"), New XAttribute(XName.Get("value", ""), "2")))
-        Return XMLres
+        clinicalDocument.Add(New XElement(XName.Get("versionNumber", "urn:hl7-org:v3"), New XAttribute(XName.Get("value", ""), "2")))
+        Return clinicalDocument
     End Function
 
     ''' <summary>
@@ -310,10 +310,10 @@ Partial Public Class TortaRix
     ''' Object, so callers under Option Strict must cast the result back to XElement.
     ''' </summary>
     Public Function cda_esempioRenderMultimedia(filePath As String) As Object
-        Dim centeredParagraph As XElement
+        Dim component As XElement
 
-        centeredParagraph = New XElement(XName.Get("component", ""))
-        With centeredParagraph
+        component = New XElement(XName.Get("component", ""))
+        With component
             ' renderMultiMedia.referencedObject "MM1" must match observationMedia ID "MM1". If one
             ' is renamed without the other, the narrative no longer points at the image. The line
             ' feed and spaces after the sentence become part of the text node's mixed content. A
@@ -338,7 +338,7 @@ Partial Public Class TortaRix
                                                     If(filePath Is Nothing, Nothing, New XAttribute(XName.Get("value", ""), filePath))))))))
         End With
 
-        Return centeredParagraph
+        Return component
     End Function
 
     ''' <summary>

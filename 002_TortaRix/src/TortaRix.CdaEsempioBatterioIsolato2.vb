@@ -76,9 +76,9 @@ Partial Public Class TortaRix
         dummy.Add(New XAttribute("value", "200711301609"))
         organizer1.Add(dummy)
         '...specimen
-        Dim xsp1_1 As xElement
-        xsp1_1 = New xElement("specimen")
-        xsp1_1.Add(New XAttribute("typeCode", "SPC"))
+        Dim specimen1_1 As xElement
+        specimen1_1 = New xElement("specimen")
+        specimen1_1.Add(New XAttribute("typeCode", "SPC"))
         '...specimenRole
         specimenRole = New xElement("specimenRole")
         specimenRole.Add(New XAttribute("classCode", "SPEC"))
@@ -95,9 +95,9 @@ Partial Public Class TortaRix
         specimenPlayingEntity.Add(x)
         specimenRole.Add(specimenPlayingEntity)
         '...entityChoice
-        xsp1_1.Add(specimenRole)
+        specimen1_1.Add(specimenRole)
         '...participationAttributes 
-        organizer1.Add(xsp1_1)
+        organizer1.Add(specimen1_1)
 
         ' Observation isolamento 1: aerobiosi che ha identificato lo Staphylococcus aureus
         organizer1.Add(New XComment("Observation per Esame colturale in aerobiosi che ha identificato lo Staphylococcus aureus"))
@@ -221,31 +221,31 @@ Partial Public Class TortaRix
         '...observation
         componentObservationPanelAntibiotici = New xElement("component")
         componentObservationPanelAntibiotici.Add(New XAttribute("typeCode", "COMP"))
-        Dim observationPanelAntibiotici As xElement
-        ' The panel is an organizer of class BATTERY nested inside the CLUSTER organizer, whatever
-        ' the variable name says. Each antibiotic result becomes one of its components.
-        observationPanelAntibiotici = New xElement("organizer")
-        observationPanelAntibiotici.Add(New XAttribute("moodCode", "EVN"))
-        observationPanelAntibiotici.Add(New XAttribute("classCode", "BATTERY"))
+        Dim organizerPanelAntibiotici As xElement
+        ' The panel is an organizer of class BATTERY nested inside the CLUSTER organizer. Each
+        ' antibiotic result becomes one of its components.
+        organizerPanelAntibiotici = New xElement("organizer")
+        organizerPanelAntibiotici.Add(New XAttribute("moodCode", "EVN"))
+        organizerPanelAntibiotici.Add(New XAttribute("classCode", "BATTERY"))
         dummy = New xElement("code")
         dummy.Add(New XAttribute("code", "29576-6"))
         dummy.Add(New XAttribute("codeSystem", "2.16.840.1.113883.6.1"))
         dummy.Add(New XAttribute("codeSystemName", "LOINC"))
         dummy.Add(New XAttribute("displayName", "Suscettibilità batterica, panel"))
-        observationPanelAntibiotici.Add(dummy)
+        organizerPanelAntibiotici.Add(dummy)
         '...status code
         dummy = New xElement("statusCode")
         dummy.Add(New XAttribute("code", "completed"))
-        observationPanelAntibiotici.Add(dummy)
+        organizerPanelAntibiotici.Add(dummy)
 
         ' The comment is added before the observation, so it is written as the first child of this
         ' component.
         dummy = New xElement("component")
         dummy.Add(New xAttribute("typeCode", "COMP"))
         dummy.Add(New XComment("Observation per la prova di resistenza alla ""Penicillina g"" del batterio isolato Staphylococcus aureus"))
-        Dim componentPenicillinaG As New xElement("observation")
-        componentPenicillinaG.Add(New XAttribute("moodCode", "EVN"))
-        componentPenicillinaG.Add(New XAttribute("classCode", "OBS"))
+        Dim observationPenicillinaG As New xElement("observation")
+        observationPenicillinaG.Add(New XAttribute("moodCode", "EVN"))
+        observationPenicillinaG.Add(New XAttribute("classCode", "OBS"))
         ' Each antibiotic follows the same pattern: a component wrapper with typeCode COMP that
         ' holds one observation and is then added to the panel organizer.
         Dim x1 As New xElement("code")
@@ -253,16 +253,16 @@ Partial Public Class TortaRix
         x1.Add(New XAttribute("codeSystem", "2.16.840.1.113883.6.1"))
         x1.Add(New XAttribute("codeSystemName", "LOINC"))
         x1.Add(New XAttribute("displayName", "Penicillina G"))
-        componentPenicillinaG.Add(x1)
+        observationPenicillinaG.Add(x1)
         x1 = New xElement("statusCode")
         x1.Add(New xAttribute("code", "completed"))
-        componentPenicillinaG.Add(x1)
+        observationPenicillinaG.Add(x1)
         x1 = New xElement("value")
         ' ST marks the value as plain text, so the spaces around R are written as they are. Code
         ' that compares it with the interpretation code must trim it first.
         x1.Add(New xAttribute(XName.Get("type", "http://www.w3.org/2001/XMLSchema-instance"), "ST"))
         x1.Add(" R ")
-        componentPenicillinaG.Add(x1)
+        observationPenicillinaG.Add(x1)
         x1 = New xElement("interpretationCode")
         ' The interpretation code repeats the letter of the text value, so the two must be changed
         ' together.
@@ -270,39 +270,39 @@ Partial Public Class TortaRix
         x1.Add(New xAttribute("codeSystem", "2.16.840.1.113883.5.83"))
         x1.Add(New xAttribute("codeSystemName", "ObservationInterpretation"))
         x1.Add(New xAttribute("displayName", "R"))
-        componentPenicillinaG.Add(x1)
-        dummy.Add(componentPenicillinaG)
-        observationPanelAntibiotici.Add(dummy)
+        observationPenicillinaG.Add(x1)
+        dummy.Add(observationPenicillinaG)
+        organizerPanelAntibiotici.Add(dummy)
 
         dummy = New xElement("component")
         dummy.Add(New xAttribute("typeCode", "COMP"))
         dummy.Add(New XComment("Observation per la prova di resistenza alla ""Ciprofloxacina"" del batterio isolato Staphylococcus aureus"))
-        Dim componentCiprofloxacina As New xElement("observation")
-        componentCiprofloxacina.Add(New XAttribute("moodCode", "EVN"))
-        componentCiprofloxacina.Add(New XAttribute("classCode", "OBS"))
+        Dim observationCiprofloxacina As New xElement("observation")
+        observationCiprofloxacina.Add(New XAttribute("moodCode", "EVN"))
+        observationCiprofloxacina.Add(New XAttribute("classCode", "OBS"))
         Dim x2 As New xElement("code")
         x2.Add(New XAttribute("code", "18906-8"))
         x2.Add(New XAttribute("codeSystem", "2.16.840.1.113883.6.1"))
         x2.Add(New XAttribute("codeSystemName", "LOINC"))
         x2.Add(New XAttribute("displayName", "Ciprofloxacina"))
-        componentCiprofloxacina.Add(x2)
+        observationCiprofloxacina.Add(x2)
         x2 = New xElement("statusCode")
         x2.Add(New xAttribute("code", "completed"))
-        componentCiprofloxacina.Add(x2)
+        observationCiprofloxacina.Add(x2)
         x2 = New xElement("value")
         x2.Add(New xAttribute(XName.Get("type", "http://www.w3.org/2001/XMLSchema-instance"), "ST"))
         x2.Add(" R ")
-        componentCiprofloxacina.Add(x2)
+        observationCiprofloxacina.Add(x2)
         x2 = New xElement("interpretationCode")
         x2.Add(New xAttribute("code", "R"))
         x2.Add(New xAttribute("codeSystem", "2.16.840.1.113883.5.83"))
         x2.Add(New xAttribute("codeSystemName", "ObservationInterpretation"))
         x2.Add(New xAttribute("displayName", "R"))
-        componentCiprofloxacina.Add(x2)
-        dummy.Add(componentCiprofloxacina)
-        observationPanelAntibiotici.Add(dummy)
+        observationCiprofloxacina.Add(x2)
+        dummy.Add(observationCiprofloxacina)
+        organizerPanelAntibiotici.Add(dummy)
 
-        componentObservationPanelAntibiotici.Add(observationPanelAntibiotici)
+        componentObservationPanelAntibiotici.Add(organizerPanelAntibiotici)
         organizer1.Add(componentObservationPanelAntibiotici)
 
         xentryRelationship1.Add(organizer1)

@@ -24,7 +24,7 @@ Partial Public Class TortaRix
     ''' that one section. The function has no declared return type, so callers receive the XElement
     ''' as Object.
     ''' </summary>
-    Private Function ex_cda_component(m_esami As List(Of cdaEsame))
+    Private Function ex_cda_component(esami As List(Of cdaEsame))
 
         ' The table rows and the observation list use the same filter, referenceRangeHighValue <>
         ' "*", so row n of the table and observation n describe the same element; change both
@@ -34,32 +34,33 @@ Partial Public Class TortaRix
         ' high", e.g. "3.5 - 5.0". In a VB XML literal, an attribute whose embedded value is
         ' Nothing is left out rather than written empty. The specimen code is always "BLD"; only
         ' its displayName varies. The xsi prefix is declared on the value element itself, so
-        ' xsi:type="IVL_PQ" resolves without a declaration higher up.
-        Dim m_component As XElement =
-            <component>
+        ' xsi:type="IVL_PQ" resolves without a declaration higher up. The LINQ queries inside the
+        ' literal are enumerated while the XElement is built, so later changes to the list do not
+        ' alter the returned element.
+        Return <component>
                 <structuredBody>
                        <!-- sezione di tipo 1 -->
                        <component>
                            <section>
-                               <code code=<%= m_esami.Item(0).sectionCode %> codeSystem="2.16.840.1.113883.6.1" codeSystemName="LOINC" displayName=<%= m_esami.Item(0).sectionCodeDisplay %>>
+                               <code code=<%= esami.Item(0).sectionCode %> codeSystem="2.16.840.1.113883.6.1" codeSystemName="LOINC" displayName=<%= esami.Item(0).sectionCodeDisplay %>>
                                    <translation code="CH04" codeSystem="2.16.840.1.113883.2.9.2.50120.6.1" codeSystemName="Laboratorio" codeSystemVersion="1.0"/>
                                </code>
                                <component>
                                    <section>
-                                       <code code="EU" codeSystem="2.16.840.1.113883.2.9.2.50120.6.1" codeSystemName="Laboratorio" codeSystemVersion="1.0" displayName=<%= m_esami.Item(0).sectionCodeDisplay %>/>
-                                       <title><%= m_esami.Item(0).subSectionTitle %></title>
+                                       <code code="EU" codeSystem="2.16.840.1.113883.2.9.2.50120.6.1" codeSystemName="Laboratorio" codeSystemVersion="1.0" displayName=<%= esami.Item(0).sectionCodeDisplay %>/>
+                                       <title><%= esami.Item(0).subSectionTitle %></title>
                                        <text>
                                            <table border="1" width="100%">
                                                <thead>
                                                    <tr>
-                                                       <th><%= m_esami.Item(0).observationCodeDisplay %></th>
-                                                       <th><%= m_esami.Item(0).observationValue %></th>
-                                                       <th><%= m_esami.Item(0).observationValueUnit %></th>
-                                                       <th><%= m_esami.Item(0).referenceRangeLowValue %></th>
+                                                       <th><%= esami.Item(0).observationCodeDisplay %></th>
+                                                       <th><%= esami.Item(0).observationValue %></th>
+                                                       <th><%= esami.Item(0).observationValueUnit %></th>
+                                                       <th><%= esami.Item(0).referenceRangeLowValue %></th>
                                                    </tr>
                                                </thead>
                                                <tbody>
-                                                   <%= From es In m_esami
+                                                   <%= From es In esami
                                                        Where es.referenceRangeHighValue <> "*"
                                                        Select <tr>
                                                                   <th><%= es.observationCodeDisplay %></th>
@@ -72,12 +73,12 @@ Partial Public Class TortaRix
                                        </text>
                                        <entry typeCode="DRIV">
                                            <act classCode="ACT" moodCode="EVN">
-                                               <code code="EU" codeSystem="2.16.840.1.113883.2.9.2.50120.6.1" codeSystemVersion="1.0" displayName=<%= m_esami.Item(0).sectionCodeDisplay %>/>
+                                               <code code="EU" codeSystem="2.16.840.1.113883.2.9.2.50120.6.1" codeSystemVersion="1.0" displayName=<%= esami.Item(0).sectionCodeDisplay %>/>
                                                <statusCode code="completed"/>
                                                <specimen typeCode="SPC">
                                                    <specimenRole classCode="SPEC">
                                                        <specimenPlayingEntity>
-                                                           <code code="BLD" codeSystem="2.16.840.1.113883.5.129" codeSystemName="SpecimenType" displayName=<%= m_esami.Item(0).SpecimenCodeDisplay %>/>
+                                                           <code code="BLD" codeSystem="2.16.840.1.113883.5.129" codeSystemName="SpecimenType" displayName=<%= esami.Item(0).SpecimenCodeDisplay %>/>
                                                        </specimenPlayingEntity>
                                                    </specimenRole>
                                                </specimen>
@@ -86,7 +87,7 @@ Partial Public Class TortaRix
                                                        <code code="EU" codeSystem="2.16.840.1.113883.2.9.2.50120.6.1" codeSystemName="Laboratorio" codeSystemVersion="1.0"/>
                                                        <statusCode code="completed"/>
                                                        <!-- lista observation -->
-                                                       <%= From es In m_esami
+                                                       <%= From es In esami
                                                            Where es.referenceRangeHighValue <> "*"
                                                            Select <component>
                                                                       <!-- OBS n. x -->
@@ -117,9 +118,6 @@ Partial Public Class TortaRix
                        </component>
                 </structuredBody>
             </component>
-        ' The LINQ queries inside the literal are enumerated while the XElement is built, so later
-        ' changes to the list do not alter the returned element.
-        Return m_component
     End Function
 
 End Class
@@ -313,7 +311,7 @@ End Class
     Public Class BasicAuthenticationBehavior
         Implements IEndpointBehavior
 
-        Private basicAutInspector As BasicAuthenticationInspector
+        Private _inspector As BasicAuthenticationInspector
 
         Private ReadOnly _username As String
         Private ReadOnly _password As String
@@ -324,13 +322,13 @@ End Class
         ''' </summary>
         Public ReadOnly Property LastRequestXML() As String
             Get
-                Return basicAutInspector.LastRequestXML
+                Return _inspector.LastRequestXML
             End Get
         End Property
 
         Public ReadOnly Property LastResponseXML() As String
             Get
-                Return basicAutInspector.LastResponseXML
+                Return _inspector.LastResponseXML
             End Get
         End Property
 
@@ -348,10 +346,10 @@ End Class
 
         Public Sub ApplyClientBehavior(endpoint As ServiceEndpoint, clientRuntime As ClientRuntime) Implements System.ServiceModel.Description.IEndpointBehavior.ApplyClientBehavior
             ' A new inspector is created each time the behaviour is applied, and the properties
-            ' below read whichever one was created last. Until this has run, basicAutInspector is
+            ' below read whichever one was created last. Until this has run, _inspector is
             ' Nothing and both properties throw NullReferenceException.
-            basicAutInspector = New BasicAuthenticationInspector(_username, _password, _cert)
-            clientRuntime.MessageInspectors.Add(basicAutInspector)
+            _inspector = New BasicAuthenticationInspector(_username, _password, _cert)
+            clientRuntime.MessageInspectors.Add(_inspector)
         End Sub
 
         Public Sub ApplyDispatchBehavior(endpoint As ServiceEndpoint, endpointDispatcher As EndpointDispatcher) Implements System.ServiceModel.Description.IEndpointBehavior.ApplyDispatchBehavior
