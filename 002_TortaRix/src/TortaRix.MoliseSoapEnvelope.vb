@@ -59,26 +59,26 @@ Partial Public Class TortaRix
 
             Dim Header As XElement
             Dim Body As XElement
-            Dim XUUD As XElement
-            Dim Deep As XElement
-            Dim tmpStr As XElement
+            Dim SubjectApplication As XElement
+            Dim unsubscribeEvent As XElement
+            Dim unsubscribeEventTag As XElement
 
             Header = New XElement(XName.Get("Header", "http://schemas.xmlsoap.org/soap/envelope/"))
 
             ' An empty namespace leaves these header children unqualified. The envelope declares
             ' only a prefix and no default namespace, so they serialize with no prefix and no
             ' xmlns.
-            XUUD = New XElement(XName.Get("SubjectApplicationId", ""))
-            XUUD.Add("LABNET")
-            Header.Add(XUUD)
+            SubjectApplication = New XElement(XName.Get("SubjectApplicationId", ""))
+            SubjectApplication.Add("LABNET")
+            Header.Add(SubjectApplication)
 
-            XUUD = New XElement(XName.Get("SubjectApplicationVendor", ""))
-            XUUD.Add("Sample Vendor Ltd")
-            Header.Add(XUUD)
+            SubjectApplication = New XElement(XName.Get("SubjectApplicationVendor", ""))
+            SubjectApplication.Add("Sample Vendor Ltd")
+            Header.Add(SubjectApplication)
 
-            XUUD = New XElement(XName.Get("SubjectApplicationVersion", ""))
-            XUUD.Add("1.4")
-            Header.Add(XUUD)
+            SubjectApplication = New XElement(XName.Get("SubjectApplicationVersion", ""))
+            SubjectApplication.Add("1.4")
+            Header.Add(SubjectApplication)
 
             envelope.Add(Header)
 
@@ -86,16 +86,16 @@ Partial Public Class TortaRix
 
             ' The outer and inner elements share the name unsubscribeEvent in the IbisAG
             ' namespace. The document id is the text of the inner one.
-            tmpStr = New XElement(XName.Get("unsubscribeEvent", "http://www.sanitaelettronica.gov.it/IbisAG/"))
-            tmpStr.Add(New XAttribute(XName.Get("ag", "http://www.w3.org/2000/xmlns/"), "http://www.sanitaelettronica.gov.it/IbisAG/"))
+            unsubscribeEventTag = New XElement(XName.Get("unsubscribeEvent", "http://www.sanitaelettronica.gov.it/IbisAG/"))
+            unsubscribeEventTag.Add(New XAttribute(XName.Get("ag", "http://www.w3.org/2000/xmlns/"), "http://www.sanitaelettronica.gov.it/IbisAG/"))
 
-            Deep = New XElement(XName.Get("unsubscribeEvent", "http://www.sanitaelettronica.gov.it/IbisAG/"))
+            unsubscribeEvent = New XElement(XName.Get("unsubscribeEvent", "http://www.sanitaelettronica.gov.it/IbisAG/"))
             ' If DocumentUniqueId is Nothing, nothing is added and the inner element is written
             ' empty.
-            Deep.Add(DocumentUniqueId)
+            unsubscribeEvent.Add(DocumentUniqueId)
 
-            tmpStr.Add(Deep)
-            Body.Add(tmpStr)
+            unsubscribeEventTag.Add(unsubscribeEvent)
+            Body.Add(unsubscribeEventTag)
 
             envelope.Add(Body)
 
@@ -107,9 +107,9 @@ Partial Public Class TortaRix
 
             Dim Header As XElement
             Dim Body As XElement
-            Dim XUUD As XElement
-            Dim Deep As XElement
-            Dim tmpStr As XElement
+            Dim assertionPart As XElement
+            Dim samlAttribute As XElement
+            Dim innerElement As XElement
             Dim Assertion As XElement
             Dim Security As XElement
 
@@ -130,119 +130,119 @@ Partial Public Class TortaRix
             Assertion.Add(New XAttribute(XName.Get("IssueInstant", ""), FromTime))
             Assertion.Add(New XAttribute(XName.Get("Version", ""), "2.0"))
 
-            XUUD = New XElement(XName.Get("Issuer", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            assertionPart = New XElement(XName.Get("Issuer", "urn:oasis:names:tc:SAML:2.0:assertion"))
             ' Issuer carries only attributes and no text content.
-            XUUD.Add(New XAttribute(XName.Get("NameQualifier", ""), "https://idp2.eng.it/idp/shibboleth"))
-            XUUD.Add(New XAttribute(XName.Get("SPProvidedID", ""), "mmg01"))
+            assertionPart.Add(New XAttribute(XName.Get("NameQualifier", ""), "https://idp2.eng.it/idp/shibboleth"))
+            assertionPart.Add(New XAttribute(XName.Get("SPProvidedID", ""), "mmg01"))
 
-            Assertion.Add(XUUD)
+            Assertion.Add(assertionPart)
 
-            XUUD = New XElement(XName.Get("Subject", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            assertionPart = New XElement(XName.Get("Subject", "urn:oasis:names:tc:SAML:2.0:assertion"))
 
-            tmpStr = New XElement(XName.Get("NameID", "urn:oasis:names:tc:SAML:2.0:assertion"))
-            tmpStr.Add(New XAttribute(XName.Get("Format", ""), "urn:oasis:names:tc:SAML:2.0:attrname-format:basic"))
-            tmpStr.Add(New XAttribute(XName.Get("NameQualifier", ""), "https://idp2.eng.it/idp/shibboleth"))
+            innerElement = New XElement(XName.Get("NameID", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            innerElement.Add(New XAttribute(XName.Get("Format", ""), "urn:oasis:names:tc:SAML:2.0:attrname-format:basic"))
+            innerElement.Add(New XAttribute(XName.Get("NameQualifier", ""), "https://idp2.eng.it/idp/shibboleth"))
             ' The NameID text and the Issuer SPProvidedID hold the same literal, so changing one
             ' without the other makes them disagree.
-            tmpStr.Add("mmg01")
+            innerElement.Add("mmg01")
 
-            XUUD.Add(tmpStr)
+            assertionPart.Add(innerElement)
 
-            tmpStr = New XElement(XName.Get("SubjectConfirmation", "urn:oasis:names:tc:SAML:2.0:assertion"))
-            tmpStr.Add(New XAttribute(XName.Get("Method", ""), "urn:oasis:names:tc:SAML:2.0:cm:sender-vouches"))
+            innerElement = New XElement(XName.Get("SubjectConfirmation", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            innerElement.Add(New XAttribute(XName.Get("Method", ""), "urn:oasis:names:tc:SAML:2.0:cm:sender-vouches"))
 
-            XUUD.Add(tmpStr)
+            assertionPart.Add(innerElement)
 
-            Assertion.Add(XUUD)
+            Assertion.Add(assertionPart)
 
-            XUUD = New XElement(XName.Get("Conditions", "urn:oasis:names:tc:SAML:2.0:assertion"))
-            XUUD.Add(New XAttribute(XName.Get("NotBefore", ""), FromTime))
-            XUUD.Add(New XAttribute(XName.Get("NotOnOrAfter", ""), ToTime))
+            assertionPart = New XElement(XName.Get("Conditions", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            assertionPart.Add(New XAttribute(XName.Get("NotBefore", ""), FromTime))
+            assertionPart.Add(New XAttribute(XName.Get("NotOnOrAfter", ""), ToTime))
 
-            Assertion.Add(XUUD)
+            Assertion.Add(assertionPart)
 
-            XUUD = New XElement(XName.Get("AuthnStatement", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            assertionPart = New XElement(XName.Get("AuthnStatement", "urn:oasis:names:tc:SAML:2.0:assertion"))
             ' AuthnInstant is a fixed literal, unlike the other timestamps, so it does not move
             ' with FromTime or ToTime.
-            XUUD.Add(New XAttribute(XName.Get("AuthnInstant", ""), "2022-04-27T14:18:32.343Z"))
+            assertionPart.Add(New XAttribute(XName.Get("AuthnInstant", ""), "2022-04-27T14:18:32.343Z"))
 
-            Assertion.Add(XUUD)
+            Assertion.Add(assertionPart)
 
-            XUUD = New XElement(XName.Get("AttributeStatement", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            assertionPart = New XElement(XName.Get("AttributeStatement", "urn:oasis:names:tc:SAML:2.0:assertion"))
 
-            Deep = New XElement(XName.Get("Attribute", "urn:oasis:names:tc:SAML:2.0:assertion"))
-            Deep.Add(New XAttribute(XName.Get("Name", ""), "SPICCA-ROLE"))
-            Deep.Add(New XAttribute(XName.Get("NameFormat", ""), "urn:oasis:names:tc:SAML:2.0:attrname-format:basic"))
+            samlAttribute = New XElement(XName.Get("Attribute", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            samlAttribute.Add(New XAttribute(XName.Get("Name", ""), "SPICCA-ROLE"))
+            samlAttribute.Add(New XAttribute(XName.Get("NameFormat", ""), "urn:oasis:names:tc:SAML:2.0:attrname-format:basic"))
 
-            tmpStr = New XElement(XName.Get("AttributeValue", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            innerElement = New XElement(XName.Get("AttributeValue", "urn:oasis:names:tc:SAML:2.0:assertion"))
             ' The xsi:type value "xs:string" is plain text that names the xs prefix. The
             ' serializer cannot rewrite it, so the xs declaration on this same element must stay
             ' or the type no longer resolves.
-            tmpStr.Add(New XAttribute(XName.Get("xs", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema"))
-            tmpStr.Add(New XAttribute(XName.Get("xsi", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema-instance"))
-            tmpStr.Add(New XAttribute(XName.Get("type", "http://www.w3.org/2001/XMLSchema-instance"), "xs:string"))
+            innerElement.Add(New XAttribute(XName.Get("xs", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema"))
+            innerElement.Add(New XAttribute(XName.Get("xsi", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema-instance"))
+            innerElement.Add(New XAttribute(XName.Get("type", "http://www.w3.org/2001/XMLSchema-instance"), "xs:string"))
             ' A Nothing value adds no text, which leaves an empty AttributeValue. The same holds
             ' for Org, CF, AslId and Regione below.
-            tmpStr.Add(Ruolo)
-            Deep.Add(tmpStr)
+            innerElement.Add(Ruolo)
+            samlAttribute.Add(innerElement)
 
-            XUUD.Add(Deep)
+            assertionPart.Add(samlAttribute)
 
-            Deep = New XElement(XName.Get("Attribute", "urn:oasis:names:tc:SAML:2.0:assertion"))
-            Deep.Add(New XAttribute(XName.Get("Name", ""), "SPICCA-ORGANIZATION"))
-            Deep.Add(New XAttribute(XName.Get("NameFormat", ""), "urn:oasis:names:tc:SAML:2.0:attrname-format:basic"))
+            samlAttribute = New XElement(XName.Get("Attribute", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            samlAttribute.Add(New XAttribute(XName.Get("Name", ""), "SPICCA-ORGANIZATION"))
+            samlAttribute.Add(New XAttribute(XName.Get("NameFormat", ""), "urn:oasis:names:tc:SAML:2.0:attrname-format:basic"))
 
-            tmpStr = New XElement(XName.Get("AttributeValue", "urn:oasis:names:tc:SAML:2.0:assertion"))
-            tmpStr.Add(New XAttribute(XName.Get("xs", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema"))
-            tmpStr.Add(New XAttribute(XName.Get("xsi", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema-instance"))
-            tmpStr.Add(New XAttribute(XName.Get("type", "http://www.w3.org/2001/XMLSchema-instance"), "xs:string"))
-            tmpStr.Add(Org)
-            Deep.Add(tmpStr)
+            innerElement = New XElement(XName.Get("AttributeValue", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            innerElement.Add(New XAttribute(XName.Get("xs", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema"))
+            innerElement.Add(New XAttribute(XName.Get("xsi", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema-instance"))
+            innerElement.Add(New XAttribute(XName.Get("type", "http://www.w3.org/2001/XMLSchema-instance"), "xs:string"))
+            innerElement.Add(Org)
+            samlAttribute.Add(innerElement)
 
-            XUUD.Add(Deep)
+            assertionPart.Add(samlAttribute)
 
-            Deep = New XElement(XName.Get("Attribute", "urn:oasis:names:tc:SAML:2.0:assertion"))
-            Deep.Add(New XAttribute(XName.Get("Name", ""), "SPICCA-COD-FIS"))
-            Deep.Add(New XAttribute(XName.Get("NameFormat", ""), "urn:oasis:names:tc:SAML:2.0:attrname-format:basic"))
+            samlAttribute = New XElement(XName.Get("Attribute", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            samlAttribute.Add(New XAttribute(XName.Get("Name", ""), "SPICCA-COD-FIS"))
+            samlAttribute.Add(New XAttribute(XName.Get("NameFormat", ""), "urn:oasis:names:tc:SAML:2.0:attrname-format:basic"))
 
-            tmpStr = New XElement(XName.Get("AttributeValue", "urn:oasis:names:tc:SAML:2.0:assertion"))
-            tmpStr.Add(New XAttribute(XName.Get("xs", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema"))
-            tmpStr.Add(New XAttribute(XName.Get("xsi", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema-instance"))
-            tmpStr.Add(New XAttribute(XName.Get("type", "http://www.w3.org/2001/XMLSchema-instance"), "xs:string"))
-            tmpStr.Add(CF)
-            Deep.Add(tmpStr)
+            innerElement = New XElement(XName.Get("AttributeValue", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            innerElement.Add(New XAttribute(XName.Get("xs", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema"))
+            innerElement.Add(New XAttribute(XName.Get("xsi", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema-instance"))
+            innerElement.Add(New XAttribute(XName.Get("type", "http://www.w3.org/2001/XMLSchema-instance"), "xs:string"))
+            innerElement.Add(CF)
+            samlAttribute.Add(innerElement)
 
-            XUUD.Add(Deep)
+            assertionPart.Add(samlAttribute)
 
-            Deep = New XElement(XName.Get("Attribute", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            samlAttribute = New XElement(XName.Get("Attribute", "urn:oasis:names:tc:SAML:2.0:assertion"))
             ' The ORGANIZATION-ID attribute takes AslId, while ORGANIZATION-DESC below takes
             ' Regione. Keep the parameter-to-name pairing when reordering.
-            Deep.Add(New XAttribute(XName.Get("Name", ""), "SPICCA-ORGANIZATION-ID"))
-            Deep.Add(New XAttribute(XName.Get("NameFormat", ""), "urn:oasis:names:tc:SAML:2.0:attrname-format:basic"))
+            samlAttribute.Add(New XAttribute(XName.Get("Name", ""), "SPICCA-ORGANIZATION-ID"))
+            samlAttribute.Add(New XAttribute(XName.Get("NameFormat", ""), "urn:oasis:names:tc:SAML:2.0:attrname-format:basic"))
 
-            tmpStr = New XElement(XName.Get("AttributeValue", "urn:oasis:names:tc:SAML:2.0:assertion"))
-            tmpStr.Add(New XAttribute(XName.Get("xs", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema"))
-            tmpStr.Add(New XAttribute(XName.Get("xsi", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema-instance"))
-            tmpStr.Add(New XAttribute(XName.Get("type", "http://www.w3.org/2001/XMLSchema-instance"), "xs:string"))
-            tmpStr.Add(AslId)
-            Deep.Add(tmpStr)
+            innerElement = New XElement(XName.Get("AttributeValue", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            innerElement.Add(New XAttribute(XName.Get("xs", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema"))
+            innerElement.Add(New XAttribute(XName.Get("xsi", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema-instance"))
+            innerElement.Add(New XAttribute(XName.Get("type", "http://www.w3.org/2001/XMLSchema-instance"), "xs:string"))
+            innerElement.Add(AslId)
+            samlAttribute.Add(innerElement)
 
-            XUUD.Add(Deep)
+            assertionPart.Add(samlAttribute)
 
-            Deep = New XElement(XName.Get("Attribute", "urn:oasis:names:tc:SAML:2.0:assertion"))
-            Deep.Add(New XAttribute(XName.Get("Name", ""), "SPICCA-ORGANIZATION-DESC"))
-            Deep.Add(New XAttribute(XName.Get("NameFormat", ""), "urn:oasis:names:tc:SAML:2.0:attrname-format:basic"))
+            samlAttribute = New XElement(XName.Get("Attribute", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            samlAttribute.Add(New XAttribute(XName.Get("Name", ""), "SPICCA-ORGANIZATION-DESC"))
+            samlAttribute.Add(New XAttribute(XName.Get("NameFormat", ""), "urn:oasis:names:tc:SAML:2.0:attrname-format:basic"))
 
-            tmpStr = New XElement(XName.Get("AttributeValue", "urn:oasis:names:tc:SAML:2.0:assertion"))
-            tmpStr.Add(New XAttribute(XName.Get("xs", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema"))
-            tmpStr.Add(New XAttribute(XName.Get("xsi", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema-instance"))
-            tmpStr.Add(New XAttribute(XName.Get("type", "http://www.w3.org/2001/XMLSchema-instance"), "xs:string"))
-            tmpStr.Add(Regione)
-            Deep.Add(tmpStr)
+            innerElement = New XElement(XName.Get("AttributeValue", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            innerElement.Add(New XAttribute(XName.Get("xs", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema"))
+            innerElement.Add(New XAttribute(XName.Get("xsi", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema-instance"))
+            innerElement.Add(New XAttribute(XName.Get("type", "http://www.w3.org/2001/XMLSchema-instance"), "xs:string"))
+            innerElement.Add(Regione)
+            samlAttribute.Add(innerElement)
 
-            XUUD.Add(Deep)
+            assertionPart.Add(samlAttribute)
 
-            Assertion.Add(XUUD)
+            Assertion.Add(assertionPart)
 
             ' Security with the assertion goes into the header first, then the three
             ' SubjectApplication elements. The header children keep this order in the output.
@@ -299,9 +299,9 @@ Partial Public Class TortaRix
 
             Dim Header As XElement
             Dim Body As XElement
-            Dim XUUD As XElement
-            Dim Deep As XElement
-            Dim tmpStr As XElement
+            Dim assertionPart As XElement
+            Dim samlAttribute As XElement
+            Dim innerElement As XElement
             Dim Assertion As XElement
             Dim Security As XElement
 
@@ -317,109 +317,109 @@ Partial Public Class TortaRix
             Assertion.Add(New XAttribute(XName.Get("IssueInstant", ""), FromTime))
             Assertion.Add(New XAttribute(XName.Get("Version", ""), "2.0"))
 
-            XUUD = New XElement(XName.Get("Issuer", "urn:oasis:names:tc:SAML:2.0:assertion"))
-            XUUD.Add(New XAttribute(XName.Get("NameQualifier", ""), "https://idp2.eng.it/idp/shibboleth"))
-            XUUD.Add(New XAttribute(XName.Get("SPProvidedID", ""), "mmg01"))
+            assertionPart = New XElement(XName.Get("Issuer", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            assertionPart.Add(New XAttribute(XName.Get("NameQualifier", ""), "https://idp2.eng.it/idp/shibboleth"))
+            assertionPart.Add(New XAttribute(XName.Get("SPProvidedID", ""), "mmg01"))
 
-            Assertion.Add(XUUD)
+            Assertion.Add(assertionPart)
 
-            XUUD = New XElement(XName.Get("Subject", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            assertionPart = New XElement(XName.Get("Subject", "urn:oasis:names:tc:SAML:2.0:assertion"))
 
-            tmpStr = New XElement(XName.Get("NameID", "urn:oasis:names:tc:SAML:2.0:assertion"))
-            tmpStr.Add(New XAttribute(XName.Get("Format", ""), "urn:oasis:names:tc:SAML:2.0:attrname-format:basic"))
-            tmpStr.Add(New XAttribute(XName.Get("NameQualifier", ""), "https://idp2.eng.it/idp/shibboleth"))
-            tmpStr.Add("mmg01")
+            innerElement = New XElement(XName.Get("NameID", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            innerElement.Add(New XAttribute(XName.Get("Format", ""), "urn:oasis:names:tc:SAML:2.0:attrname-format:basic"))
+            innerElement.Add(New XAttribute(XName.Get("NameQualifier", ""), "https://idp2.eng.it/idp/shibboleth"))
+            innerElement.Add("mmg01")
 
-            XUUD.Add(tmpStr)
+            assertionPart.Add(innerElement)
 
-            tmpStr = New XElement(XName.Get("SubjectConfirmation", "urn:oasis:names:tc:SAML:2.0:assertion"))
-            tmpStr.Add(New XAttribute(XName.Get("Method", ""), "urn:oasis:names:tc:SAML:2.0:cm:sender-vouches"))
+            innerElement = New XElement(XName.Get("SubjectConfirmation", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            innerElement.Add(New XAttribute(XName.Get("Method", ""), "urn:oasis:names:tc:SAML:2.0:cm:sender-vouches"))
 
-            XUUD.Add(tmpStr)
+            assertionPart.Add(innerElement)
 
-            Assertion.Add(XUUD)
+            Assertion.Add(assertionPart)
 
-            XUUD = New XElement(XName.Get("Conditions", "urn:oasis:names:tc:SAML:2.0:assertion"))
-            XUUD.Add(New XAttribute(XName.Get("NotBefore", ""), FromTime))
-            XUUD.Add(New XAttribute(XName.Get("NotOnOrAfter", ""), ToTime))
+            assertionPart = New XElement(XName.Get("Conditions", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            assertionPart.Add(New XAttribute(XName.Get("NotBefore", ""), FromTime))
+            assertionPart.Add(New XAttribute(XName.Get("NotOnOrAfter", ""), ToTime))
 
-            Assertion.Add(XUUD)
+            Assertion.Add(assertionPart)
 
-            XUUD = New XElement(XName.Get("AuthnStatement", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            assertionPart = New XElement(XName.Get("AuthnStatement", "urn:oasis:names:tc:SAML:2.0:assertion"))
             ' Fixed literal, as in the UpdateDoc branch. It does not follow the build time.
-            XUUD.Add(New XAttribute(XName.Get("AuthnInstant", ""), "2022-04-27T14:18:32.343Z"))
+            assertionPart.Add(New XAttribute(XName.Get("AuthnInstant", ""), "2022-04-27T14:18:32.343Z"))
 
-            Assertion.Add(XUUD)
+            Assertion.Add(assertionPart)
 
-            XUUD = New XElement(XName.Get("AttributeStatement", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            assertionPart = New XElement(XName.Get("AttributeStatement", "urn:oasis:names:tc:SAML:2.0:assertion"))
 
-            Deep = New XElement(XName.Get("Attribute", "urn:oasis:names:tc:SAML:2.0:assertion"))
-            Deep.Add(New XAttribute(XName.Get("Name", ""), "SPICCA-ROLE"))
-            Deep.Add(New XAttribute(XName.Get("NameFormat", ""), "urn:oasis:names:tc:SAML:2.0:attrname-format:basic"))
+            samlAttribute = New XElement(XName.Get("Attribute", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            samlAttribute.Add(New XAttribute(XName.Get("Name", ""), "SPICCA-ROLE"))
+            samlAttribute.Add(New XAttribute(XName.Get("NameFormat", ""), "urn:oasis:names:tc:SAML:2.0:attrname-format:basic"))
 
-            tmpStr = New XElement(XName.Get("AttributeValue", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            innerElement = New XElement(XName.Get("AttributeValue", "urn:oasis:names:tc:SAML:2.0:assertion"))
             ' The "xs:string" type value depends on this prefix declaration on the same element.
-            tmpStr.Add(New XAttribute(XName.Get("xs", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema"))
-            tmpStr.Add(New XAttribute(XName.Get("xsi", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema-instance"))
-            tmpStr.Add(New XAttribute(XName.Get("type", "http://www.w3.org/2001/XMLSchema-instance"), "xs:string"))
-            tmpStr.Add(Ruolo)
-            Deep.Add(tmpStr)
+            innerElement.Add(New XAttribute(XName.Get("xs", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema"))
+            innerElement.Add(New XAttribute(XName.Get("xsi", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema-instance"))
+            innerElement.Add(New XAttribute(XName.Get("type", "http://www.w3.org/2001/XMLSchema-instance"), "xs:string"))
+            innerElement.Add(Ruolo)
+            samlAttribute.Add(innerElement)
 
-            XUUD.Add(Deep)
+            assertionPart.Add(samlAttribute)
 
-            Deep = New XElement(XName.Get("Attribute", "urn:oasis:names:tc:SAML:2.0:assertion"))
-            Deep.Add(New XAttribute(XName.Get("Name", ""), "SPICCA-ORGANIZATION"))
-            Deep.Add(New XAttribute(XName.Get("NameFormat", ""), "urn:oasis:names:tc:SAML:2.0:attrname-format:basic"))
+            samlAttribute = New XElement(XName.Get("Attribute", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            samlAttribute.Add(New XAttribute(XName.Get("Name", ""), "SPICCA-ORGANIZATION"))
+            samlAttribute.Add(New XAttribute(XName.Get("NameFormat", ""), "urn:oasis:names:tc:SAML:2.0:attrname-format:basic"))
 
-            tmpStr = New XElement(XName.Get("AttributeValue", "urn:oasis:names:tc:SAML:2.0:assertion"))
-            tmpStr.Add(New XAttribute(XName.Get("xs", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema"))
-            tmpStr.Add(New XAttribute(XName.Get("xsi", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema-instance"))
-            tmpStr.Add(New XAttribute(XName.Get("type", "http://www.w3.org/2001/XMLSchema-instance"), "xs:string"))
-            tmpStr.Add(Org)
-            Deep.Add(tmpStr)
+            innerElement = New XElement(XName.Get("AttributeValue", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            innerElement.Add(New XAttribute(XName.Get("xs", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema"))
+            innerElement.Add(New XAttribute(XName.Get("xsi", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema-instance"))
+            innerElement.Add(New XAttribute(XName.Get("type", "http://www.w3.org/2001/XMLSchema-instance"), "xs:string"))
+            innerElement.Add(Org)
+            samlAttribute.Add(innerElement)
 
-            XUUD.Add(Deep)
+            assertionPart.Add(samlAttribute)
 
-            Deep = New XElement(XName.Get("Attribute", "urn:oasis:names:tc:SAML:2.0:assertion"))
-            Deep.Add(New XAttribute(XName.Get("Name", ""), "SPICCA-COD-FIS"))
-            Deep.Add(New XAttribute(XName.Get("NameFormat", ""), "urn:oasis:names:tc:SAML:2.0:attrname-format:basic"))
+            samlAttribute = New XElement(XName.Get("Attribute", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            samlAttribute.Add(New XAttribute(XName.Get("Name", ""), "SPICCA-COD-FIS"))
+            samlAttribute.Add(New XAttribute(XName.Get("NameFormat", ""), "urn:oasis:names:tc:SAML:2.0:attrname-format:basic"))
 
-            tmpStr = New XElement(XName.Get("AttributeValue", "urn:oasis:names:tc:SAML:2.0:assertion"))
-            tmpStr.Add(New XAttribute(XName.Get("xs", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema"))
-            tmpStr.Add(New XAttribute(XName.Get("xsi", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema-instance"))
-            tmpStr.Add(New XAttribute(XName.Get("type", "http://www.w3.org/2001/XMLSchema-instance"), "xs:string"))
-            tmpStr.Add(CF)
-            Deep.Add(tmpStr)
+            innerElement = New XElement(XName.Get("AttributeValue", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            innerElement.Add(New XAttribute(XName.Get("xs", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema"))
+            innerElement.Add(New XAttribute(XName.Get("xsi", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema-instance"))
+            innerElement.Add(New XAttribute(XName.Get("type", "http://www.w3.org/2001/XMLSchema-instance"), "xs:string"))
+            innerElement.Add(CF)
+            samlAttribute.Add(innerElement)
 
-            XUUD.Add(Deep)
+            assertionPart.Add(samlAttribute)
 
-            Deep = New XElement(XName.Get("Attribute", "urn:oasis:names:tc:SAML:2.0:assertion"))
-            Deep.Add(New XAttribute(XName.Get("Name", ""), "SPICCA-ORGANIZATION-ID"))
-            Deep.Add(New XAttribute(XName.Get("NameFormat", ""), "urn:oasis:names:tc:SAML:2.0:attrname-format:basic"))
+            samlAttribute = New XElement(XName.Get("Attribute", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            samlAttribute.Add(New XAttribute(XName.Get("Name", ""), "SPICCA-ORGANIZATION-ID"))
+            samlAttribute.Add(New XAttribute(XName.Get("NameFormat", ""), "urn:oasis:names:tc:SAML:2.0:attrname-format:basic"))
 
-            tmpStr = New XElement(XName.Get("AttributeValue", "urn:oasis:names:tc:SAML:2.0:assertion"))
-            tmpStr.Add(New XAttribute(XName.Get("xs", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema"))
-            tmpStr.Add(New XAttribute(XName.Get("xsi", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema-instance"))
-            tmpStr.Add(New XAttribute(XName.Get("type", "http://www.w3.org/2001/XMLSchema-instance"), "xs:string"))
-            tmpStr.Add(AslId)
-            Deep.Add(tmpStr)
+            innerElement = New XElement(XName.Get("AttributeValue", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            innerElement.Add(New XAttribute(XName.Get("xs", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema"))
+            innerElement.Add(New XAttribute(XName.Get("xsi", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema-instance"))
+            innerElement.Add(New XAttribute(XName.Get("type", "http://www.w3.org/2001/XMLSchema-instance"), "xs:string"))
+            innerElement.Add(AslId)
+            samlAttribute.Add(innerElement)
 
-            XUUD.Add(Deep)
+            assertionPart.Add(samlAttribute)
 
-            Deep = New XElement(XName.Get("Attribute", "urn:oasis:names:tc:SAML:2.0:assertion"))
-            Deep.Add(New XAttribute(XName.Get("Name", ""), "SPICCA-ORGANIZATION-DESC"))
-            Deep.Add(New XAttribute(XName.Get("NameFormat", ""), "urn:oasis:names:tc:SAML:2.0:attrname-format:basic"))
+            samlAttribute = New XElement(XName.Get("Attribute", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            samlAttribute.Add(New XAttribute(XName.Get("Name", ""), "SPICCA-ORGANIZATION-DESC"))
+            samlAttribute.Add(New XAttribute(XName.Get("NameFormat", ""), "urn:oasis:names:tc:SAML:2.0:attrname-format:basic"))
 
-            tmpStr = New XElement(XName.Get("AttributeValue", "urn:oasis:names:tc:SAML:2.0:assertion"))
-            tmpStr.Add(New XAttribute(XName.Get("xs", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema"))
-            tmpStr.Add(New XAttribute(XName.Get("xsi", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema-instance"))
-            tmpStr.Add(New XAttribute(XName.Get("type", "http://www.w3.org/2001/XMLSchema-instance"), "xs:string"))
-            tmpStr.Add(Regione)
-            Deep.Add(tmpStr)
+            innerElement = New XElement(XName.Get("AttributeValue", "urn:oasis:names:tc:SAML:2.0:assertion"))
+            innerElement.Add(New XAttribute(XName.Get("xs", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema"))
+            innerElement.Add(New XAttribute(XName.Get("xsi", "http://www.w3.org/2000/xmlns/"), "http://www.w3.org/2001/XMLSchema-instance"))
+            innerElement.Add(New XAttribute(XName.Get("type", "http://www.w3.org/2001/XMLSchema-instance"), "xs:string"))
+            innerElement.Add(Regione)
+            samlAttribute.Add(innerElement)
 
-            XUUD.Add(Deep)
+            assertionPart.Add(samlAttribute)
 
-            Assertion.Add(XUUD)
+            Assertion.Add(assertionPart)
 
             Security.Add(Assertion)
             Header.Add(Security)

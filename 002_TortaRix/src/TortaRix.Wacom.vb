@@ -80,23 +80,23 @@ Partial Public Class TortaRix
         ' Needs m_wacom_usbDevices to be set beforehand, since this method does not create it.
         If m_wacom_usbDevices.Count <> 0 Then
             Try
-                Dim m_usbDevice As wgssSTU.IUsbDevice
+                Dim usbDevice As wgssSTU.IUsbDevice
 
-                m_usbDevice = m_wacom_usbDevices.Item(WACOM_UsbDeviceId)
+                usbDevice = m_wacom_usbDevices.Item(WACOM_UsbDeviceId)
 
-                Dim sig = New FrmSign(m_usbDevice)
+                Dim sig = New FrmSign(usbDevice)
 
                 ' Returns True only for a confirmed capture; otherwise both images keep their
                 ' earlier values.
-                Dim l_iResult = sig.ShowDialog()
-                If l_iResult = DialogResult.OK Then
-                    m_wacom_bmpSign = CType(sig.GetSigImage(), Drawing.Bitmap)
+                Dim signResult = sig.ShowDialog()
+                If signResult = DialogResult.OK Then
+                    m_wacom_bmpSign = sig.GetSigImage()
                     ' Both image fields are replaced together, so they always come from the
                     ' same capture.
                     m_wacom_ImgSign = ConvertImage.FromSystemDrawingImage(m_wacom_bmpSign)
                 End If
                 sig.Dispose()
-                bresult = (l_iResult = DialogResult.OK)
+                bresult = (signResult = DialogResult.OK)
             Catch excp As Exception
                 MsgBox("Exception: " & excp.Message)
                 bresult = False
