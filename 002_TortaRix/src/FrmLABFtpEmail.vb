@@ -594,9 +594,7 @@ Public Class FrmLABFtpEmail
                     item.SubItems(8).Text = "In Elaborazione per Firma"
                     Application.DoEvents()
                     If flagSignText Then
-                        Dim rText As Boolean
-                        rText = AddTextSign(InputFile & ".pdf", p, Me.signText)
-                        If Not rText Then MsgBox("Errore su apposizione testo di firma sul referto!")
+                        If Not AddTextSign(InputFile & ".pdf", p, Me.signText) Then MsgBox("Errore su apposizione testo di firma sul referto!")
                     End If
                     Dim r = SignPDFWithSC(InputFile, p, cnsCert, CName)
                     If r And IO.File.Exists(InputFile & Me.SignedString & ".pdf") Then
@@ -814,8 +812,7 @@ Public Class FrmLABFtpEmail
             Dim myFile As New IO.FileInfo(NomeFile)
             Dim myCmsProcessableFile = New Org.BouncyCastle.Cms.CmsProcessableFile(myFile)
             Dim signedCms As Org.BouncyCastle.Cms.CmsSignedData = cmsGen.Generate(myCmsProcessableFile, True)
-            Dim cmsBytes As Byte() = signedCms.GetEncoded()
-            IO.File.WriteAllBytes(NomeFile & ".p7m", cmsBytes)
+            IO.File.WriteAllBytes(NomeFile & ".p7m", signedCms.GetEncoded())
             Return True
         Catch ex As Exception
             Return False
@@ -846,11 +843,8 @@ Public Class FrmLABFtpEmail
         scms.ComputeSignature(CmsSign, False)
 
 
-        ' Codifico
-        Dim bEncodedData() As Byte = scms.Encode()
-
-        'Scrittura su Disco
-        IO.File.WriteAllBytes(FileName & "_NoBC.p7m", bEncodedData)
+        ' Codifico e scrivo su disco
+        IO.File.WriteAllBytes(FileName & "_NoBC.p7m", scms.Encode())
         Return True
     End Function
     Private Function Array2File(ByVal byteData() As Byte, ByVal sFile As String) As Boolean
@@ -921,8 +915,7 @@ Err_Array2File:
     Public Shared Function CertificateCollection(ByVal storeName As System.Security.Cryptography.X509Certificates.StoreName, ByVal storeLocation As System.Security.Cryptography.X509Certificates.StoreLocation) As System.Security.Cryptography.X509Certificates.X509CertificateCollection
         Dim store As New System.Security.Cryptography.X509Certificates.X509Store(storeName, storeLocation)
         store.Open(System.Security.Cryptography.X509Certificates.OpenFlags.ReadOnly)
-        Dim certs As System.Security.Cryptography.X509Certificates.X509CertificateCollection = store.Certificates
-        Return certs
+        Return store.Certificates
     End Function
     Private Sub btnLoadPdf_Click(sender As Object, e As EventArgs) Handles btnLoadPdf.Click
         Dim AppoPath As String() = System.IO.Directory.GetFiles(Me.txtPdfPath.Text)
@@ -1122,15 +1115,13 @@ Err_Array2File:
         client.Host = smtpServerName
         client.EnableSsl = smtpSSL
         client.Timeout = 60000
-        mailMessage = New System.Net.Mail.MailMessage()
         mailMessage.From = fromAddress
 
         mailMessage.To.Add(toAddress)
         mailMessage.Subject = IIf(AttachFileName = "", emailObject, emailObject2)
         mailMessage.Body = IIf(AttachFileName = "", emailBody, emailBody2)
         If Not AttachFileName = "" Then
-            Dim AllegatoMail As New System.Net.Mail.Attachment(AttachFileName)
-            mailMessage.Attachments.Add(AllegatoMail)
+            mailMessage.Attachments.Add(New System.Net.Mail.Attachment(AttachFileName))
         End If
         Try
             client.Send(mailMessage)
@@ -1199,7 +1190,7 @@ Err_Array2File:
                 Return
             End If
         End If
-        Dim Output As String = AppendFiles(InputFile, Me.PathAllegati)
+        AppendFiles(InputFile, Me.PathAllegati)
     End Sub
 
     Public Function AppendFiles(ByVal fileName As String, ByVal iniPath As String) As String
@@ -1316,7 +1307,7 @@ Err_Array2File:
             Return
         End If
 
-        Dim appo As Boolean = PasswordMng(Me.txtPdfPath.Text & Me.LstPDF.SelectedItems(0).SubItems(9).Text)
+        PasswordMng(Me.txtPdfPath.Text & Me.LstPDF.SelectedItems(0).SubItems(9).Text)
     End Sub
     Public Function PasswordMng(ByVal InputPdf As String) As Boolean
 
@@ -1465,8 +1456,7 @@ Err_Array2File:
 
             Dim fsIn As New IO.FileStream(inputFile, IO.FileMode.Open)
             For total_done As Long = 1 To fsIn.Length
-                Dim nextValue As Integer = fsIn.ReadByte()
-                ds.WriteByte(CByte(nextValue))
+                ds.WriteByte(CByte(fsIn.ReadByte()))
             Next
             fsIn.Close()
 

@@ -370,10 +370,8 @@ Module ModCNS_PDF
 
 
     Public Function GetCertificate(ByVal CertName As String, ByVal CertPin As String, ByRef CertError As String) As X509Certificate2
-        Dim Cert As New X509Certificate2
-
         Cursor.Current = Cursors.WaitCursor
-        Cert = FindCertificateBySubject(CertName)
+        Dim Cert As X509Certificate2 = FindCertificateBySubject(CertName)
         If Cert Is Nothing Then
             CertError = "Certificato non trovato !!"
             Return Nothing
@@ -497,8 +495,6 @@ Module ModCNS_PDF
     Public Function CNS_SignXml(ByVal xmlFileName As String, ByVal cert As X509Certificate2) As Boolean
 
 
-        Dim key As System.Security.Cryptography.RSA
-
         If Not cert.HasPrivateKey Then
 
             MsgBox("Chiave privata non trovata su certificato/CNS")
@@ -513,11 +509,7 @@ Module ModCNS_PDF
             'codice precedentemente elencato per l'ottenimento del certificato
             Dim rsaPrv As RSACryptoServiceProvider = CType(cert.PrivateKey, RSACryptoServiceProvider)
 
-            key = Nothing
-
             Dim xmlDigitalSignature As XmlElement = Nothing
-
-            key = rsaPrv
 
             xmlDoc.PreserveWhitespace = False
 
@@ -538,7 +530,7 @@ Module ModCNS_PDF
 
             Dim keyInfo As New KeyInfo()
             keyInfo.AddClause(New KeyInfoX509Data(cert))
-            keyInfo.AddClause(New RSAKeyValue(key))
+            keyInfo.AddClause(New RSAKeyValue(rsaPrv))
 
             signedXml.KeyInfo = keyInfo
 

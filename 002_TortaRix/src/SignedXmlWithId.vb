@@ -46,7 +46,7 @@ Public Class SignedXmlWithId
 
             ' With duplicate wsu:Id values the first element in document order wins; no match
             ' returns Nothing.
-            idElem = TryCast(doc.SelectSingleNode(Convert.ToString("//*[@wsu:Id=""") & id + """]", nsMngr), XmlElement)
+            idElem = TryCast(doc.SelectSingleNode("//*[@wsu:Id=""" & id & """]", nsMngr), XmlElement)
         End If
         Return idElem
     End Function
