@@ -57,10 +57,10 @@ Public Class FrmLABFtpEmail
 
     Private Sub btnAddFile_Click(sender As Object, e As EventArgs) Handles btnAddFile.Click
         Dim openFileDialog1 As New OpenFileDialog With
-            {.Multiselect = True} ' 1 Allowing multiple file selections.
+            {.Multiselect = True} ' Allowing multiple file selections.
         With openFileDialog1
             .InitialDirectory = Me.PdfPath
-            ' 2 Show the open file select dialog box.
+            ' Show the open file select dialog box.
             If openFileDialog1.ShowDialog = DialogResult.OK Then
                 Dim lvi As ListViewItem
                 lstCollection.Items.Clear()
